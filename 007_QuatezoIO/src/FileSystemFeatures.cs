@@ -1,0 +1,22 @@
+using System;
+
+namespace Quatezo.IO
+{
+	/// <summary>
+	/// All is 65535, which sets bits 0 to 15. That covers every named flag, bits 2 to 9, and also
+	/// unnamed bits.
+	/// </summary>
+	[Flags]
+	public enum FileSystemFeatures
+	{
+		ReconnectAfterCancel = 1 << 2,
+		ListDirectory = 1 << 3,
+		CopyFileFromOtherSystem = 1 << 4,
+		CopyFileToOtherSystem = 1 << 5,
+		ResolveSymlink = 1 << 6,
+		ResumeCopyFrom = 1 << 7,
+		ResumeCopyTo = 1 << 8,
+		StoreFileAttributes = 1 << 9,
+		All = 65535
+	}
+}

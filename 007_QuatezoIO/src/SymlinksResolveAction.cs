@@ -1,0 +1,12 @@
+namespace Quatezo.IO
+{
+	/// <summary>
+	/// Follow is 0, so an unset value follows links.
+	/// </summary>
+	public enum SymlinksResolveAction
+	{
+		Follow,
+		Skip,
+		Confirm
+	}
+}

@@ -1,0 +1,30 @@
+using System;
+using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
+
+namespace Quatezo.Net
+{
+	public class HostKeyVerifyingEventArgs : EventArgs
+	{
+		private string _serverIdentification;
+
+		/// <summary>
+		/// Rejection is the default, so the key is refused unless a handler sets IsValid to true.
+		/// </summary>
+		internal bool _reject = true;
+
+		public string ServerIdentification
+		{
+			get { return this._serverIdentification; }
+		}
+
+		/// <summary>
+		/// Inverse view of _reject.
+		/// </summary>
+		public bool IsValid
+		{
+			get { return !this._reject; }
+			set { this._reject = !value; }
+		}
+	}
+}

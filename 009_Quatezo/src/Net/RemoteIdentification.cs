@@ -1,0 +1,8 @@
+using System.Net.NetworkInformation;
+
+namespace Quatezo.Net
+{
+	#region Ssh2IdentificationStringBuilder
+
+	#endregion
+}

@@ -1,0 +1,6 @@
+namespace Quatezo.Net
+{
+	#region SshBufferedWriter
+
+	#endregion
+}

@@ -1,0 +1,12 @@
+namespace Quatezo.Net
+{
+	enum SshConnLayer
+	{
+		[UltimateEntityAttribute]
+		Transport = 0,
+
+		[UltimateEntityAttribute]
+		Authentication		
+	}
+
+}

@@ -1,0 +1,22 @@
+namespace Quatezo.Net {
+	/// <summary>
+	/// Log Category.
+	/// </summary>
+	internal enum LogCategory {
+		/// <summary>
+		/// Information.
+		/// </summary>
+		[UltimateEntity]
+		Info,
+		/// <summary>
+		/// Command.
+		/// </summary>
+		[UltimateEntity]
+		Command,
+		/// <summary>
+		/// Response.
+		/// </summary>
+		[UltimateEntity]
+		Response
+	}
+}

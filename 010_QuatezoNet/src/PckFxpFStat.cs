@@ -1,0 +1,33 @@
+using System.Globalization;
+
+namespace Quatezo.Net {
+	/// <summary>
+	/// Request for an open file's attributes, identified by the handle the server returned when the
+	/// file was opened.
+	/// </summary>
+	internal class PckFxpFStat : Packet {
+		private readonly byte[] _handle;
+		private readonly uint _requestId;
+
+		public PckFxpFStat(uint requestId, byte[] handle, int version) {
+			_requestId = requestId;
+			_handle = handle;
+		}
+
+		public override string ToString() {
+			var value = CultureInfo.InvariantCulture;
+			var format = "SSH_FXP_FSTAT, Handle:0x{0}, Id:{1}";
+			var args = new object[2];
+			args[0] = ToPacketString(_handle);
+			args[1] = _requestId;
+			return string.Format(value, format, args);
+		}
+
+		public override void Write(Quatezo.IO.MemoryStreamEx output) {
+			// 8 is the SSH_FXP_FSTAT type byte; it must precede the request id.
+			Write(output, 8);
+			Write(output, _requestId);
+			Write(output, _handle, false);
+		}
+	}
+}
