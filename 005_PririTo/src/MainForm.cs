@@ -587,10 +587,10 @@ namespace PririTo
             if (p.Length <= MAX_CHARS)
                 return p;
 
-            // The kept name includes its leading backslash. For example, with a limit of 38 and
-            // the name "\report.docx" (12 characters), the first 23 characters of the folder are
-            // kept, followed by "..." and the name.
-            string name = p.Substring(p.LastIndexOf('\\'));
+            // The kept name includes its leading separator, '\' or '/'. For example, with a limit of
+            // 38 and the name "\report.docx" (12 characters), the first 23 characters of the folder
+            // are kept, followed by "..." and the name. A path without a separator is all name.
+            string name = p.Substring(Math.Max(0, p.LastIndexOfAny(new[] { '\\', '/' })));
             // If the file name alone is over the limit, the folder part is dropped and only the
             // cut name is shown.
             if (name.Length > MAX_CHARS)
