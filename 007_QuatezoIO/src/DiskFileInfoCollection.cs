@@ -3,7 +3,6 @@ using System.Runtime.Serialization;
 using System.Security.Permissions;
 using System.Collections;
 using System.Collections.Generic;
-using Quatezo.Collections;
 
 namespace Quatezo.IO
 {

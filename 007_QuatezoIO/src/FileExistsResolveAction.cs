@@ -11,6 +11,13 @@ namespace Quatezo.IO
 		OverwriteOlderFiles,
 		OverwriteFilesWithDifferentSizes,
 		CustomCompare,
-		ResumeFileTransfer
+		ResumeFileTransfer,
+		// The names other callers use.
+		Overwrite = OverwriteAll,
+		Replace = OverwriteAll,
+		/// <summary>
+		/// Ignores the existing file unless the TransferOptions Comparer finds it different.
+		/// </summary>
+		Ignore = CustomCompare
 	}
 }

@@ -18,6 +18,14 @@ namespace Quatezo.IO
 		LinkDetected,
 		RecursiveLinkDetected,
 		TransferFailed,
-		FileOrDirectoryNotFound
+		FileOrDirectoryNotFound,
+		// The names other callers use, as aliases.
+		OperationNotSupported = InvalidOperation,
+		NotSupported = InvalidOperation,
+		UnsupportedOperation = InvalidOperation,
+		MethodNotImplemented = InvalidOperation,
+		OperationAborted = OperationCancelled,
+		Aborted = OperationCancelled,
+		Cancelled = OperationCancelled
 	}
 }

@@ -17,6 +17,15 @@ namespace Quatezo.IO
 		ResumeCopyFrom = 1 << 7,
 		ResumeCopyTo = 1 << 8,
 		StoreFileAttributes = 1 << 9,
-		All = 65535
+		CacheFileLengthChange = 1 << 10,
+		CacheFileTimestampChange = 1 << 11,
+		CacheFileCreated = 1 << 12,
+		CreateDirectory = 1 << 13,
+		DeleteFile = 1 << 14,
+		All = 65535,
+		// The names other callers use, as aliases.
+		AllMethod = All,
+		Upload = CopyFileFromOtherSystem,
+		Download = CopyFileToOtherSystem
 	}
 }

@@ -7,6 +7,11 @@ namespace Quatezo.IO
 	{
 		Follow,
 		Skip,
-		Confirm
+		Confirm,
+		/// <summary>
+		/// Follows links without asking.
+		/// </summary>
+		DoNothing = Follow,
+		Ignore = Skip
 	}
 }

@@ -30,6 +30,28 @@ namespace Quatezo.IO
 		StartComparingFile = 13,
 		FileCompared = 14,
 		StartMovingItem = 15,
-		ItemMoved = 16
+		ItemMoved = 16,
+		// The names other callers use: aliases of the state raised at the same step, and new
+		// states where none fits (the engine raises none of the new ones).
+		Unknown = None,
+		StartingFile = StartUploadFile,
+		StartUploadingFile = StartUploadFile,
+		PreparingForUpload = StartUploadFile,
+		Starting = StartUploadFile,
+		SendingFile = Uploading,
+		Transferring = Uploading,
+		Transferred = FileUploaded,
+		UploadedDirectory = FileUploaded,
+		Prepare = StartDownloadFile,
+		StartDownloadingFile = StartDownloadFile,
+		ReceivingFile = Downloading,
+		Download = Downloading,
+		ReceivedFile = FileDownloaded,
+		Finish = FileDownloaded,
+		ReceivingAbortRequested = 17,
+		FileIsNewerOrSameDateSize = 18,
+		CreatingDirectory = 19,
+		Cancelling = 20,
+		Canceled = 21
 	}
 }

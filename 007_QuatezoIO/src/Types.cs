@@ -12,6 +12,17 @@ namespace Quatezo.IO
 		Reading,
 		Processing,
 		Disposed,
+		Aborting,
+		// The names other callers use, as aliases: an open connection that is ready for the next
+		// command is Connected, a closed one Disconnected.
+		Ready = Connected,
+		Authenticated = Connected,
+		ConnectedAndAuthenticated = Connected,
+		ConnectedButNotAuthenticated = Connected,
+		Transmitting = Reading,
+		Unconnected = Disconnected,
+		Uninitialized = Disconnected,
+		Closed = Disconnected,
 	}
 
 	public delegate void RemoteFileSystemStateChangedEventHandler(object sender, RemoteFileSystemStateChangedEventArgs e);
@@ -21,6 +32,8 @@ namespace Quatezo.IO
 		Unknown,
 		Windows,
 		Unix,
+		Auto = Unknown,
+		Default = Unknown,
 	}
 
 	[Flags]
@@ -71,6 +84,12 @@ namespace Quatezo.IO
 		/// Can get a stream to the item, but file older than target item.
 		/// </summary>
 		TargetFirst,
+
+		/// <summary>
+		/// A stream is had while a file is transferred: the file system's own transfer goes first.
+		/// </summary>
+		CanBeTrueWhenTransfering = TargetFirst,
+		TrueForFile = TargetFirst,
 	}
 
 	public enum SearchConditionResult
@@ -101,6 +120,12 @@ namespace Quatezo.IO
 		Update,
 		Delete,
 		Rename,
+		NewFile = Create,
+		Overwrite = Update,
+		/// <summary>
+		/// The master no longer holds the file: it is deleted.
+		/// </summary>
+		NewerFile = Delete,
 	}
 
 	public delegate void SyncSkippedChangeEventHandler(object sender, SyncSkippedChangeEventArgs e);

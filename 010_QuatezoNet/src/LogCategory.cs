@@ -17,6 +17,11 @@ namespace Quatezo.Net {
 		/// Response.
 		/// </summary>
 		[UltimateEntity]
-		Response
+		Response,
+		// The names other callers use, as aliases.
+		General = Info,
+		Action = Info,
+		SentData = Command,
+		ReceivedData = Response
 	}
 }

@@ -17,5 +17,6 @@ namespace Quatezo.Net {
 		Truncate = 16,
 		Exclusive = 32,
 		Text = 64,
+		Default = None,
 	}
 }
