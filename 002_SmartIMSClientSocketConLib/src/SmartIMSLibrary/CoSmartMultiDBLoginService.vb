@@ -9,7 +9,7 @@ Namespace SmartIMSLibrary
 ''' </summary>
 Public Class SmartMultiDBLoginService_Proxy
 	Inherits MultiDbLoginServiceV5_Proxy
-	Implements ISmartMultiDBLoginService
+	Implements ISmartMultiDBLoginService, SmartIMSClientSocketLibrary.ISmartMultiDBLoginService
 	Public Sub New(ByVal aMessage As IMessage, ByVal aClientChannel As IClientChannel)
 		MyBase.New(aMessage, aClientChannel)
 	End Sub
@@ -35,7 +35,7 @@ Public Class SmartMultiDBLoginService_Proxy
 	End Function
 
 	#Region " Methods "
-	Public Overridable Function GetConnectionString(ByVal aConnectionName As String) As String Implements ISmartMultiDBLoginService.GetConnectionString
+	Public Overridable Function GetConnectionString(ByVal aConnectionName As String) As String Implements ISmartMultiDBLoginService.GetConnectionString, SmartIMSClientSocketLibrary.ISmartMultiDBLoginService.GetConnectionString
 		Dim __Message As IMessage = Me.__GetMessage
 
 		' The library, service, method and parameter names here must match what the server

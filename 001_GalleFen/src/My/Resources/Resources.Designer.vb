@@ -47,7 +47,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to Must not be Empty before add.
+        '''  Looks up a localized string similar to {0} required for entry.
         '''</summary>
         Friend ReadOnly Property ErrorAddNotEmpty() As String
             Get
@@ -56,7 +56,7 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Looks up a localized string similar to Invalid Range Added.
+        '''  Looks up a localized string similar to {0} must within the range of {1} {2} and {3} {4}.
         '''</summary>
         Friend ReadOnly Property ErrorAddNotInRange() As String
             Get
