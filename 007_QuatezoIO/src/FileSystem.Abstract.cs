@@ -748,6 +748,7 @@ namespace Quatezo.IO
 						// I can safely ignore this exception I hope.
 					}
 				}
+				throw;
 			}
 			finally
 			{
@@ -2245,7 +2246,11 @@ namespace Quatezo.IO
 		private static void SyncSkipChange(SyncChangeType changeType, FileSystem source, FileSystem destination, IFileInfo sourceFile, IFileInfo destinationFile)
 		{
 			SyncSkippedChangeEventArgs ee = new SyncSkippedChangeEventArgs(changeType, sourceFile, destinationFile);
-			source.OnSyncSkippedChange(ee);
+			// A deletion inside a deleted directory has no source file system.
+			if (source != null)
+			{
+				source.OnSyncSkippedChange(ee);
+			}
 			destination.OnSyncSkippedChange(ee);
 		}
 
@@ -2383,7 +2388,7 @@ namespace Quatezo.IO
 						
 						compareEvent = new FileSystemProgressEventArgs(null, TransferState.FileCompared, 0, 0, source,
 							item.FullName, item, destination, left.FullName, left, null, 0, 0, maxFileSize, null);
-						compareEvent.ComparisonResult = comparer.Compare(left, item);
+						compareEvent.ComparisonResult = comparer.Compare(item, left);
 						source.OnProgress(compareEvent);
 						destination.OnProgress(compareEvent);
 					}

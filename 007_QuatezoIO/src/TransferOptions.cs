@@ -148,7 +148,7 @@ namespace Quatezo.IO
         /// Create new instance of class <see cref="TransferOptions"/>.
         /// </summary>
         public TransferOptions()
-            : this(true, true, true, null, FileExistsResolveAction.OverwriteAll, SymlinksResolveAction.Skip, null, false)
+            : this(true, true, true, (SearchCondition)null, FileExistsResolveAction.OverwriteAll, SymlinksResolveAction.Skip, null, false)
         {
         }
 
