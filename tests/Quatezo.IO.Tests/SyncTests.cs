@@ -91,20 +91,26 @@ namespace Quatezo.IO.Tests
             Assert.Equal(new[] { "Delete drop.txt", "Delete gone" }, applied.OrderBy(a => a, StringComparer.Ordinal));
         }
 
-        [Fact]
-        public void ResumesOnlyWhenTheMasterFileIsLonger()
+        // A copy that the master file starts with is resumed; the size comparer takes any
+        // shorter copy for such a start, the content comparer checks it.
+        [Theory]
+        [InlineData(false, "differs.txt=abxdef grown.txt=abcdef shrunk.txt=abc", "0 3 3")]
+        [InlineData(true, "differs.txt=abcdef grown.txt=abcdef shrunk.txt=abc", "0 0 3")]
+        public void ResumesOnlyACopyThatTheLongerMasterFileStartsWith(bool byContent, string expected, string offsets)
         {
             left.Write("grown.txt", "abcdef");
             right.Write("grown.txt", "abc");
             left.Write("shrunk.txt", "abc");
             right.Write("shrunk.txt", "abcdef");
+            left.Write("differs.txt", "abcdef");
+            right.Write("differs.txt", "abx");
             var resumedAt = new List<long>();
             rightDisk.Progress += (s, e) => { if (e.State == TransferState.FileUploaded) resumedAt.Add(e.DestinationOffset); };
 
-            Sync(true, FileSystem.FileSizeComparerWithResumabilityCheck);
+            Sync(true, byContent ? FileSystem.FileContentComparerWithResumabilityCheck : FileSystem.FileSizeComparerWithResumabilityCheck);
 
-            Assert.Equal("grown.txt=abcdef shrunk.txt=abc", Tree(right));
-            Assert.Equal(new long[] { 0, 3 }, resumedAt.OrderBy(o => o));
+            Assert.Equal(expected, Tree(right));
+            Assert.Equal(offsets, string.Join(" ", resumedAt.OrderBy(o => o)));
         }
     }
 }
