@@ -37,6 +37,8 @@ namespace Quatezo.IO.Tests
             Assert.Equal(6, all.UnfilteredCount);
             Assert.Equal(new[] { ".hidden.txt", "a.txt" }, List(new NameSearchCondition(":*.txt")));
             Assert.Equal(new[] { "B.TXT", "a.txt" }, List(new NameSearchCondition("?.txt")));
+            // A mask string converts to a name condition.
+            Assert.Equal(new[] { "c.log" }, List("*.log"));
             Assert.Equal(new[] { ".secret", "a.txt", "sub" }, List(new NameSearchCondition("a.*"), true));
         }
 
