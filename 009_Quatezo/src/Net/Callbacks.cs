@@ -1,8 +1,6 @@
 using System.Security.Cryptography;
 
-using Quatezo.Collections;
 using Quatezo.IO;
-using Quatezo.Net.Sockets;
 using Quatezo.Security.Cryptography;
 
 namespace Quatezo.Net

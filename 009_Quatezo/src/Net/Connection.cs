@@ -7,11 +7,7 @@ using Quatezo.Security;
 using Quatezo.IO;
 using Quatezo.Compression;
 using Quatezo.Net;
-using Quatezo.Net.Sockets;
-using Quatezo.Net.Security;
 using Quatezo.Security.Cryptography;
-using Quatezo.Security.Cryptography.Encryption;
-using Quatezo.Collections;
 
 namespace Quatezo.Net
 {

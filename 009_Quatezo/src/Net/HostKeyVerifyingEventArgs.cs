@@ -13,6 +13,14 @@ namespace Quatezo.Net
 		/// </summary>
 		internal bool _reject = true;
 
+		/// <summary>
+		/// serverIdentification is the MD5 fingerprint of the server's host key.
+		/// </summary>
+		internal HostKeyVerifyingEventArgs(string serverIdentification)
+		{
+			this._serverIdentification = serverIdentification;
+		}
+
 		public string ServerIdentification
 		{
 			get { return this._serverIdentification; }

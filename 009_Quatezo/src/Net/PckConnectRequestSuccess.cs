@@ -16,7 +16,7 @@ namespace Quatezo.Net
 		/// </summary>
 		public PckConnectRequestSuccess(byte[] buffer, int offset, int count, Encoding encoding, PckTransGlobalRequestType kind)
 		{
-			var parser = new PckTransPacketParser(buffer, offset, count, encoding);
+			var parser = new SshPacketParser(buffer, offset, count, encoding);
 
 			byte packetType = parser.ReadByte();
 			// Any other message code here is a protocol violation and ends the session.

@@ -2,9 +2,7 @@ using System.Net.Sockets;
 
 using Quatezo.IO;
 using Quatezo.Net;
-using Quatezo.Net.Sockets;
 using Quatezo.Security.Cryptography;
-using Quatezo.Collections;
 
 namespace Quatezo.Net
 {

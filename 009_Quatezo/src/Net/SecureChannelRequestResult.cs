@@ -2,19 +2,11 @@ using System.Net.Sockets;
 using System.Security.Cryptography;
 using System.Security.Cryptography.X509Certificates;
 
-using Quatezo.Systems;
 using Quatezo.IO;
 using Quatezo.Net;
-using Quatezo.Net.Sockets;
-using Quatezo.Net.Security;
 using Quatezo.Security;
-using Quatezo.Security.Cryptography.Encryption;
 using Quatezo.Security.Cryptography;
 using Quatezo.Compression;
-using Quatezo.Tuple;
-using Quatezo.Xml;
-using Quatezo.Collections;
-using Quatezo.Threading.Sharing;
 
 namespace Quatezo.Net
 {

@@ -1,6 +1,4 @@
-using Quatezo.Collections;
 using Quatezo.IO;
-using Quatezo.Net.Sockets;
 
 namespace Quatezo.Net
 {
