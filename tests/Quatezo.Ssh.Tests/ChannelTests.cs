@@ -130,9 +130,9 @@ namespace Quatezo.Ssh.Tests
         [Fact]
         public void ReceiveTimesOutAndReturnsZeroOnceClosed()
         {
-            SshCom session = TestServer.Connect(null, 1000);
-            session.Authenticate(TestServer.User, TestServer.Password, null);
+            SshCom session = TestServer.Login();
             SecureChannel channel = session.OpenSession();
+            session.Timeout = 1000;
             channel.ExecuteCommand("sleep 10");
             var buffer = new byte[16];
             var x = Assert.Throws<SshClientException>(() => channel.Receive(buffer, 0, buffer.Length));
@@ -140,6 +140,17 @@ namespace Quatezo.Ssh.Tests
 
             session.Close();
             Assert.Equal(0, channel.Receive(buffer, 0, buffer.Length));
+        }
+
+        [Fact]
+        public void ALostConnectionFailsReceive()
+        {
+            SshCom session = TestServer.Login();
+            SecureChannel channel = session.OpenSession();
+            // The shell's parent is the server process of this connection.
+            channel.ExecuteCommand("kill -9 $PPID");
+            var x = Assert.Throws<SshException>(() => channel.Receive(new byte[16], 0, 16));
+            Assert.Equal(DisconnectReason.ConnectionLost, x.Reason);
         }
     }
 }

@@ -22,13 +22,13 @@ namespace Quatezo.Ssh.Tests
         /// <summary>
         /// A negotiated session that accepts the host key.
         /// </summary>
-        public static SshCom Connect(SshSecuritySettings settings = null, int timeout = 20000)
+        public static SshCom Connect(SshSecuritySettings settings = null)
         {
             INetworkSocket socket = new WebProxyEx().CreateSocket();
-            socket.Timeout = timeout;
+            socket.Timeout = 20000;
             socket.Connect("127.0.0.1", Port);
             var session = new SshCom(socket);
-            session.Timeout = timeout;
+            session.Timeout = 20000;
             session.SecuritySettings = settings;
             session.HostKeyVerifying += (sender, e) => e.IsValid = true;
             session.Negotiate();

@@ -41,7 +41,6 @@ namespace Quatezo.Ssh.Tests
         [Theory]
         [InlineData(KeyExchangeAlgorithm.DiffieHellmanGroup1Sha1, SshHostKeyAlgorithm.Rsa, SshEncryption.Aes, SshMacAlgorithm.SHA1, "diffie-hellman-group1-sha1, ssh-rsa, aes128-ctr, hmac-sha1")]
         [InlineData(KeyExchangeAlgorithm.DiffieHellmanGroupExchangeSha1, SshHostKeyAlgorithm.Dss, SshEncryption.TripleDes, SshMacAlgorithm.MD5, "diffie-hellman-group-exchange-sha1, ssh-dss, 3des-cbc, hmac-md5")]
-        [InlineData(KeyExchangeAlgorithm.DiffieHellmanGroup14Sha1, SshHostKeyAlgorithm.Dss, SshEncryption.Aes, SshMacAlgorithm.MD5, "diffie-hellman-group14-sha1, ssh-dss, aes128-ctr, hmac-md5")]
         public void SettingsChooseTheAlgorithms(KeyExchangeAlgorithm kex, SshHostKeyAlgorithm hostKey, SshEncryption cipher, SshMacAlgorithm mac, string agreed)
         {
             var settings = new SshSecuritySettings

@@ -64,6 +64,7 @@ namespace Quatezo.Net
 		private uint _consumed;
 		private readonly RBuffer _data = new RBuffer(WindowSize);
 		private bool _eofReceived;
+		private bool _connectionLost;
 		private bool _closeSent;
 		private SecureChannelRequestResult _requestResult;
 		private SecureChannelExitStatus _exitStatus;
@@ -185,6 +186,8 @@ namespace Quatezo.Net
 						Consumed((uint)read);
 						return read;
 					}
+					if (_connectionLost && !_eofReceived)
+						throw _session.Failed();
 					if (_eofReceived || _state != SecureChannelState.Connected)
 						return 0;
 				}
@@ -290,11 +293,13 @@ namespace Quatezo.Net
 		}
 
 		/// <summary>
-		/// The session has ended: nothing more will arrive.
+		/// The session has ended: nothing more will arrive. After a lost connection, Receive
+		/// fails rather than report an end that the server never sent.
 		/// </summary>
-		internal void OnSessionClosed()
+		internal void OnSessionClosed(bool connectionLost)
 		{
 			_state = SecureChannelState.Closed;
+			_connectionLost = connectionLost;
 		}
 
 		/// <summary>

@@ -63,14 +63,6 @@ namespace Quatezo.Net
 			return channel;
 		}
 
-		private SecureChannel FindChannel(uint localId)
-		{
-			SecureChannel channel;
-			if (!_channels.TryGetValue(localId, out channel))
-				throw new SshException(DisconnectReason.ProtocolError, "Packet for an unknown channel " + localId + ".");
-			return channel;
-		}
-
 		internal void RemoveChannel(SecureChannel channel)
 		{
 			lock (_sync)

@@ -188,7 +188,7 @@ namespace Quatezo.Net
 			catch (SocketException)
 			{
 			}
-			Fail(new SshClientException("The session has been closed.", SshExceptionStatus.ConnectionClosed));
+			Fail(new SshClientException("The session has been closed.", SshExceptionStatus.ConnectionClosed), true);
 		}
 
 		#region Waiting and reading
@@ -254,7 +254,7 @@ namespace Quatezo.Net
 		/// later calls fail with the same reason. Returns the exception to throw: socket errors
 		/// become SshExceptions, others (from an event handler, say) stay as they are.
 		/// </summary>
-		private Exception Fail(Exception x)
+		private Exception Fail(Exception x, bool closing = false)
 		{
 			var ssh = x as SshException;
 			var socket = x as SocketException;
@@ -270,7 +270,7 @@ namespace Quatezo.Net
 					_state = SshState.Closed;
 					_socket.Close();
 					foreach (SecureChannel channel in _channels.Values)
-						channel.OnSessionClosed();
+						channel.OnSessionClosed(!closing);
 					Monitor.PulseAll(_sync);
 				}
 			}
@@ -280,7 +280,7 @@ namespace Quatezo.Net
 		/// <summary>
 		/// The exception for a call on a session that has ended.
 		/// </summary>
-		private SshException Failed()
+		internal SshException Failed()
 		{
 			var client = _failure as SshClientException;
 			if (client != null)
@@ -439,7 +439,11 @@ namespace Quatezo.Net
 					byte type = payload[0];
 					if (type >= (byte)PckTransPacketType.SSH_MSG_CHANNEL_OPEN_CONFIRMATION && type <= (byte)PckTransPacketType.SSH_MSG_CHANNEL_FAILURE)
 					{
-						FindChannel(parser.ReadUInt32()).Dispatch(payload, parser);
+						// A channel given up on (its open or close timed out) may still get
+						// packets; they are dropped.
+						SecureChannel channel;
+						if (_channels.TryGetValue(parser.ReadUInt32(), out channel))
+							channel.Dispatch(payload, parser);
 					}
 					else if (type == (byte)PckTransPacketType.SSH_MSG_SERVICE_ACCEPT || (type >= 50 && type < 80) ||
 						type == (byte)PckTransPacketType.SSH_MSG_REQUEST_SUCCESS || type == (byte)PckTransPacketType.SSH_MSG_REQUEST_FAILURE)
