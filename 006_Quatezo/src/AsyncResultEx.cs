@@ -63,11 +63,12 @@ namespace Quatezo
 
         /// <summary>
         /// Waits for the call to end and returns its result, or the exception it raised. It may be
-        /// called once, by the object and for the method that the call was started with.
+        /// called once, by the object and for a method of the name that the call was started with:
+        /// one End method ends every overload of its Begin method.
         /// </summary>
         public object Finish(object owner, MethodBase method)
         {
-            if (owner != _owner || method != _method)
+            if (owner != _owner || method == null || method.Name != _method.Name)
             {
                 throw new ArgumentException(string.Format(CommonMessages.InvalidEndCall, method == null ? null : method.Name), "asyncResult");
             }

@@ -9,19 +9,19 @@ using Quatezo.IO;
 /// <summary>
 /// Builds the first packet of a session, which carries only the client's protocol version.
 /// </summary>
-internal class InitRequest : SftpMessage
+internal class PckFxpInit : Packet
 {
-    public InitRequest(int version) { this.version = (uint)version; }
+    public PckFxpInit(int version) { this.version = (uint)version; }
     /// <summary>
     /// Produces a one-line description for logging. It is formatted with the invariant culture so
     /// numbers look the same on every machine.
     /// </summary>
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_INIT, Version:{0}", this.version); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_INIT, Version:{0}", this.version); }
     /// <summary>
     /// The version sent is capped at 3, whatever the constructor was given. For example,
-    /// InitRequest(6) writes 3, and InitRequest(2) writes 2. The leading byte 1 is the packet type.
+    /// PckFxpInit(6) writes 3, and PckFxpInit(2) writes 2. The leading byte 1 is the packet type.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)1); SftpMessage.ᜀ(writer, Math.Min(this.version, 3u)); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)1); Write(writer, Math.Min(this.version, 3u)); }
     #region Fields
     private uint version;
     #endregion
@@ -33,25 +33,25 @@ internal class InitRequest : SftpMessage
 /// Parses the server's version reply, which carries the protocol version and any extension
 /// name/data pairs.
 /// </summary>
-internal class VersionResponse : SftpMessage
+internal class VersionResponse : Packet
 {
     private Hashtable extensions = new Hashtable();
     public VersionResponse(Byte[] buffer, int offset, int length, Encoding encoding)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
         // Every response checks its type byte first and throws InvalidOperationException on a
         // mismatch. This keeps a packet of one kind from being parsed as another.
-        if (reader.ig() != 2)
+        if (reader.ReadByte() != 2)
             throw new InvalidOperationException("Invalid message.");
         // The 32-bit value from the wire is cast to int, so values above int.MaxValue become
         // negative.
-        this.version = (int)reader.ij();
-        // Extension pairs are read as name then data for as long as reader.ᜀ() stays above zero.
+        this.version = (int)reader.ReadUInt32();
+        // Extension pairs are read as name then data for as long as reader.Remaining stays above zero.
         // Hashtable.Add throws if the server sends the same extension name twice.
-        while (reader.ᜀ() > 0)
+        while (reader.Remaining > 0)
         {
-            string name = reader.ii();
-            string data = reader.ii();
+            string name = reader.ReadString();
+            string data = reader.ReadString();
             extensions.Add(name, data);
         }
     }
@@ -63,7 +63,7 @@ internal class VersionResponse : SftpMessage
     /// Names come back in Hashtable enumeration order, not in the order the server sent them.
     /// </summary>
     public string[] GetExtensionNames() { string[] names = new string[extensions.Keys.Count]; extensions.Keys.CopyTo(names, 0); return names; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_VERSION, Version:{0}, {1} extension{2}", this.version, extensions.Count, extensions.Count != 1 ? "s" : ""); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_VERSION, Version:{0}, {1} extension{2}", this.version, extensions.Count, extensions.Count != 1 ? "s" : ""); }
     #region Properties
     /// <summary>
     /// Gets the protocol version. the server is expected to advertise the value of the 
@@ -79,15 +79,15 @@ internal class VersionResponse : SftpMessage
 #endregion
 
 #region CLOSE
-internal class CloseRequest : SftpMessage
+internal class PckFxpClose : Packet
 {
-    public CloseRequest(uint requestId, Byte[] handle) { this.requestId = requestId; this.handle = handle; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_CLOSE, Handle: 0x{0}, Id:{1}", SftpMessage.ᜀ(this.handle), this.requestId); }
+    public PckFxpClose(uint requestId, Byte[] handle) { this.requestId = requestId; this.handle = handle; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_CLOSE, Handle: 0x{0}, Id:{1}", ToPacketString(this.handle), this.requestId); }
     /// <summary>
-    /// The handle is sent exactly as returned in a HandleResponse. Each request that takes a handle
+    /// The handle is sent exactly as returned in a PckFxpHandle. Each request that takes a handle
     /// writes it right after the request id.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)4); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.handle, false); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)4); Write(writer, this.requestId); Write(writer, this.handle, false); }
     #region Fields
     private Byte[] handle;
     private uint requestId;
@@ -96,24 +96,24 @@ internal class CloseRequest : SftpMessage
 #endregion
 
 #region ATTRS
-internal class AttributesResponse : SftpMessage
+internal class PckFxpAttrs : Packet
 {
-    public AttributesResponse(Byte[] buffer, int offset, int length, Encoding encoding, int version)
+    public PckFxpAttrs(Byte[] buffer, int offset, int length, Encoding encoding, int version)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
-        if (reader.ig() != 105)
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
+        if (reader.ReadByte() != 105)
             throw new InvalidOperationException("Invalid message.");
         // The version is passed on so SftpFileAttributes reads the attribute layout for that
         // protocol version.
-        this.requestId = reader.ij();
+        this.requestId = reader.ReadUInt32();
         this.attributes = new SftpFileAttributes(reader, version);
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_ATTRS, Id:{0}", this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_ATTRS, Id:{0}", this.requestId); }
     #region Properties
     /// <summary>
     /// Gets the server attributes.
     /// </summary>
-    public SftpFileAttributes Attributes { get { return this.attributes; } }
+    public SftpFileAttributes FileAttributes { get { return this.attributes; } }
     /// <summary>
     /// Gets the attributes id. Id refers to the request id.
     /// </summary>
@@ -131,26 +131,29 @@ internal class AttributesResponse : SftpMessage
 /// Parses a data reply without extracting the payload. Data, Offset and Length together describe
 /// where the bytes sit.
 /// </summary>
-internal class DataResponse : SftpMessage
+internal class PckFxpDataOffset : Packet
 {
-    public DataResponse(Byte[] buffer, int offset, int length, Encoding encoding)
+    public PckFxpDataOffset(Byte[] buffer, int offset, int length, Encoding encoding)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
-        if (reader.ig() != 103)
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
+        if (reader.ReadByte() != 103)
             throw new InvalidOperationException("Invalid message.");
-        this.requestId = reader.ij();
+        this.requestId = reader.ReadUInt32();
         // Data is the caller's own buffer array, not a separate copy, so Offset and Length locate
         // the payload inside it. The caller must not overwrite that buffer while this response is
         // in use.
         this.data = buffer;
-        reader.ᜀ(out this.offset, out this.length);
+        this.length = (int)reader.ReadUInt32();
+        this.offset = reader.Position;
+        if (this.length < 0 || this.length > reader.Remaining)
+            throw new InvalidOperationException("Invalid message.");
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_DATA, {0} byte{1}, Id:{2}", this.length, (this.length != 1 ? "s" : ""), this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_DATA, {0} byte{1}, Id:{2}", this.length, (this.length != 1 ? "s" : ""), this.requestId); }
     #region Properties
     /// <summary>
     /// Gets the message's data.
     /// </summary>
-    public Byte[] Data { get { return this.data; } }
+    public Byte[] Buffer { get { return this.data; } }
     /// <summary>
     /// Gets the position within the message's data.
     /// </summary>
@@ -158,7 +161,7 @@ internal class DataResponse : SftpMessage
     /// <summary>
     /// Gets the message's data length.
     /// </summary>
-    public int Length { get { return this.length; } }
+    public int Count { get { return this.length; } }
     /// <summary>
     /// Gets the message id.
     /// </summary>
@@ -171,19 +174,19 @@ internal class DataResponse : SftpMessage
     private int length;
     #endregion
 }
-internal class DataPayloadResponse : SftpMessage
+internal class PckFxpData : Packet
 {
-    public DataPayloadResponse(Byte[] buffer, int offset, int length, Encoding encoding)
+    public PckFxpData(Byte[] buffer, int offset, int length, Encoding encoding)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
-        if (reader.ig() != 103)
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
+        if (reader.ReadByte() != 103)
             throw new InvalidOperationException("Invalid message.");
-        this.requestId = reader.ij();
-        // Unlike DataResponse, the payload is exposed as its own array read from the reader, with
+        this.requestId = reader.ReadUInt32();
+        // Unlike PckFxpDataOffset, the payload is exposed as its own array read from the reader, with
         // no offset or length.
-        this.data = reader.il();
+        this.data = reader.ReadBinary();
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_DATA, {0} byte{1}, Id:{2}", this.data.Length, (this.data.Length != 1 ? "s" : ""), this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_DATA, {0} byte{1}, Id:{2}", this.data.Length, (this.data.Length != 1 ? "s" : ""), this.requestId); }
     #region Properties
     /// <summary>
     /// Gets the message's data.
@@ -202,11 +205,11 @@ internal class DataPayloadResponse : SftpMessage
 #endregion
 
 #region FSTAT
-internal class FStatRequest : SftpMessage
+internal class FStatRequest : Packet
 {
     public FStatRequest(uint requestId, Byte[] handle, int version) { this.requestId = requestId; this.handle = handle; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_FSTAT, Handle:0x{0}, Id:{1}", SftpMessage.ᜀ(this.handle), this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)8); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.handle, false); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_FSTAT, Handle:0x{0}, Id:{1}", ToPacketString(this.handle), this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)8); Write(writer, this.requestId); Write(writer, this.handle, false); }
     #region Fields
     private Byte[] handle;
     private uint requestId;
@@ -215,19 +218,19 @@ internal class FStatRequest : SftpMessage
 #endregion
 
 #region HANDLE
-internal class HandleResponse : SftpMessage
+internal class PckFxpHandle : Packet
 {
-    public HandleResponse(Byte[] buffer, int offset, int length, Encoding encoding)
+    public PckFxpHandle(Byte[] buffer, int offset, int length, Encoding encoding)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
-        if (reader.ig() != 102)
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
+        if (reader.ReadByte() != 102)
             throw new InvalidOperationException("Invalid message.");
-        this.requestId = reader.ij();
+        this.requestId = reader.ReadUInt32();
         // The handle is opaque to the client. It is only passed back in later requests and
         // hex-formatted for logging.
-        this.handle = reader.il();
+        this.handle = reader.ReadBinary();
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_HANDLE, Handle:0x{0}, Id:{1}", SftpMessage.ᜀ(this.handle), this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_HANDLE, Handle:0x{0}, Id:{1}", ToPacketString(this.handle), this.requestId); }
     #region Properties
     /// <summary>
     /// Gets the message's handle.
@@ -250,15 +253,15 @@ internal class HandleResponse : SftpMessage
 /// Parses a name reply into one SftpFileInfo per entry. Each entry is built with the given file
 /// system, path, version and option.
 /// </summary>
-internal class NameResponse : SftpMessage
+internal class PckFxpName : Packet
 {
-    public NameResponse(Quatezo.IO.FileSystem fileSystem, String path, Byte[] buffer, int offset, int length, Encoding encoding, int version, Boolean option)
+    public PckFxpName(Quatezo.IO.FileSystem fileSystem, String path, Byte[] buffer, int offset, int length, Encoding encoding, int version, Boolean option)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
-        if (reader.ig() != 104)
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
+        if (reader.ReadByte() != 104)
             throw new InvalidOperationException("Invalid message.");
-        this.requestId = reader.ij();
-        uint count = reader.ij();
+        this.requestId = reader.ReadUInt32();
+        uint count = reader.ReadUInt32();
         ArrayList list = new ArrayList();
         // The count comes from the server. Each SftpFileInfo reads its entry from the shared
         // reader in turn, so entries must be parsed strictly in sequence. A count of zero yields
@@ -271,12 +274,12 @@ internal class NameResponse : SftpMessage
         // The typed ToArray overload is needed so the cast to SftpFileInfo[] succeeds.
         this.entries = (SftpFileInfo[])list.ToArray(typeof(SftpFileInfo));
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_NAME, {0} item{1}, Id:{2}", this.entries.Length, (this.entries.Length != 1 ? "s" : ""), this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_NAME, {0} item{1}, Id:{2}", this.entries.Length, (this.entries.Length != 1 ? "s" : ""), this.requestId); }
     #region Properties
     /// <summary>
     /// Gets the message's name.
     /// </summary>
-    public SftpFileInfo[] Entries { get { return this.entries; } }
+    public SftpFileInfo[] Items { get { return this.entries; } }
     /// <summary>
     /// Gets the message id.
     /// </summary>
@@ -290,9 +293,9 @@ internal class NameResponse : SftpMessage
 #endregion
 
 #region MKDIR
-internal class MkDirRequest : SftpMessage
+internal class PckFxpMkDir : Packet
 {
-    public MkDirRequest(UInt32 requestId, String path, Int32 flags)
+    public PckFxpMkDir(UInt32 requestId, String path, Int32 flags)
     {
         this.flags = flags;
         this.requestId = requestId;
@@ -301,11 +304,11 @@ internal class MkDirRequest : SftpMessage
         // attributes.
         this.attributes = new SftpFileAttributes();
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_MKDIR, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_MKDIR, Path:'{0}', Id:{1}", this.path, this.requestId); }
     /// <summary>
     /// The attributes are written with the flags value as their argument.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)14); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); this.attributes.ᜀ(writer, this.flags); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)14); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.flags); }
     #region Fields
     private SftpFileAttributes attributes;
     private string path;
@@ -316,30 +319,30 @@ internal class MkDirRequest : SftpMessage
 #endregion
 
 #region OPEN
-internal class OpenRequest : SftpMessage
+internal class PckFxpOpen : Packet
 {
     #region Constructor
     /// <summary>
     /// Intializes the new instance of the <b>SSH_FXP_OPEN</b> message.
     /// </summary>
-    public OpenRequest(UInt32 requestId, String path, SftpOpenFlags flags, Int32 version)
+    public PckFxpOpen(UInt32 requestId, String path, RemoteFileOpenMode flags, Int32 version)
     {
         this.version = version;
         this.requestId = requestId;
         this.path = path;
         // The open flags go on the wire as their unsigned 32-bit value.
         this.flags = (UInt32)flags;
-        // As with MkDirRequest, a new default SftpFileAttributes is always sent after the flags.
+        // As with PckFxpMkDir, a new default SftpFileAttributes is always sent after the flags.
         this.attributes = new SftpFileAttributes();
     }
     #endregion
 
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_OPEN, Path:'{0}', Flags:{1}, Id:{2})", this.path, this.flags, this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_OPEN, Path:'{0}', Flags:{1}, Id:{2})", this.path, this.flags, this.requestId); }
     /// <summary>
     /// Field order is type 3, request id, path, flags, then attributes written for the stored
     /// version.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)3); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); SftpMessage.ᜀ(writer, this.flags); this.attributes.ᜀ(writer, this.version); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)3); Write(writer, this.requestId); Write(writer, this.path); Write(writer, this.flags); this.attributes.Write(writer, this.version); }
 
     #region Fields
     private SftpFileAttributes attributes;
@@ -352,18 +355,18 @@ internal class OpenRequest : SftpMessage
 #endregion
 
 #region OPENDIR
-internal class OpenDirRequest : SftpMessage
+internal class PckFxpOpenDir : Packet
 {
     #region Constructor
-    public OpenDirRequest(UInt32 requestId, String path)
+    public PckFxpOpenDir(UInt32 requestId, String path)
     {
         this.requestId = requestId;
         this.path = path;
     }
     #endregion
 
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_OPENDIR, Path:'{0}', Id: {1}", this.path, this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)11); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_OPENDIR, Path:'{0}', Id: {1}", this.path, this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)11); Write(writer, this.requestId); Write(writer, this.path); }
 
     #region Fields
     private string path;
@@ -373,18 +376,18 @@ internal class OpenDirRequest : SftpMessage
 #endregion
 
 #region READ
-internal class ReadRequest : SftpMessage
+internal class PckFxpRead : Packet
 {
     /// <summary>
     /// Length is cast to an unsigned value. A negative length wraps, so -1 becomes 4294967295.
     /// </summary>
-    public ReadRequest(UInt32 requestId, Byte[] handle, Int64 offset, Int32 length) { this.requestId = requestId; this.handle = handle; this.offset = offset; this.length = (UInt32)length; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READ, Handle:0x{0}, Offset:{1}, Len:{2}, Id:{3}", SftpMessage.ᜀ(this.handle), this.offset, this.length, this.requestId); }
+    public PckFxpRead(UInt32 requestId, Byte[] handle, Int64 offset, Int32 length) { this.requestId = requestId; this.handle = handle; this.offset = offset; this.length = (UInt32)length; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READ, Handle:0x{0}, Offset:{1}, Len:{2}, Id:{3}", ToPacketString(this.handle), this.offset, this.length, this.requestId); }
     /// <summary>
     /// The wire order is type 5, request id, handle, 64-bit offset, then 32-bit length. The server
     /// reads the fields in exactly this order.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)5); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.handle, false); SftpMessage.ᜀ(writer, this.offset); SftpMessage.ᜀ(writer, this.length); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)5); Write(writer, this.requestId); Write(writer, this.handle, false); Write(writer, this.offset); Write(writer, this.length); }
     #region Fields
     private Byte[] handle;
     private uint length;
@@ -395,11 +398,11 @@ internal class ReadRequest : SftpMessage
 #endregion
 
 #region READDIR
-internal class ReadDirRequest : SftpMessage
+internal class PckFxpReadDir : Packet
 {
-    public ReadDirRequest(UInt32 requestId, Byte[] handle) { this.requestId = requestId; this.handle = handle; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READDIR, Handle:0x{0}, Id:{1}", SftpMessage.ᜀ(this.handle), this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)12); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.handle, false); }
+    public PckFxpReadDir(UInt32 requestId, Byte[] handle) { this.requestId = requestId; this.handle = handle; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READDIR, Handle:0x{0}, Id:{1}", ToPacketString(this.handle), this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)12); Write(writer, this.requestId); Write(writer, this.handle, false); }
     #region Fields
     private Byte[] handle;
     private uint requestId;
@@ -408,11 +411,11 @@ internal class ReadDirRequest : SftpMessage
 #endregion
 
 #region READLINK
-internal class ReadLinkRequest : SftpMessage
+internal class PckFxpReadLink : Packet
 {
-    public ReadLinkRequest(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READLINK, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)19); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); }
+    public PckFxpReadLink(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READLINK, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)19); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -421,11 +424,11 @@ internal class ReadLinkRequest : SftpMessage
 #endregion
 
 #region REALPATH
-internal class RealPathRequest : SftpMessage
+internal class PckFxpRealPath : Packet
 {
-    public RealPathRequest(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REALPATH, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)16); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); }
+    public PckFxpRealPath(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REALPATH, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)16); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -434,11 +437,11 @@ internal class RealPathRequest : SftpMessage
 #endregion
 
 #region REMOVE
-internal class RemoveRequest : SftpMessage
+internal class RemoveRequest : Packet
 {
     public RemoveRequest(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REMOVE, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)13); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REMOVE, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)13); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -447,14 +450,14 @@ internal class RemoveRequest : SftpMessage
 #endregion
 
 #region RENAME
-internal class RenameRequest : SftpMessage
+internal class PckFxpRename : Packet
 {
-    public RenameRequest(UInt32 requestId, String oldPath, String newPath) { this.requestId = requestId; this.oldPath = oldPath; this.newPath = newPath; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_RENAME, Old:'{0}', New:'{1}', Id{2}", this.oldPath, this.newPath, this.requestId); }
+    public PckFxpRename(UInt32 requestId, String oldPath, String newPath) { this.requestId = requestId; this.oldPath = oldPath; this.newPath = newPath; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_RENAME, Old:'{0}', New:'{1}', Id{2}", this.oldPath, this.newPath, this.requestId); }
     /// <summary>
     /// The old path is written before the new path. Swapping them would reverse the rename.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)18); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.oldPath); SftpMessage.ᜀ(writer, this.newPath); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)18); Write(writer, this.requestId); Write(writer, this.oldPath); Write(writer, this.newPath); }
     #region Fields
     private string newPath;
     private uint requestId;
@@ -464,11 +467,11 @@ internal class RenameRequest : SftpMessage
 #endregion
 
 #region RMDIR
-internal class RmDirRequest : SftpMessage
+internal class PckFxpRmDir : Packet
 {
-    public RmDirRequest(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_RMDIR, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)15); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); }
+    public PckFxpRmDir(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_RMDIR, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)15); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -477,18 +480,18 @@ internal class RmDirRequest : SftpMessage
 #endregion
 
 #region SETSTAT
-internal class SetStatRequest : SftpMessage
+internal class SetStatRequest : Packet
 {
     /// <summary>
     /// The attributes object is kept by reference. Changes made to it before Write runs are what
     /// gets sent.
     /// </summary>
     public SetStatRequest(UInt32 requestId, String path, SftpFileAttributes attributes, Int32 version) { this.version = version; this.requestId = requestId; this.path = path; this.attributes = attributes; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_SETSTAT, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_SETSTAT, Path:'{0}', Id:{1}", this.path, this.requestId); }
     /// <summary>
     /// The caller's attributes are written for the stored version after the path.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)9); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); this.attributes.ᜀ(writer, this.version); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)9); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.version); }
     #region Fields
     private SftpFileAttributes attributes;
     private string path;
@@ -499,15 +502,15 @@ internal class SetStatRequest : SftpMessage
 #endregion
 
 #region STAT
-internal class StatRequest : SftpMessage
+internal class PckFxpStat : Packet
 {
-    public StatRequest(UInt32 requestId, String path, Boolean isStat, Int32 version) { this.requestId = requestId; this.path = path; this.isStat = isStat; }
-    public override string ᜀ() { return (this.isStat) ? string.Format(CultureInfo.InvariantCulture, "SSH_FXP_STAT, Path:'{0}', Id:{1}", this.path, this.requestId) : string.Format(CultureInfo.InvariantCulture, "SSH_FXP_LSTAT, Path:'{0}', Id:{1}", this.path, this.requestId); }
+    public PckFxpStat(UInt32 requestId, String path, Boolean isStat, Int32 version) { this.requestId = requestId; this.path = path; this.isStat = isStat; }
+    public override string ToString() { return (this.isStat) ? string.Format(CultureInfo.InvariantCulture, "SSH_FXP_STAT, Path:'{0}', Id:{1}", this.path, this.requestId) : string.Format(CultureInfo.InvariantCulture, "SSH_FXP_LSTAT, Path:'{0}', Id:{1}", this.path, this.requestId); }
     /// <summary>
     /// isStat selects the packet type. True sends 17 (SSH_FXP_STAT) and false sends 7
-    /// (SSH_FXP_LSTAT), matching the two texts produced by ᜀ().
+    /// (SSH_FXP_LSTAT), matching the two texts produced by ToString().
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, this.isStat ? (byte)17 : (byte)7); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, this.isStat ? (byte)17 : (byte)7); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private bool isStat;
     private string path;
@@ -517,21 +520,21 @@ internal class StatRequest : SftpMessage
 #endregion
 
 #region STATUS
-internal class StatusResponse : SftpMessage
+internal class StatusResponse : Packet
 {
     public StatusResponse(Byte[] buffer, int offset, int length, Encoding encoding)
     {
-        SftpDataReader reader = new SftpDataReader(buffer, offset, length, encoding);
+        SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
         // Type 101 marks a status reply. Its id ties it to the request it answers.
-        if (reader.ig() != 101)
+        if (reader.ReadByte() != 101)
             throw new InvalidOperationException("Invalid message.");
-        this.responseId = reader.ij();
-        this.statusCode = reader.ij();
+        this.responseId = reader.ReadUInt32();
+        this.statusCode = reader.ReadUInt32();
         // The message text is optional on the wire. When nothing is left to read it becomes
         // string.Empty, never null.
-        this.errorMessage = (reader.ᜀ() > 0 ? reader.ii() : string.Empty);
+        this.errorMessage = (reader.Remaining > 0 ? reader.ReadString() : string.Empty);
     }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_STATUS, Code:{0}, Msg:'{1}', Id:{2}", this.statusCode, this.errorMessage, this.responseId); }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_STATUS, Code:{0}, Msg:'{1}', Id:{2}", this.statusCode, this.errorMessage, this.responseId); }
     #region Properties
     /// <summary>
     /// Get the message's id.
@@ -555,19 +558,19 @@ internal class StatusResponse : SftpMessage
 #endregion
 
 #region WRITE
-internal class WriteRequest : SftpMessage
+internal class PckFxpWrite : Packet
 {
     /// <summary>
     /// Stores the arguments for Write without checking them. The data range is not validated
     /// against the array here.
     /// </summary>
-    public WriteRequest(UInt32 requestId, Byte[] handle, Int64 offset, Byte[] data, Int32 dataOffset, Int32 dataLength) { this.requestId = requestId; this.handle = handle; this.offset = offset; this.data = data; this.dataOffset = dataOffset; this.dataLength = dataLength; }
-    public override string ᜀ() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_WRITE, Handle:0x{0}, Offset:{1}, Count:{2} byte{3}, Id:{4}", SftpMessage.ᜀ(this.handle), this.offset, this.dataLength, (this.dataLength != 1 ? "s" : ""), this.requestId); }
+    public PckFxpWrite(UInt32 requestId, Byte[] handle, Int64 offset, Byte[] data, Int32 dataOffset, Int32 dataLength) { this.requestId = requestId; this.handle = handle; this.offset = offset; this.data = data; this.dataOffset = dataOffset; this.dataLength = dataLength; }
+    public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_WRITE, Handle:0x{0}, Offset:{1}, Count:{2} byte{3}, Id:{4}", ToPacketString(this.handle), this.offset, this.dataLength, (this.dataLength != 1 ? "s" : ""), this.requestId); }
     /// <summary>
     /// Only dataLength bytes starting at dataOffset in data are sent. The array is held by
     /// reference, so its contents must stay unchanged until Write runs.
     /// </summary>
-    public override void Write(SftpDataWriter writer) { SftpMessage.ᜀ(writer, (byte)6); SftpMessage.ᜀ(writer, this.requestId); SftpMessage.ᜀ(writer, this.handle, false); SftpMessage.ᜀ(writer, this.offset); SftpMessage.ᜀ(writer, this.data, this.dataOffset, this.dataLength, false); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)6); Write(writer, this.requestId); Write(writer, this.handle, false); Write(writer, this.offset); Write(writer, this.data, this.dataOffset, this.dataLength, false); }
     #region Fields
     private Byte[] data;
     private int dataLength;

@@ -563,7 +563,7 @@ namespace Quatezo.Net
                 // routine write acknowledgements can be filtered apart from errors.
                 eventType = status.Code == 0 ? TraceEventType.Transfer : TraceEventType.Information;
             }
-            else if (commandType == typeof(PckFxpRead) && reply is PckFxpData)
+            else if (commandType == typeof(PckFxpRead) && reply is PckFxpDataOffset)
             {
                 eventType = TraceEventType.Verbose;
             }

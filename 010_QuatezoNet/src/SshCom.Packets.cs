@@ -108,7 +108,7 @@ namespace Quatezo.Net
 
         public override void Write(MemoryStreamEx output)
         {
-            Write(output, (byte)SftpMessages.FXP_SETSTAT);
+            Write(output, (byte)SshPacketType.SSH_FXP_SETSTAT);
             Write(output, _requestId);
             Write(output, _path);
             // The attributes are encoded for the negotiated protocol version, so the same

@@ -34,5 +34,14 @@ namespace Quatezo.Net
 			get { return !this._reject; }
 			set { this._reject = !value; }
 		}
+
+		/// <summary>
+		/// The same as IsValid: true accepts the host key.
+		/// </summary>
+		public bool Accept
+		{
+			get { return IsValid; }
+			set { IsValid = value; }
+		}
 	}
 }
