@@ -67,7 +67,6 @@ namespace Quatezo.Net
         ConnectionFailed,
         ConnectionClosed,
         UnknownHost,
-        ProtocolError,
         ConnectFailure = ConnectionFailed,
         NameResolutionFailure = UnknownHost
     }
