@@ -1,6 +1,4 @@
 using System;
-using System.Collections.Concurrent;
-using System.ComponentModel;
 using System.IO;
 using System.Reflection;
 using System.Threading;
@@ -23,29 +21,6 @@ namespace Quatezo.Net.Tests
             sftp.Disconnect();
             local.Dispose();
             remote.Dispose();
-        }
-
-        // Marshals the completed events to the thread that calls RunNext, as a form would.
-        sealed class QueueInvoker : ISynchronizeInvoke
-        {
-            readonly BlockingCollection<Action> calls = new BlockingCollection<Action>();
-
-            public IAsyncResult BeginInvoke(Delegate method, object[] args)
-            {
-                calls.Add(() => method.DynamicInvoke(args));
-                return null;
-            }
-
-            public void RunNext()
-            {
-                Action call;
-                Assert.True(calls.TryTake(out call, 60000), "no completed event was marshalled");
-                call();
-            }
-
-            public bool InvokeRequired { get { return true; } }
-            public object EndInvoke(IAsyncResult result) { throw new NotSupportedException(); }
-            public object Invoke(Delegate method, object[] args) { throw new NotSupportedException(); }
         }
 
         void Record(object sender, AsyncMethodCompletedEventArgs e)

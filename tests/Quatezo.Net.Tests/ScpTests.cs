@@ -80,6 +80,41 @@ namespace Quatezo.Net.Tests
         }
 
         [Fact]
+        public void BeginEndPairsCompleteThroughTheSynchronizingObject()
+        {
+            var invoker = new QueueInvoker();
+            IAsyncResult completed = null;
+            EventHandler<AsyncMethodCompletedEventArgs> record = (s, e) => completed = e.AsyncResult;
+            scp.SynchronizingObject = invoker;
+            scp.ConnectCompleted += record;
+            scp.AuthenticateCompleted += record;
+            scp.UploadFileCompleted += record;
+            scp.UploadFilesCompleted += record;
+            scp.DownloadFileCompleted += record;
+            scp.DisconnectCompleted += record;
+            Func<IAsyncResult, IAsyncResult> done = started =>
+            {
+                invoker.RunNext();
+                Assert.Same(started, completed);
+                return completed;
+            };
+            local.Write("a.txt", "alpha");
+            local.Write("dir/b.txt", "beta");
+
+            scp.EndConnect(done(scp.BeginConnect(TestServer.Host, TestServer.Port)));
+            scp.EndAuthenticate(done(scp.BeginAuthenticate(TestServer.User, TestServer.Password)));
+            Assert.Equal(5, scp.EndUploadFile(done(scp.BeginUploadFile(local["a.txt"], remote["a.txt"]))));
+            scp.EndUploadFiles(done(scp.BeginUploadFiles(local["dir"], remote["dir"], new TransferOptions())));
+            var output = new MemoryStream();
+            Assert.Equal(4, scp.EndDownloadFile(done(scp.BeginDownloadFile(remote["dir/b.txt"], output))));
+            Assert.Equal("alpha", remote.Read("a.txt"));
+            Assert.Equal("beta", System.Text.Encoding.ASCII.GetString(output.ToArray()));
+            IAsyncResult disconnect = scp.BeginDisconnect();
+            Assert.Throws<ArgumentException>(() => scp.EndUploadFile(disconnect));
+            scp.EndDisconnect(done(disconnect));
+        }
+
+        [Fact]
         public void WrongPasswordFails()
         {
             scp.Connect(TestServer.Host, TestServer.Port);
