@@ -13,6 +13,14 @@ namespace Quatezo.Net
 		/// </summary>
 		internal bool _reject = true;
 
+		/// <summary>
+		/// serverIdentification is the MD5 fingerprint of the server's host key.
+		/// </summary>
+		internal HostKeyVerifyingEventArgs(string serverIdentification)
+		{
+			this._serverIdentification = serverIdentification;
+		}
+
 		public string ServerIdentification
 		{
 			get { return this._serverIdentification; }
@@ -25,6 +33,15 @@ namespace Quatezo.Net
 		{
 			get { return !this._reject; }
 			set { this._reject = !value; }
+		}
+
+		/// <summary>
+		/// The same as IsValid: true accepts the host key.
+		/// </summary>
+		public bool Accept
+		{
+			get { return IsValid; }
+			set { IsValid = value; }
 		}
 	}
 }
