@@ -24,7 +24,7 @@ namespace PririTo
 
         private void InitializeComponent()
         {
-            this.textBox1 = new System.Windows.Forms.TextBox();
+            this.textBox1 = new LogTextBox();
             this.SuspendLayout();
             // 
             // textBox1

@@ -76,6 +76,14 @@ namespace PririTo
         /// <param name="msg"></param>
         private void Log(string msg, bool showInStatusBar)
         {
+            // The Sftp component raises its progress, sync and command events on its own thread;
+            // their messages are written by the window's thread, which that thread waits for.
+            if (InvokeRequired)
+            {
+                Invoke(new Action<string, bool>(Log), msg, showInStatusBar);
+                return;
+            }
+
             if (showInStatusBar)
             {
                 string s = "Simple Safe Storage - " + msg;
@@ -958,8 +966,15 @@ namespace PririTo
                 _backupFileIndex = 0;
                 _backupFileCount = 10;
                 // The final true argument reverses the direction, so the remote folder is
-                // synchronized into the local one.
-                sftp1.BeginSynchronize(_restorePath.RemoteFileFolder, _restorePath.LocalFileFolder, true, options, _restorePath);
+                // synchronized into the local one: a folder's own backup, as the backup made it,
+                // into the folder, made again if it was deleted; or a file's folder.
+                if (sftp1.DirectoryExists(_restorePath.RemoteFilePath))
+                {
+                    Directory.CreateDirectory(_restorePath.FilePath);
+                    sftp1.BeginSynchronize(_restorePath.RemoteFilePath, _restorePath.FilePath, true, options, _restorePath);
+                }
+                else
+                    sftp1.BeginSynchronize(_restorePath.RemoteFileFolder, _restorePath.LocalFileFolder, true, options, _restorePath);
                 while (_restorePath.IsBackingUp && _state != ConnectionState.Disconnecting)
                 {
                     if (_refreshButtons)

@@ -109,8 +109,9 @@ namespace PririTo
         public string RemoteFilePath
         {
             // Drops the drive colon and turns backslashes into slashes, so C:\Data\a.txt on
-            // machine BOX becomes BELLERO/BOX/C/Data/a.txt.
-            get{ return "BELLERO/" + Environment.MachineName + "/" + _filePath.Replace(":", "").Replace('\\', '/'); }
+            // machine BOX becomes BELLERO/BOX/C/Data/a.txt; a leading '/' is dropped too, so
+            // /home/u/a.txt becomes BELLERO/BOX/home/u/a.txt.
+            get{ return "BELLERO/" + Environment.MachineName + "/" + _filePath.Replace(":", "").Replace('\\', '/').TrimStart('/'); }
         }
 
         /// <summary>
@@ -119,7 +120,7 @@ namespace PririTo
         public string RemoteFileFolder
         {
             // LocalFileFolder is null for a root path like C:\, so this line would throw there.
-            get { return "BELLERO/" + Environment.MachineName + "/" + LocalFileFolder.Replace(":", "").Replace('\\', '/'); }
+            get { return "BELLERO/" + Environment.MachineName + "/" + LocalFileFolder.Replace(":", "").Replace('\\', '/').TrimStart('/'); }
         }
 
         public bool Enabled
