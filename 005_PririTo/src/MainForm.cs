@@ -1610,8 +1610,12 @@ namespace PririTo
             {
                 if (WindowState == FormWindowState.Minimized)
                 {
+                    // Mono raises Resize while it shows a minimized window, and MainForm_Resize
+                    // would hide it again; so that handler is left out until the window is back.
+                    Resize -= MainForm_Resize;
                     Show();
                     WindowState = FormWindowState.Normal;
+                    Resize += MainForm_Resize;
 
                     // After restoring, the form is clamped back onto the primary screen in case
                     // the saved position is off-screen.
@@ -1653,7 +1657,9 @@ namespace PririTo
             Log("Exiting...");
             sftp1.Cancel();
             Disconnect();
-            // The process exits directly because FormClosing always cancels a normal close.
+            // The tray icon goes first: under Mono its finalizer, run by Environment.Exit, never
+            // ends. The process exits directly because FormClosing always cancels a normal close.
+            notifyIcon1.Dispose();
             Environment.Exit(0);
         }
 
@@ -1668,8 +1674,10 @@ namespace PririTo
         {
             if (WindowState == FormWindowState.Minimized)
             {
+                Resize -= MainForm_Resize;
                 Show();
                 WindowState = FormWindowState.Normal;
+                Resize += MainForm_Resize;
 
                 if (Left < 0)
                     Left = 0;
