@@ -1657,8 +1657,9 @@ namespace PririTo
             Log("Exiting...");
             sftp1.Cancel();
             Disconnect();
-            // The tray icon goes first: under Mono its finalizer, run by Environment.Exit, never
-            // ends. The process exits directly because FormClosing always cancels a normal close.
+            // The tray icon goes first: left to Mono's finalizer at Environment.Exit, it hangs or
+            // crashes the exit. The process exits directly because FormClosing always cancels a
+            // normal close.
             notifyIcon1.Dispose();
             Environment.Exit(0);
         }

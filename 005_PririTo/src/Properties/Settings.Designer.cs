@@ -192,7 +192,7 @@ namespace PririTo.Properties {
         
         [global::System.Configuration.UserScopedSettingAttribute()]
         [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("0001-01-01")]
+        [global::System.Configuration.DefaultSettingValueAttribute("2000-01-01")]
         public global::System.DateTime LastBackupDate {
             get {
                 return ((global::System.DateTime)(this["LastBackupDate"]));

@@ -11,16 +11,18 @@ namespace PririTo.Properties
         }
 
         /// <summary>
-        /// Mono's settings provider writes a setting that still holds its default value as an
-        /// empty value, which reads back as "" after a restart. Each default is therefore set as
-        /// a value of its own before the settings are saved.
+        /// Mono's settings provider writes a setting that still holds its default value, or that
+        /// was never read, as an empty value, which reads back as "" (a date as DateTime.MinValue)
+        /// after a restart. Each setting is therefore read and its default set as a value of its
+        /// own before the settings are saved.
         /// </summary>
         private void Settings_SettingsSaving(object sender, CancelEventArgs e)
         {
-            foreach (SettingsPropertyValue value in PropertyValues)
+            foreach (SettingsProperty property in Properties)
             {
-                if (value.UsingDefaultValue)
-                    this[value.Name] = value.PropertyValue;
+                var value = this[property.Name];
+                if (PropertyValues[property.Name].UsingDefaultValue)
+                    this[property.Name] = value;
             }
         }
     }
