@@ -51,7 +51,7 @@ internal class FileTransferStream : FtpDataStream
                                 }
                             }
                         } catch (Exception e) {
-                            ftp.WriteTrace(System.Diagnostics.TraceEventType.Transfer, FtpTraceCategory.Info, "Error while closing data connection: {0}", e);
+                            ftp.TraceEvent(System.Diagnostics.TraceEventType.Transfer, FtpTraceCategory.Info, "Error while closing data connection: {0}", e);
                         }
                         if (secureStream != null) {
                             secureStream.Close();
@@ -66,11 +66,11 @@ internal class FileTransferStream : FtpDataStream
                         // The transfer is reported completed even if closing failed, using the
                         // total of sent bytes plus the restart offset.
                         completed = true;
-                        ftp.OnTransferCompleted(this, response, remoteName, pendingBytes + restartOffset, remotePath, false);
+                        ftp.FinishTransfer(this, response, remoteName, pendingBytes + restartOffset, remotePath, false);
                     }
-                    ftp.WriteTrace(System.Diagnostics.TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed.");
+                    ftp.TraceEvent(System.Diagnostics.TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed.");
                 } catch (Exception e) {
-                    ftp.WriteTrace(System.Diagnostics.TraceEventType.Error, FtpTraceCategory.Info, "Error while closing data connection: {0}", e.Message);
+                    ftp.TraceEvent(System.Diagnostics.TraceEventType.Error, FtpTraceCategory.Info, "Error while closing data connection: {0}", e.Message);
                     throw;
                 }
             }
@@ -115,7 +115,7 @@ internal class FileTransferStream : FtpDataStream
                     socket.EndSend(asyncResult);
                 }
                 pendingBytes += count;
-                ftp.ReportProgress();
+                ftp.ResetLastTickCount();
             } catch (SocketException ex) {
                 // 10054 and 10053 mean the peer reset or aborted the connection. Here that ends
                 // the transfer quietly instead of raising an exception.
@@ -124,12 +124,12 @@ internal class FileTransferStream : FtpDataStream
                     socket = null;
                     throw;
                 }
-                ftp.WriteTrace(System.Diagnostics.TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed with error: {0}", ex);
+                ftp.TraceEvent(System.Diagnostics.TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed with error: {0}", ex);
 
                 socket.Close();
                 socket = null;
                 completed = true;
-                ftp.OnTransferCompleted(this, response, remoteName, pendingBytes + restartOffset, remotePath, true);
+                ftp.FinishTransfer(this, response, remoteName, pendingBytes + restartOffset, remotePath, true);
             }
         }
 
@@ -180,7 +180,7 @@ internal class FileTransferStream : FtpDataStream
                     CheckServerResponse();
                 }
             } catch (Exception e) {
-                ftp.WriteTrace(System.Diagnostics.TraceEventType.Error, FtpTraceCategory.Info, "Error while writing data: {0}", e.Message);
+                ftp.TraceEvent(System.Diagnostics.TraceEventType.Error, FtpTraceCategory.Info, "Error while writing data: {0}", e.Message);
                 throw;
             }
         }

@@ -1,7 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.Net.Sockets;
-using NorraTix.IO;
+using Quatezo.IO;
 using NorraTix.Net;
 
 /// <summary>
@@ -52,7 +52,7 @@ internal class FtpDownloadStream : FtpDataStream {
                     // carrying block-mode framing.
                     this.transferMode = FtpTransferMode.Stream;
                     if ((this.socket != null)) {
-                        this.ftp.Trace(TraceEventType.Verbose, FtpTraceCategory.Info, "Closing download stream...");
+                        this.ftp.TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Closing download stream...");
                         // The data socket is closed after ABOR is sent, so the server sees the
                         // data connection drop while the abort is pending.
                         this.socket.Close();
@@ -61,12 +61,12 @@ internal class FtpDownloadStream : FtpDataStream {
                         // outstanding; it is read here so that it cannot be taken as the reply to
                         // the next command.
                         if ((this.ftp.abortState == 1)) {
-                            this.ftp.Trace(TraceEventType.Verbose, FtpTraceCategory.Info, "Waiting for ABOR successful response.");
+                            this.ftp.TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Waiting for ABOR successful response.");
                             this.ftp.State = RemoteFileSystemState.Aborting;
                             this.ftp.WaitForAbort(2);
-                            // The client goes back to Idle only after the abort reply was waited
-                            // for.
-                            this.ftp.State = RemoteFileSystemState.Idle;
+                            // The client is ready for the next command only after the abort reply
+                            // was waited for.
+                            this.ftp.State = RemoteFileSystemState.Ready;
                         }
                     }
                     this.m_disposed = true;
@@ -93,7 +93,7 @@ internal class FtpDownloadStream : FtpDataStream {
                             }
                         }
                         catch (Exception e) {
-                            this.ftp.Trace(TraceEventType.Transfer, FtpTraceCategory.Info, "Failed to close the data connection: {0}", e);
+                            this.ftp.TraceEvent(TraceEventType.Transfer, FtpTraceCategory.Info, "Failed to close the data connection: {0}", e);
                         }
 
                         if ((this.secureStream != null)) {
@@ -116,13 +116,13 @@ internal class FtpDownloadStream : FtpDataStream {
                         // This is in finally so the stream counts as disposed and the transfer is
                         // ended on the control connection even when closing the socket throws.
                         this.m_disposed = true;
-                        this.ftp.EndDataTransfer(this, this.response, this.remoteName, 0L, this.remotePath, false);
+                        this.ftp.FinishTransfer(this, this.response, this.remoteName, 0L, this.remotePath, false);
                     }
-                    this.ftp.Trace(TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed.");
+                    this.ftp.TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed.");
                 }
             }
             catch (Exception e) {
-                this.ftp.Trace(TraceEventType.Error, FtpTraceCategory.Info, "Failed to close the data connection: {0}", e.Message);
+                this.ftp.TraceEvent(TraceEventType.Error, FtpTraceCategory.Info, "Failed to close the data connection: {0}", e.Message);
                 // The error is rethrown after tracing so the caller still sees why the close
                 // failed.
                 throw;
@@ -200,7 +200,7 @@ internal class FtpDownloadStream : FtpDataStream {
             return this.ReadBlocks(buffer, offset, count);
         }
         catch (Exception e) {
-            this.ftp.Trace(TraceEventType.Error, FtpTraceCategory.Info, "Failed to read data: {0}", e.Message);
+            this.ftp.TraceEvent(TraceEventType.Error, FtpTraceCategory.Info, "Failed to read data: {0}", e.Message);
             throw;
         }
     }
@@ -223,7 +223,7 @@ internal class FtpDownloadStream : FtpDataStream {
             if ((this.secureStream != null)) {
                 socket1 = this.secureStream;
             }
-            int tick = this.ftp.GetTickCount();
+            int tick = this.ftp.ResetLastTickCount();
             // Tick counts wrap around, so a negative difference also forces a check. The control
             // connection is read at most every 5000 ms while data keeps arriving.
             int diff = (tick - this.m_tickalive);
@@ -288,7 +288,7 @@ internal class FtpDownloadStream : FtpDataStream {
             count = ((this.secureStream != null) 
                         ? this.secureStream.Receive(buffer, offset, count, SocketFlags.None) : this.socket.Receive(buffer, offset, count, SocketFlags.None));
             if ((count == 0)) {
-                this.ftp.Trace(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer completed.");
+                this.ftp.TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer completed.");
             }
             
             if ((this.transferMode == FtpTransferMode.Block)) {

@@ -6,7 +6,7 @@ using System.Net;
 using System.Text;
 
 using NorraTix.Net;
-using NorraTix.IO;
+using Quatezo.IO;
 
 // reflection related methods
 internal static class FtpMethodCache {
@@ -244,6 +244,35 @@ internal class FeatureFlags {
 	public bool Flag14 { get { return _flag14; } set { _flag14 = value; } }
 	
 	public bool Flag15 { get { return _flag15; } set { _flag15 = value; } }
+
+	// The switches under the names that Ftp and its data streams read them by. NOOPs are sent
+	// during a transfer only while the keep-alive switch is on, so it also says whether their
+	// replies are still to be read once the data has gone through.
+	public bool KeepAliveDuringTransfer() { return _flag1; }
+
+	public bool GetKeepAlive() { return _flag1; }
+
+	public void SetKeepAlive(bool value) { _flag1 = value; }
+
+	public bool AllDataTransferred() { return _flag1; }
+
+	public bool TrustCccReply() { return _flag2; }
+
+	public bool SkipAbortSignal() { return _flag3; }
+
+	public bool UseControlAddressForPassive() { return _flag4; }
+
+	public bool IgnorePassiveAddressFix() { return _flag5; }
+
+	public bool GetNoTelnetInterrupt() { return _flag6; }
+
+	public void SetNoTelnetInterrupt(bool value) { _flag6 = value; }
+
+	public bool GetNoAbortCommand() { return _flag7; }
+
+	public void SetNoAbortCommand(bool value) { _flag7 = value; }
+
+	public bool IsAsync() { return _flag8; }
 }
 
 // status error tagged with its data channel mode
@@ -428,7 +457,7 @@ internal class FtpListingCollector : LineCollectingStream {
 		_command = command;
 	}
 	
-	public FtpListingCollector(NorraTix.Net.Ftp ftp, NorraTix.IO.SearchCondition condition, bool crlf, string path, NorraTix.Net.FtpListingEventHandler eventHandler, NorraTix.Net.FtpListingCommand command): base(ftp, condition, crlf, path, eventHandler, command, null) {
+	public FtpListingCollector(NorraTix.Net.Ftp ftp, Quatezo.IO.SearchCondition condition, bool crlf, string path, NorraTix.Net.FtpListingEventHandler eventHandler, NorraTix.Net.FtpListingCommand command): base(ftp, condition, crlf, path, eventHandler, command, null) {
 		_fileList = new NorraTix.Net.FtpFileInfoCollection();
 		_command= command;
 	}
@@ -441,7 +470,7 @@ internal class FtpListingCollector : LineCollectingStream {
 			if (fileInfo != null) {
 				// FullName is built from basePath only when one was given. The collector built
 				// from a file list passes a null path, so names stay relative.
-				fileInfo.FullName = basePath != null ? NorraTix.IO.FileSystemPath.Combine(basePath, fileInfo.Name) : fileInfo.Name;
+				fileInfo.FullName = basePath != null ? Quatezo.IO.FileSystemPath.Combine(basePath, fileInfo.Name) : fileInfo.Name;
 				// Entries already present in the collection are not added again.
 				_fileList.AddIfAbsent(fileInfo);
 			}

@@ -8,7 +8,8 @@ using System.Runtime.CompilerServices;
 using System.Text;
 using System.ComponentModel;
 using System.ComponentModel.Design;
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
 
 using UltimateFtp = global::NorraTix.Licensing.Ftp.UltimateLicenseManager;
 
@@ -397,7 +398,7 @@ namespace NorraTix.Net
 			abortTimeout = 3000;
 			downloadBuffer = new byte[65536];
 			blockBuffer = new byte[65536];
-			defaultSettings = DefaultSettings.Instance;
+			localPortRange = DefaultSettings.Default;
 			transferMode2 = FtpTransferMode.Stream;
 			// Every protocol feature is enabled except Mode1.
 			features = ProtocolFeatures.All & ~ProtocolFeatures.Mode1;
@@ -453,7 +454,7 @@ namespace NorraTix.Net
 			abortTimeout = 3000;
 			downloadBuffer = new byte[65536];
 			blockBuffer = new byte[65536];
-			defaultSettings = DefaultSettings.Instance;
+			localPortRange = DefaultSettings.Default;
 			transferMode2 = FtpTransferMode.Stream;
 			features = ProtocolFeatures.All & ~ProtocolFeatures.Mode1;
 			encoding = Encoding.Default;
@@ -611,7 +612,7 @@ namespace NorraTix.Net
 				return;
 			}
 
-			if(remotePath.IndexOfAny(FileSystemPath.InvalidCharacters) >= 0)
+			if(remotePath.IndexOfAny(FileSystemPath.InvalidRemotePathChars) >= 0)
 				throw new ArgumentException("Illegal characters in path.", "remotePath");
 			#endregion
 
@@ -827,7 +828,7 @@ namespace NorraTix.Net
 					SetState(RemoteFileSystemState.Connecting);
 
 					string proxyName = (proxyServer != null ? proxyServer.ToString() : proxy.ToString());
-					Log(TraceEventType.Information, FtpTraceCategory.Ftp, "Connecting to {0}:{1} through proxy {4} [{2} v{3} (Registered Version)].", serverName, serverPort, "UltimateFtp", GetType().Assembly.GetName().Version, proxyName);
+					TraceEvent(TraceEventType.Information, FtpTraceCategory.Ftp, "Connecting to {0}:{1} through proxy {4} [{2} v{3} (Registered Version)].", serverName, serverPort, "UltimateFtp", GetType().Assembly.GetName().Version, proxyName);
 					controlConnection = new FtpConnection(this, proxyServer, serverName, serverPort);
 
 					this.hostName = serverName;
@@ -869,7 +870,7 @@ namespace NorraTix.Net
 						}
 
 						certificateVerification = AccessMode.Write;
-						secureOptions = secureSocketClientConnection;
+						sslOptions = secureSocketClientConnection;
 						securityMode = security;
 						authRequired = true;
 					}

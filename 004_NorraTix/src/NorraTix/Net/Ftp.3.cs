@@ -8,8 +8,9 @@ using System.Net.Sockets;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
-using NorraTix.Diagnostics;
-using NorraTix.IO;
+using Quatezo.Diagnostics;
+using Quatezo.IO;
+using Quatezo.Net;
 
 namespace NorraTix.Net
 {
@@ -124,7 +125,7 @@ namespace NorraTix.Net
 				}
 			}
 			// If CWD succeeds, the working directory is left at path.
-			return ChangeDirectory(path);
+			return ChangeWorkingDirectory(path);
 		}
 		protected override void Dispose(bool disposing)
 		{
@@ -210,7 +211,7 @@ namespace NorraTix.Net
 							args = new FileSystemProgressEventArgs(null, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, bytesReceived, bytesRead, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, rDataChannel);
 							OnProgress(args);
 						}
-						if (lineStream != null && lineStream.IsCancelled())
+						if (lineStream != null && lineStream.IsCancelled)
 							break;
 						// Cancellation is read under syncRoot because another thread sets it; the
 						// loop exits after the current block has been written.
@@ -390,10 +391,10 @@ namespace NorraTix.Net
 						return false;
 					// When SIZE might also succeed on directories, any other non-2xx, non-550
 					// reply goes to CWD; a CWD failure means a file.
-					return dataSocket != Verbosity.Off && !ChangeDirectory(path);
+					return dataSocket != Verbosity.Off && !ChangeWorkingDirectory(path);
 				}
 			}
-			int separatorIndex = path.LastIndexOfAny(FileSystemPath.directorySeparatorChars);
+			int separatorIndex = path.LastIndexOfAny(FileSystemPath.WindowsDirectorySeparators);
 			string previousDirectory = null;
 			string name;
 			string directory;
@@ -547,7 +548,7 @@ namespace NorraTix.Net
 				else
 					throw new FtpException(response);
 			}
-			int separatorIndex = path.LastIndexOfAny(FileSystemPath.directorySeparatorChars);
+			int separatorIndex = path.LastIndexOfAny(FileSystemPath.WindowsDirectorySeparators);
 			string previousDirectory = null;
 			string name, directory;
 			FtpFileInfoCollection listing;
@@ -694,7 +695,7 @@ namespace NorraTix.Net
 					if (sizeCommandSupport == ConnectionPhase.Closed || listDirectoryAgain)
 					{
 						// use directory listing because SIZE is not supported
-						int lastDirectorySeparatorCharacterIndex = remotePath.LastIndexOfAny(FileSystemPath.directorySeparatorChars);
+						int lastDirectorySeparatorCharacterIndex = remotePath.LastIndexOfAny(FileSystemPath.WindowsDirectorySeparators);
 						string searchPathPrefix = null;
 						try
 						{
@@ -747,7 +748,7 @@ namespace NorraTix.Net
 						}
 						break;
 					}
-					if (ChangeDirectory(remotePath))
+					if (ChangeWorkingDirectory(remotePath))
 					{
 						exists = ConnectionPhase.Connecting;
 						isFile = ConnectionPhase.Closed;
@@ -776,7 +777,7 @@ namespace NorraTix.Net
 				throw new FtpException("This FTP file system does not support necessary commands to determine whether this FTP item exists or not.", FtpExceptionStatus.OperationFailed);
 			if (isFile == ConnectionPhase.Closed)
 				length = 0;
-			return new FtpFileInfo(this, remotePath, Path.GetFileName(remotePath.TrimEnd(FileSystemPath.directorySeparatorChars)), length, isFile != ConnectionPhase.Closed ? FtpFileType.File : FtpFileType.Directory, lastWriteTimeUtc, null, null, null, null);
+			return new FtpFileInfo(this, remotePath, Path.GetFileName(remotePath.TrimEnd(FileSystemPath.WindowsDirectorySeparators)), length, isFile != ConnectionPhase.Closed ? FtpFileType.File : FtpFileType.Directory, lastWriteTimeUtc, null, null, null, null);
 		}
 		private void CheckMdtmSupport()
 		{
@@ -916,7 +917,7 @@ namespace NorraTix.Net
 		{
 			if (serverType == ServerType.Tumbleweed && authRequired)
 			{
-				SslSocket sslSocket = controlConnection.GetSecureSocket();
+				SslSocket sslSocket = controlConnection.GetSslSocket();
 				if (sslSocket != null && sslSocket.GetSession() != null)
 				{
 					SendCommand2("SITE AUTH");

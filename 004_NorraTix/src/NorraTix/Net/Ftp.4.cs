@@ -10,7 +10,8 @@ using System.Text;
 using System.Threading;
 using System.Reflection;
 using System.Runtime.CompilerServices;
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
 
 namespace NorraTix.Net
 {
@@ -317,7 +318,7 @@ namespace NorraTix.Net
 			// A disposed object stays Disposed. Moving it to Disconnected would let it be reused.
 			if (connectionState != RemoteFileSystemState.Disposed) {
 				SetState(RemoteFileSystemState.Disconnected);
-				ClearSession();
+				ClearState();
 			}
 		}
 		
@@ -365,7 +366,7 @@ namespace NorraTix.Net
 		/// </summary>
 		private void TransferData(bool download, string command, FtpDataStream dataStream, FileSystem localFileSystem, string localPath, long remoteOffset, long localOffset, TransferState state, string remotePath, Stream stream, long length, Stream targetStream)
 		{
-			WriteTrace(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer started.");
+			TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer started.");
 			
 			if (authRequired)
 				SetDataProtection(isDisposed);
@@ -392,7 +393,7 @@ namespace NorraTix.Net
 			
 			// When PrepareConnection returns true the data connection is already set up, for
 			// example a reused block-mode connection, so no PASV or PORT is sent.
-			bool connected = dataStream.PrepareConnection(transferMode, dataSettings, dataProtection);
+			bool connected = dataStream.PrepareConnection(transferMode, localPortRange, dataProtection);
 			try {
 				FtpResponse response;
 				if (connected) {
@@ -409,7 +410,7 @@ namespace NorraTix.Net
 					if (isListing || Proxy2.ProxyType == FtpProxyType.HttpConnect) {
 						// Passive mode.
 						if ((serverFeatures & features & ProtocolFeatures.Mode8) != 0)
-							SendPreTransfer(command);
+							SendPret(command);
 						
 						EndPoint endPoint = GetPassiveEndPoint();
 						// REST must come after PASV or PORT and immediately before the transfer
@@ -431,7 +432,7 @@ namespace NorraTix.Net
 					} else {
 						// Active mode.
 						EndPoint endPoint = dataStream.AcceptConnection(controlConnection.GetSocket());
-						SendPort(endPoint);
+						SendPortCommand(endPoint);
 						SendRestart(command, remoteOffset);
 						SendCommand2(command);
 						
@@ -450,7 +451,7 @@ namespace NorraTix.Net
 						
 						// Resets the idle timer so that CheckTimeouts below measures the wait for
 						// the incoming connection, not the time spent before it.
-						UpdateActivity();
+						ResetLastTickCount();
 						IAsyncResult acceptResult = dataStream.BeginAccept();
 						while (!acceptResult.IsCompleted) {
 							// While waiting for the server to connect, an error reply to the
@@ -500,7 +501,7 @@ namespace NorraTix.Net
 				lastCommandTick = Environment.TickCount;
 				dataStream.SetResponse(response);
 			} catch (Exception ex) {
-				WriteTrace(TraceEventType.Verbose, FtpTraceCategory.Info, "An error has encountered: {0}", ex.Message);
+				TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "An error has encountered: {0}", ex.Message);
 				RaiseTransferProgress(false, false, TransferState.None, null, null, null, null, 0L, 0L, 0L, null);
 				dataStream.CloseDataConnection();
 				throw;
@@ -550,7 +551,7 @@ namespace NorraTix.Net
 				// Unlocking an object that is not locked is an error, except after disconnection
 				// or disposal, where the lock may already have been cleared.
 				if (!isTransferring && connectionState != RemoteFileSystemState.Disconnected && connectionState != RemoteFileSystemState.Disposed) {
-					WriteTrace(TraceEventType.Error, FtpTraceCategory.Info, "Ftp object is not locked.");
+					TraceEvent(TraceEventType.Error, FtpTraceCategory.Info, "Ftp object is not locked.");
 					throw new InvalidOperationException("Ftp object is not locked.");
 				}
 				
@@ -574,7 +575,7 @@ namespace NorraTix.Net
 				if (command != "STOU")
 					throw new ArgumentNullException("remotePath", "Path cannot be null.");
 			} else {
-				if (remotePath.IndexOfAny(FileSystemPath.InvalidPathChars) >= 0)
+				if (remotePath.IndexOfAny(FileSystemPath.InvalidRemotePathChars) >= 0)
 					throw new ArgumentException("Illegal characters in path.", "remotePath");
 				if (remotePath.Length == 0)
 					throw new ArgumentException("Path cannot be empty.", "remotePath");
@@ -648,12 +649,12 @@ namespace NorraTix.Net
 								break;
 							
 							transferStream.Write(blockBuffer, 0, count);
-							UpdateActivity();
+							ResetLastTickCount();
 							// With compression, Write takes the compressed bytes, but progress
 							// reports the uncompressed bytes consumed from the source. The
 							// difference from the previous total gives the block count for the
 							// event.
-							transferred = deflateStream.BytesRead();
+							transferred = deflateStream.BytesRead;
 							count = (int)(transferred - lastRead);
 							lastRead = transferred;
 						} else {
@@ -668,7 +669,7 @@ namespace NorraTix.Net
 							
 							transferStream.Write(blockBuffer, 0, count);
 							transferred += count;
-							UpdateActivity();
+							ResetLastTickCount();
 						}
 						
 						if (count > 0) {
@@ -791,7 +792,7 @@ namespace NorraTix.Net
 			
 			try {
 				SetState(RemoteFileSystemState.Sending);
-				UpdateActivity();
+				ResetLastTickCount();
 				// Every command ends with CRLF, as the FTP control protocol requires.
 				byte[] data = GetEncoding().GetBytes(command + "\r\n");
 				controlConnection.SendData(data);
@@ -811,7 +812,7 @@ namespace NorraTix.Net
 			}
 		}
 		
-		internal override IAsyncResult BeginInvoke(AsyncCallback callback, object state, MethodInfo method, params object[] args)
+		internal override IAsyncResult BeginAsync(AsyncCallback callback, object state, MethodInfo method, params object[] args)
 		{
 			// A null argument array becomes a one-element array so the method invocation always
 			// receives an array.
@@ -841,7 +842,7 @@ namespace NorraTix.Net
 			}
 		}
 		
-		internal override object EndInvoke(IAsyncResult asyncResult, MethodBase method)
+		internal override object EndAsync(IAsyncResult asyncResult, MethodBase method)
 		{
 			return EndOperation(asyncResult, method, false);
 		}

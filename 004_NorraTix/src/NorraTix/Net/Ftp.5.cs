@@ -1,5 +1,5 @@
 namespace NorraTix.Net {
-    public partial class Ftp : NorraTix.IO.FileSystem, NorraTix.IO.IRemoteFileSystem {
+    public partial class Ftp : Quatezo.IO.FileSystem, Quatezo.IO.IRemoteFileSystem {
         /// <summary>
         /// When SynchronizingObject is set, the handler is posted with BeginInvoke so it runs on
         /// that object's thread and this callback does not wait for it; otherwise it runs on the
@@ -12,10 +12,10 @@ namespace NorraTix.Net {
                     // ISynchronizeInvoke.BeginInvoke takes the delegate and an argument array.
                     this.SynchronizingObject.BeginInvoke(this.authenticateCompletedHandler, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.authenticateCompletedHandler(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.authenticateCompletedHandler(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -46,7 +46,7 @@ namespace NorraTix.Net {
             this.EndInvoke(asyncResult, FtpMethodCache.AuthenticateMethod);
         }
         [System.ComponentModel.Description("Occurs after a BeginUploadFile call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> UploadFileCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> UploadFileCompleted {
             // Synchronized locks the instance while the handler list changes, so adding and
             // removing from several threads cannot lose a subscriber.
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
@@ -67,10 +67,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.deleteFileCompleted, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.deleteFileCompleted(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.deleteFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -80,7 +80,7 @@ namespace NorraTix.Net {
             if ((sourceStream == null)) {
                 throw new System.ArgumentNullException("sourceStream", "Stream cannot be null.");
             }
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
             // Offset 0 and length -1 ask for the whole stream to be written from the start of the
             // remote file; -1 is the value the ranged overload accepts as "no length limit".
             return this.BeginInvoke(callback, state, FtpMethodCache.UploadFileFromStreamMethod, new object[] {
@@ -96,8 +96,8 @@ namespace NorraTix.Net {
             return this.BeginUploadFile(sourceStream, remotePath, new System.AsyncCallback(this.OnUploadFileCompleted), null);
         }
         public System.IAsyncResult BeginUploadFile(string localPath, string remotePath, System.AsyncCallback callback, object state) {
-            NorraTix.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
             // Local offset 0, remote offset 0 and length -1 mean the whole local file is uploaded
             // from its start and written from the start of the remote file.
             return this.BeginInvoke(callback, state, FtpMethodCache.UploadFileRangeMethod, new object[] {
@@ -117,7 +117,7 @@ namespace NorraTix.Net {
             if ((sourceStream == null)) {
                 throw new System.ArgumentNullException("sourceStream", "Stream cannot be null.");
             }
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
             // The remote offset is where writing starts on the server, so it cannot be negative.
             if ((remoteOffset < ((long)(0)))) {
                 throw new System.ArgumentOutOfRangeException("remoteOffset", remoteOffset, "Argument is out of range of valid values.");
@@ -144,8 +144,8 @@ namespace NorraTix.Net {
         public System.IAsyncResult BeginUploadFile(string localPath, string remotePath, long localOffset, long remoteOffset, long length, System.AsyncCallback callback, object state) {
             // Paths are checked before the numbers, so a bad path is reported first even when an
             // offset is also out of range.
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
-            NorraTix.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
             // Both offsets must be zero or positive; a negative local offset would point before
             // the start of the file.
             if ((localOffset < ((long)(0)))) {
@@ -178,7 +178,7 @@ namespace NorraTix.Net {
             return ((long)(this.EndInvoke(asyncResult, FtpMethodCache.UploadFileRangeMethod)));
         }
         [System.ComponentModel.Description("Occurs after a BeginUploadUniqueFile call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> UploadUniqueFileCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> UploadUniqueFileCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.renameFileCompleted += value;
@@ -193,10 +193,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.renameFileCompleted, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.renameFileCompleted(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.renameFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -216,7 +216,7 @@ namespace NorraTix.Net {
             return this.BeginUploadUniqueFile(sourceStream, new System.AsyncCallback(this.OnUploadUniqueFileCompleted), null);
         }
         public System.IAsyncResult BeginUploadUniqueFile(string localPath, System.AsyncCallback callback, object state) {
-            NorraTix.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
+            Quatezo.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
             // The local-path form validates only the local file, since the remote name is not
             // known until the server replies.
             return this.BeginInvoke(callback, state, FtpMethodCache.UploadUniqueFileNameMethod, new object[] {
@@ -232,7 +232,7 @@ namespace NorraTix.Net {
             return ((string)(this.EndInvoke(asyncResult, FtpMethodCache.UploadUniqueFileNameMethod)));
         }
         [System.ComponentModel.Description("Occurs after a BeginReadResponse call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> ReadResponseCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> ReadResponseCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.createDirectoryCompleted += value;
@@ -247,10 +247,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.createDirectoryCompleted, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.createDirectoryCompleted(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.createDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -273,7 +273,7 @@ namespace NorraTix.Net {
             return ((FtpResponse)(this.EndInvoke(asyncResult, FtpMethodCache.ReadResponseMethod)));
         }
         [System.ComponentModel.Description("Occurs after a BeginSendCommand call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> SendCommandCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> SendCommandCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.deleteDirectoryCompleted += value;
@@ -288,10 +288,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.deleteDirectoryCompleted, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.deleteDirectoryCompleted(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.deleteDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -317,7 +317,7 @@ namespace NorraTix.Net {
             this.EndInvoke(asyncResult, FtpMethodCache.SendCommandMethod);
         }
         [System.ComponentModel.Description("Occurs after a BeginClearCommandChannel call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> ClearCommandChannelCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> ClearCommandChannelCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.clearCommandChannelCompletedHandler += value;
@@ -332,10 +332,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.clearCommandChannelCompletedHandler, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.clearCommandChannelCompletedHandler(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.clearCommandChannelCompletedHandler(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -355,7 +355,7 @@ namespace NorraTix.Net {
             this.EndInvoke(asyncResult, FtpMethodCache.ClearCommandChannelMethod);
         }
         [System.ComponentModel.Description("Occurs after a BeginConnect call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> ConnectCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> ConnectCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.connectCompletedHandler += value;
@@ -370,10 +370,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.connectCompletedHandler, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.connectCompletedHandler(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.connectCompletedHandler(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -447,7 +447,7 @@ namespace NorraTix.Net {
             this.EndInvoke(asyncResult, FtpMethodCache.ConnectMethod);
         }
         [System.ComponentModel.Description("Occurs after a BeginDisconnect call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> DisconnectCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> DisconnectCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.disconnectCompletedHandler += value;
@@ -462,10 +462,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.disconnectCompletedHandler, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.disconnectCompletedHandler(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.disconnectCompletedHandler(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -486,7 +486,7 @@ namespace NorraTix.Net {
             this.EndInvoke(asyncResult, FtpMethodCache.DisconnectMethod);
         }
         [System.ComponentModel.Description("Occurs after a BeginGetCurrentDirectory call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> GetCurrentDirectoryCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> GetCurrentDirectoryCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.changeDirectoryCompleted += value;
@@ -501,10 +501,10 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.changeDirectoryCompleted, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.changeDirectoryCompleted(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.changeDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -524,7 +524,7 @@ namespace NorraTix.Net {
             return ((string)(this.EndInvoke(asyncResult, FtpMethodCache.GetCurrentDirectoryMethod)));
         }
         public System.IAsyncResult BeginGetDownloadStream(string remotePath, System.IO.SeekOrigin origin, long offset, System.AsyncCallback callback, object state) {
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
             // The offset is not range-checked here because its meaning depends on origin; with
             // SeekOrigin.End a negative offset can be valid.
             return this.BeginInvoke(callback, state, FtpMethodCache.GetDownloadStreamMethod, new object[] {
@@ -539,7 +539,7 @@ namespace NorraTix.Net {
             return ((System.IO.Stream)(this.EndOperation(asyncResult, FtpMethodCache.GetDownloadStreamMethod, true)));
         }
         [System.ComponentModel.Description("Occurs after a BeginDownloadFile call has been completed.")]
-        public event System.EventHandler<NorraTix.AsyncMethodCompletedEventArgs> DownloadFileCompleted {
+        public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> DownloadFileCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
                 this.connectCompleted += value;
@@ -554,15 +554,15 @@ namespace NorraTix.Net {
                 if ((this.SynchronizingObject != null)) {
                     this.SynchronizingObject.BeginInvoke(this.connectCompleted, new object[] {
                                 this,
-                                new NorraTix.AsyncMethodCompletedEventArgs(asyncResult)});
+                                new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.connectCompleted(this, new NorraTix.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.connectCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
         public System.IAsyncResult BeginDownloadFile(string remotePath, System.IO.Stream outputStream, System.AsyncCallback callback, object state) {
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
             if ((outputStream == null)) {
                 throw new System.ArgumentNullException("outputStream", "Stream cannot be null.");
             }
@@ -580,8 +580,8 @@ namespace NorraTix.Net {
             return this.BeginDownloadFile(remotePath, outputStream, new System.AsyncCallback(this.OnDownloadFileCompleted), null);
         }
         public System.IAsyncResult BeginDownloadFile(string remotePath, string localPath, System.AsyncCallback callback, object state) {
-            NorraTix.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
-            NorraTix.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
+            Quatezo.IO.FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
+            Quatezo.IO.FileSystemPath.ValidateLocalPath(localPath, "localPath");
             // Both long arguments are 0, so the whole remote file is written from the start of the
             // local file.
             return this.BeginInvoke(callback, state, FtpMethodCache.DownloadFileRangeMethod, new object[] {

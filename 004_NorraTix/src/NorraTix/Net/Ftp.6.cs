@@ -6,7 +6,9 @@ using System.Runtime.CompilerServices;
 using System.Security;
 using System.Security.Cryptography.X509Certificates;
 using System.Threading;
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
+using Quatezo.Net;
 using NorraTix.Security;
 
 namespace NorraTix.Net
@@ -164,7 +166,7 @@ namespace NorraTix.Net
                 throw new ArgumentNullException("sourceStream", "Stream cannot be null.");
             FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.AppendFileFromStreamMethod, new object[] { sourceStream, remotePath, -1L });
+            return BeginInvoke(callback, state, FtpMethodCache.AppendStreamMethod, new object[] { sourceStream, remotePath, -1L });
         }
 
         /// <summary>
@@ -246,7 +248,7 @@ namespace NorraTix.Net
             if (length < -1)
                 throw new ArgumentOutOfRangeException("length", length, "Argument is out of range of valid values.");
 
-            return BeginInvoke(callback, state, FtpMethodCache.AppendFileFromStreamMethod, new object[] { sourceStream, remotePath, length });
+            return BeginInvoke(callback, state, FtpMethodCache.AppendStreamMethod, new object[] { sourceStream, remotePath, length });
         }
 
         /// <summary>
@@ -379,7 +381,7 @@ namespace NorraTix.Net
         {
             FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.SetFilePermissionsEnumMethod, new object[] { remotePath, permissions });
+            return BeginInvoke(callback, state, FtpMethodCache.SetFilePermissionsMethod, new object[] { remotePath, permissions });
         }
 
         /// <summary>
@@ -417,7 +419,7 @@ namespace NorraTix.Net
         {
             FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.SetFilePermissionsIntMethod, new object[] { remotePath, permissions });
+            return BeginInvoke(callback, state, FtpMethodCache.SetFilePermissionsCodeMethod, new object[] { remotePath, permissions });
         }
 
         /// <summary>
@@ -455,7 +457,7 @@ namespace NorraTix.Net
         {
             FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.SetFilePermissionsStringMethod, new object[] { remotePath, permissions });
+            return BeginInvoke(callback, state, FtpMethodCache.SetFilePermissionsTextMethod, new object[] { remotePath, permissions });
         }
 
         /// <summary>
@@ -489,7 +491,7 @@ namespace NorraTix.Net
         /// <param name="asyncResult">The IAsyncResult object returned by the BeginSetFilePermissions method.</param>
         public void EndSetFilePermissions(IAsyncResult asyncResult)
         {
-            EndInvoke(asyncResult, FtpMethodCache.SetFilePermissionsEnumMethod);
+            EndInvoke(asyncResult, FtpMethodCache.SetFilePermissionsMethod);
         }
 
         #region GetServerTimeDifferenceCompleted
@@ -612,7 +614,7 @@ namespace NorraTix.Net
         {
             FileSystemPath.ValidateRemotePathCanBeEmpty(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.SetMultipleFilesPermissionsEnumMethod, new object[] { remotePath, permissions, recursive, searchCondition });
+            return BeginInvoke(callback, state, FtpMethodCache.SetMultipleFilesPermissionsMethod, new object[] { remotePath, permissions, recursive, searchCondition });
         }
 
         /// <summary>
@@ -656,7 +658,7 @@ namespace NorraTix.Net
         {
             FileSystemPath.ValidateRemotePathCanBeEmpty(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.SetMultipleFilesPermissionsIntMethod, new object[] { remotePath, permissions, recursive, searchCondition });
+            return BeginInvoke(callback, state, FtpMethodCache.SetMultipleFilesPermissionsCodeMethod, new object[] { remotePath, permissions, recursive, searchCondition });
         }
 
         /// <summary>
@@ -700,7 +702,7 @@ namespace NorraTix.Net
         {
             FileSystemPath.ValidateRemotePathCanBeEmpty(remotePath, "remotePath");
 
-            return BeginInvoke(callback, state, FtpMethodCache.SetMultipleFilesPermissionsStringMethod, new object[] { remotePath, permissions, recursive, searchCondition });
+            return BeginInvoke(callback, state, FtpMethodCache.SetMultipleFilesPermissionsTextMethod, new object[] { remotePath, permissions, recursive, searchCondition });
         }
 
         /// <summary>
@@ -738,7 +740,7 @@ namespace NorraTix.Net
         /// <param name="asyncResult">The IAsyncResult object returned by the BeginSetMultipleFilesPermissions method.</param>
         public void EndSetMultipleFilesPermissions(IAsyncResult asyncResult)
         {
-            EndInvoke(asyncResult, FtpMethodCache.SetMultipleFilesPermissionsEnumMethod);
+            EndInvoke(asyncResult, FtpMethodCache.SetMultipleFilesPermissionsMethod);
         }
 
         /// <summary>
@@ -767,7 +769,7 @@ namespace NorraTix.Net
             // Create a temporary file and upload it.
             string path = Path.GetTempFileName();
             StreamWriter writer = new StreamWriter(path, true);
-            Log(TraceEventType.Verbose, FtpTraceCategory.Common, "This is a temp file was uploaded by the UltimateFtp component\r\nThe file is used to compute the time difference between this server and a client PC and should be deleted within seconds.\r\nThe user who uploaded it was ", new object[] { userName, " at ", DateTime.Now.ToLongTimeString(), " (client time)." });
+            TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Common, "This is a temp file was uploaded by the UltimateFtp component\r\nThe file is used to compute the time difference between this server and a client PC and should be deleted within seconds.\r\nThe user who uploaded it was ", new object[] { userName, " at ", DateTime.Now.ToLongTimeString(), " (client time)." });
             writer.Close();
             try
             {
@@ -784,7 +786,7 @@ namespace NorraTix.Net
                     // Retrieves the "last write time" of that file from the server.
                     // RawResponse = "213" WHITESPACE date WHITESPACE time SEPARATOR remote_path NEWLINE
                     SendCommand2("MDTM " + remotePath);
-                    FtpResponse response = GetResponse(FtpResponseType.FileOperationConfirmed);
+                    FtpResponse response = ReadResponse(2);
                     DateTime serverTimezone = FtpResponseParser.ParseModifiedTime(response.RawResponse);
                     return clientTimezone - serverTimezone;
                 }
@@ -830,7 +832,7 @@ namespace NorraTix.Net
                     // Send the command to set it's permissions.
                     SendCommand2("SITE CHMOD " + permissions + " " + remotePath);
                     // If the response is a positive completion the command executed properly.
-                    if (GetResponse(FtpResponseType.CommandAccepted).codeGroup != 2)
+                    if (ReadResponse(0).codeGroup != 2)
                         throw new FtpException("The requested operation is not supported.", FtpExceptionStatus.OperationFailed);
                 }
                 catch (Exception e)

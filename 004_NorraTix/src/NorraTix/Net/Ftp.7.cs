@@ -4,7 +4,8 @@ using System.Net.Sockets;
 using System.Text;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
 
 namespace NorraTix.Net
 {
@@ -21,9 +22,9 @@ namespace NorraTix.Net
     /// not configurable.
     /// </summary>
     [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-    public override char[] DirectorySeparators { get { return FileSystemPath.DirectorySeparatorChars; } }
+    public override char[] DirectorySeparators { get { return FileSystemPath.WindowsDirectorySeparators; } }
     [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden), Browsable(false)]
-    public override char[] InvalidPathChars { get { return FileSystemPath.InvalidPathChars; } }
+    public override char[] InvalidPathChars { get { return FileSystemPath.InvalidRemotePathChars; } }
     public override string NormalizePath(string path)
     {
       return FileSystemPath.NormalizePath(path);
@@ -75,19 +76,19 @@ namespace NorraTix.Net
     {
       // The length argument is not forwarded. The download always starts at offset 0 of the remote
       // file and runs to its end.
-      return DownloadToStream("RETR " + sourceFile.FullName, sourceFile.FullName, sourceFile.Length, (FileSystem)destinationFileSystem, destinationFile != null ? destinationFile.FullName : null, destinationStream, 0, false, false);
+      return ReceiveData("RETR " + sourceFile.FullName, sourceFile.FullName, sourceFile.Length, (FileSystem)destinationFileSystem, destinationFile != null ? destinationFile.FullName : null, destinationStream, 0, false, false);
     }
-    public override long TransferDataFromFileToStream(IFileInfo sourceFile, IFileSystem destinationFileSystem, IFileInfo destinationFile, Stream destinationStream, bool forComparison)
+    protected internal override long TransferDataFromFileToStream(IFileInfo sourceFile, IFileSystem destinationFileSystem, IFileInfo destinationFile, Stream destinationStream, bool forComparison, long offset)
     {
-      return DownloadToStream("RETR " + sourceFile.FullName, sourceFile.FullName, sourceFile.Length, (FileSystem)destinationFileSystem, destinationFile != null ? destinationFile.FullName : null, destinationStream, 0, false, forComparison);
+      return ReceiveData("RETR " + sourceFile.FullName, sourceFile.FullName, sourceFile.Length, (FileSystem)destinationFileSystem, destinationFile != null ? destinationFile.FullName : null, destinationStream, offset, false, forComparison);
     }
-    public override Stream GetStreamForWriting(string filePath)
+    public override Stream GetStreamForWriting(string filePath, long offset)
     {
-      return GetUploadStream(filePath);
+      return GetUploadStream(filePath, SeekOrigin.Begin, offset);
     }
-    public override Stream GetStreamForReading(string filePath)
+    public override Stream GetStreamForReading(string filePath, long offset)
     {
-      return GetDownloadStream(filePath);
+      return GetDownloadStream(filePath, SeekOrigin.Begin, offset);
     }
     [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
     public override FileSystemFeatures FileSystemFeatures
@@ -305,7 +306,7 @@ namespace NorraTix.Net
       {
         // While an external proxy is in use this returns null, so callers cannot change the
         // internal proxy object and expect it to be used.
-        if (externalProxy != null) return null;
+        if (proxyServer != null) return null;
         return proxy;
       }
       set
@@ -314,7 +315,7 @@ namespace NorraTix.Net
         if (value == null) throw new ArgumentNullException("value", "Cannot set null proxy.");
         Lock();
         proxy = value;
-        externalProxy = null;
+        proxyServer = null;
         Unlock();
       }
     }

@@ -5,7 +5,9 @@ using System.Security;
 using System.Security.Authentication;
 using System.Security.Cryptography.X509Certificates;
 using System.Text;
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
+using Quatezo.Net;
 using NorraTix.Net;
 using NorraTix.Security;
 

@@ -1,5 +1,4 @@
 using System.Net.Sockets;
-using NorraTix.Secure.Net;
 
 namespace NorraTix.Net {
 	/// <summary>

@@ -1,7 +1,7 @@
 using System;
 using System.IO;
 using System.Reflection;
-using NorraTix.IO;
+using Quatezo.IO;
 
 using Attributes = System.IO.FileAttributes;
 
@@ -39,7 +39,7 @@ namespace NorraTix.Net
 
 		readonly FileAttributes attributes;
 
-		readonly IFileSystem fileSystem;
+		readonly FileSystem fileSystem;
 
 		readonly string rawData;
 
@@ -267,7 +267,7 @@ namespace NorraTix.Net
 		public bool Matches(string pattern)
 		{
 			// This overload always ignores case.
-			return NorraTix.IO.FileSystemHelper.IsMatch(pattern, Name, true);
+			return Quatezo.Wildcard.Match(pattern, Name, true);
 		}
 
 
@@ -285,7 +285,7 @@ namespace NorraTix.Net
 		/// </returns>
 		public bool Matches(string pattern, bool ignoreCase)
 		{
-			return NorraTix.IO.FileSystemHelper.IsMatch(pattern, Name, ignoreCase);
+			return Quatezo.Wildcard.Match(pattern, Name, ignoreCase);
 		}
 
 
@@ -461,7 +461,7 @@ namespace NorraTix.Net
 		/// <value>
 		///  An <see cref="IFileSystem"/> object.
 		/// </value>
-		public IFileSystem FileSystem
+		public FileSystem FileSystem
 		{
 			get
 			{

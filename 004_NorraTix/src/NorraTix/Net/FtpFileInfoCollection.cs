@@ -2,7 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Runtime.Serialization;
-using NorraTix.IO;
+using Quatezo.IO;
 
 
 namespace NorraTix.Net

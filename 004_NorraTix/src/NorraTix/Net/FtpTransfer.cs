@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using System.Net.Sockets;
 using System.Text;
-using NorraTix.Secure.Net;
 
 namespace NorraTix.Net {
 	public enum FtpListingCommand {

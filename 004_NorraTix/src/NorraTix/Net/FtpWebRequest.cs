@@ -4,7 +4,8 @@ using System.IO;
 using System.Net;
 using System.Threading;
 
-using NorraTix.IO;
+using Quatezo.IO;
+using Quatezo.Net;
 using NorraTix.Net;
 
 namespace NorraTix.Net
@@ -21,7 +22,7 @@ namespace NorraTix.Net
     private IWebProxy proxy;
     private SecurityMode security;
     private int timeout;
-    private static readonly IWebRequestCreate s_creator = new RequestFactory();
+    private static readonly IWebRequestCreate s_creator = new FtpWebRequestCreator();
     private readonly Uri requestUri;
 
 
@@ -169,7 +170,7 @@ namespace NorraTix.Net
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
       // EndInvoke can return an Exception instead of throwing one, so the result is checked below.
-      object result = res.EndInvoke(this, FtpMethodCache.GetRequestStreamMethod);
+      object result = res.WaitForResult(this, FtpMethodCache.GetRequestStreamMethod);
 
       // Both fields are cleared before any error is rethrown, so the request can start another
       // operation afterwards.
@@ -197,7 +198,7 @@ namespace NorraTix.Net
       if(res == null || this.asyncResult != res)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
-      object result = res.EndInvoke(this, FtpMethodCache.GetResponseMethod);
+      object result = res.WaitForResult(this, FtpMethodCache.GetResponseMethod);
 
       lock(this)
       {

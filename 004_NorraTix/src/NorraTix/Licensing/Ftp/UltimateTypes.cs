@@ -83,6 +83,9 @@ internal enum FtpTraceCategory
   Info = 0,
   Command = 1,
   Response = 2,
+  // The names other callers use, as aliases.
+  Common = Info,
+  Ftp = Info,
 };
 internal enum Verbosity
 {
