@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Reflection;
 using System.Runtime.Serialization;
@@ -41,6 +42,23 @@ namespace NorraTix.Tests
         public string Local(string relative = "")
         {
             return Path.Combine(Home, Name, relative);
+        }
+
+        // Writes a file into the test's remote folder as the test user, who owns what vsftpd
+        // writes, so that the server may change it too.
+        public string Put(string relative, byte[] data)
+        {
+            string path = Local(relative);
+            Directory.CreateDirectory(Path.GetDirectoryName(path));
+            File.WriteAllBytes(path, data);
+            using (var chown = Process.Start("chown", "-R " + User + " " + Local()))
+                chown.WaitForExit();
+            return path;
+        }
+
+        public string Put(string relative, string text)
+        {
+            return Put(relative, System.Text.Encoding.ASCII.GetBytes(text));
         }
 
         public string TempFile(string name, string text)

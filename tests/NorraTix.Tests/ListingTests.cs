@@ -1,0 +1,51 @@
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using NorraTix.Net;
+using Quatezo.IO;
+using Xunit;
+
+namespace NorraTix.Tests
+{
+    public class ListingTests
+    {
+        [Fact]
+        public void ListsParsedEntriesRawLinesAndNames()
+        {
+            using (var s = new FtpServer())
+            {
+                s.Put("one.txt", "1");
+                s.Put("two.log", "22");
+                Directory.CreateDirectory(s.Local("dir"));
+                var heard = new List<string>();
+                s.Ftp.Listing += (sender, e) => heard.Add(e.RawData);
+
+                var entries = s.Ftp.ListDirectory(s.Dir).Cast<FtpFileInfo>().OrderBy(f => f.Name).ToList();
+                Assert.Equal(new[] { "dir", "one.txt", "two.log" }, entries.Select(f => f.Name));
+                Assert.True(entries[0].IsDirectory);
+                Assert.Equal(2, entries[2].Length);
+                Assert.Equal(s.Dir + "/two.log", entries[2].FullName);
+                Assert.Equal(3, heard.Count);
+
+                string[] raw = s.Ftp.ListRawName(s.Dir);
+                Assert.Equal(3, raw.Length);
+                Assert.Contains(raw, line => line.StartsWith("d") && line.EndsWith(" dir"));
+                Assert.Equal(new[] { "dir", "one.txt", "two.log" }, s.Ftp.ListName(s.Dir).Select(Path.GetFileName).OrderBy(n => n));
+            }
+        }
+
+        [Fact]
+        public void FiltersTheCurrentDirectoryByASearchCondition()
+        {
+            using (var s = new FtpServer())
+            {
+                s.Put("one.txt", "1");
+                s.Put("two.log", "22");
+                Directory.CreateDirectory(s.Local("dir"));
+                s.Ftp.SetCurrentDirectory(s.Dir);
+                Assert.Equal(new[] { "one.txt" }, s.Ftp.ListDirectory(new NameSearchCondition("*.txt")).Cast<FtpFileInfo>().Select(f => f.Name));
+                Assert.Equal(new[] { "dir", "one.txt" }, s.Ftp.ListDirectory(new NameSearchCondition("*.txt"), true).Cast<FtpFileInfo>().Select(f => f.Name).OrderBy(n => n));
+            }
+        }
+    }
+}
