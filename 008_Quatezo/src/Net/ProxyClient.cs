@@ -38,7 +38,7 @@ namespace Quatezo.Net
         [UltimateEntity]
         static internal string ValidateMethods()
         {
-            return UltimateProxy.MethodsValidator.Validate(typeof(InternalProxyBase));
+            return MethodsValidator.Validate(typeof(InternalProxyBase));
         }
         #endregion
 

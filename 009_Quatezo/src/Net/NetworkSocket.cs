@@ -42,7 +42,7 @@ namespace Quatezo.Net
 			get { return _socket != null && _socket.Connected; }
 		}
 
-		public INetworkSocketFactory Factory
+		public virtual INetworkSocketFactory Factory
 		{
 			get { return new WebProxyEx(); }
 		}
@@ -71,9 +71,17 @@ namespace Quatezo.Net
 			}
 		}
 
-		public void Connect(EndPoint remoteEP)
+		public virtual void Connect(EndPoint remoteEP)
 		{
-			var socket = new Socket(remoteEP.AddressFamily, SocketType.Stream, ProtocolType.Tcp);
+			ConnectDirect(remoteEP);
+		}
+
+		/// <summary>
+		/// Opens the TCP connection itself, to the host or to a proxy server.
+		/// </summary>
+		protected void ConnectDirect(EndPoint remoteEP)
+		{
+			var socket = NewSocket(remoteEP.AddressFamily);
 			try
 			{
 				IAsyncResult ar = socket.BeginConnect(remoteEP, null, null);
@@ -91,7 +99,12 @@ namespace Quatezo.Net
 			Timeout = _timeout;
 		}
 
-		public void Connect(string serverName, int serverPort)
+		protected virtual Socket NewSocket(AddressFamily family)
+		{
+			return new Socket(family, SocketType.Stream, ProtocolType.Tcp);
+		}
+
+		public virtual void Connect(string serverName, int serverPort)
 		{
 			IPAddress address;
 			if (!IPAddress.TryParse(serverName, out address))
@@ -99,19 +112,19 @@ namespace Quatezo.Net
 			Connect(new IPEndPoint(address, serverPort));
 		}
 
-		public IAsyncResult BeginConnect(EndPoint remoteEP, AsyncCallback callback, object state)
+		public virtual IAsyncResult BeginConnect(EndPoint remoteEP, AsyncCallback callback, object state)
 		{
 			Action<EndPoint> connect = Connect;
 			return connect.BeginInvoke(remoteEP, callback, state);
 		}
 
-		public IAsyncResult BeginConnect(string serverName, int serverPort, AsyncCallback callback, object state)
+		public virtual IAsyncResult BeginConnect(string serverName, int serverPort, AsyncCallback callback, object state)
 		{
 			Action<string, int> connect = Connect;
 			return connect.BeginInvoke(serverName, serverPort, callback, state);
 		}
 
-		public void EndConnect(IAsyncResult asyncResult)
+		public virtual void EndConnect(IAsyncResult asyncResult)
 		{
 			var call = ((AsyncResult)asyncResult).AsyncDelegate;
 			var byEndPoint = call as Action<EndPoint>;
