@@ -30,6 +30,18 @@ namespace Quatezo.Net
         private string _password;
         private string _domain;
 
+        /// <summary>
+        /// The host that Connect connected to, for the BIND requests of Listen.
+        /// </summary>
+        private string _targetHost;
+        private IPAddress _targetAddress;
+        private int _targetPort;
+
+        /// <summary>
+        /// Listen has made a BIND request whose connection is not accepted yet.
+        /// </summary>
+        private bool _binding;
+
         public ProxySocket(ProxyType proxyType, ProxyHttpConnectAuthMethod authenticationMethod, string proxyHost, int proxyPort, string userName, string password, string domain)
         {
             _proxyType = proxyType;
@@ -181,11 +193,82 @@ namespace Quatezo.Net
         }
 
         /// <summary>
-        /// Connects to the host, given by name and, when the name is an address, by address. A
-        /// SOCKS4 proxy takes an address only, so the name is resolved here; the other proxies
-        /// resolve it themselves.
+        /// Connects to the host, given by name and, when the name is an address, by address.
         /// </summary>
         private void Connect(string host, IPAddress address, int port)
+        {
+            Request(1, host, address, port);
+            _targetHost = host;
+            _targetAddress = address;
+            _targetPort = port;
+        }
+
+        /// <summary>
+        /// Through a SOCKS proxy server: BIND. The proxy server listens for the connection that the
+        /// host of controlSocket makes, and its address is the one to give that host; Accept
+        /// waits for the connection, which then runs on this socket.
+        /// </summary>
+        public override EndPoint Listen(INetworkSocket controlSocket)
+        {
+            if (_proxyType == ProxyType.None || _proxyType == ProxyType.HttpConnect)
+                return base.Listen(controlSocket);
+            var control = controlSocket as ProxySocket;
+            IPEndPoint bound = control != null
+                ? Request(2, control._targetHost, control._targetAddress, control._targetPort)
+                : Request(2, null, ((IPEndPoint)controlSocket.RemoteEndPoint).Address, ((IPEndPoint)controlSocket.RemoteEndPoint).Port);
+            _binding = true;
+            // A proxy server that listens on all its addresses answers 0.0.0.0.
+            return bound.Address.Equals(IPAddress.Any) ? new IPEndPoint(((IPEndPoint)RemoteEndPoint).Address, bound.Port) : bound;
+        }
+
+        public override IAsyncResult BeginAccept(AsyncCallback callback, object state)
+        {
+            if (!_binding)
+                return base.BeginAccept(callback, state);
+            var result = new AsyncResultEx(this, InternalProxyBase.AcceptBound, callback, state, null);
+            result.Start();
+            return result;
+        }
+
+        public override INetworkSocket EndAccept(IAsyncResult asyncResult)
+        {
+            var result = asyncResult as AsyncResultEx;
+            if (result == null)
+                return base.EndAccept(asyncResult);
+            object accepted = result.Finish(this, InternalProxyBase.AcceptBound);
+            if (accepted is Exception)
+                throw (Exception)accepted;
+            return (INetworkSocket)accepted;
+        }
+
+        /// <summary>
+        /// The proxy server's second BIND reply, sent when the host has connected.
+        /// </summary>
+        public INetworkSocket AcceptBound()
+        {
+            _binding = false;
+            try
+            {
+                if (_proxyType == ProxyType.Socks5)
+                    Socks5Reply();
+                else
+                    Socks4Reply();
+                OnApplyOptions();
+                return this;
+            }
+            catch (Exception x)
+            {
+                throw Failed(x);
+            }
+        }
+
+        /// <summary>
+        /// Opens the connection to the proxy server, or to the host without one, and makes the
+        /// request: CONNECT (1) or, through SOCKS, BIND (2). Returns the address that a SOCKS proxy
+        /// server gives in its reply. A SOCKS4 proxy server takes an address only, so the name is
+        /// resolved here; the other proxy servers resolve it themselves.
+        /// </summary>
+        private IPEndPoint Request(byte command, string host, IPAddress address, int port)
         {
             if (_proxyType == ProxyType.Socks4 && address == null || _proxyType == ProxyType.None)
                 address = address ?? Resolve(host);
@@ -200,28 +283,41 @@ namespace Quatezo.Net
             }
             try
             {
+                IPEndPoint bound = null;
                 switch (_proxyType)
                 {
                     case ProxyType.Socks4:
                     case ProxyType.Socks4A:
-                        ConnectSocks4(host, address, port);
+                        SendSocks4(command, host, address, port);
+                        bound = Socks4Reply();
                         break;
                     case ProxyType.Socks5:
-                        ConnectSocks5(host, address, port);
+                        SendSocks5(command, host, address, port);
+                        bound = Socks5Reply();
                         break;
                     case ProxyType.HttpConnect:
                         ConnectHttp(host, address, port);
                         break;
                 }
                 OnApplyOptions();
+                return bound;
             }
             catch (Exception x)
             {
-                Close();
-                if (x is SocketException)
-                    throw new ProxySocketException(ProxySocketException.GetSocketExceptionMessage((SocketException)x), ProxySocketExceptionStatus.SocketError, x);
-                throw;
+                throw Failed(x);
             }
+        }
+
+        /// <summary>
+        /// Closes the connection after a failed request; a socket error becomes a
+        /// ProxySocketException.
+        /// </summary>
+        private Exception Failed(Exception x)
+        {
+            Close();
+            if (x is SocketException)
+                return new ProxySocketException(ProxySocketException.GetSocketExceptionMessage((SocketException)x), ProxySocketExceptionStatus.SocketError, x);
+            return x;
         }
 
         /// <summary>
@@ -244,16 +340,16 @@ namespace Quatezo.Net
         }
 
         /// <summary>
-        /// SOCKS4 CONNECT with the address of the host; SOCKS4A sends the name instead when there is
-        /// no address (the address 0.0.0.1 says so).
+        /// A SOCKS4 request with the address of the host; SOCKS4A sends the name instead when there
+        /// is no address (the address 0.0.0.1 says so).
         /// </summary>
-        private void ConnectSocks4(string host, IPAddress address, int port)
+        private void SendSocks4(byte command, string host, IPAddress address, int port)
         {
             if (address != null && address.AddressFamily != AddressFamily.InterNetwork)
                 throw new ProxySocketException("A SOCKS4 proxy server connects to IPv4 addresses only.", ProxySocketExceptionStatus.ProtocolError, null);
             var request = new MemoryStream();
             request.WriteByte(4);
-            request.WriteByte(1);
+            request.WriteByte(command);
             request.WriteByte((byte)(port >> 8));
             request.WriteByte((byte)port);
             Write(request, address != null ? address.GetAddressBytes() : new byte[] { 0, 0, 0, 1 });
@@ -261,11 +357,15 @@ namespace Quatezo.Net
             if (address == null)
                 Write(request, Encoding.ASCII.GetBytes(host + "\0"));
             SendAll(request);
+        }
+
+        private IPEndPoint Socks4Reply()
+        {
             byte[] reply = ReceiveAll(8);
             switch (reply[1])
             {
                 case 90:
-                    return;
+                    return new IPEndPoint(new IPAddress(new[] { reply[4], reply[5], reply[6], reply[7] }), reply[2] << 8 | reply[3]);
                 case 91:
                     throw new ProxySocketException("The proxy server rejected the request or could not reach the host.", ProxySocketExceptionStatus.ConnectionFailed, null);
                 case 92:
@@ -283,10 +383,10 @@ namespace Quatezo.Net
         };
 
         /// <summary>
-        /// SOCKS5 (RFC 1928) CONNECT, logged in with a user name and password (RFC 1929) when one is
-        /// set.
+        /// A SOCKS5 (RFC 1928) request, logged in with a user name and password (RFC 1929) when one
+        /// is set.
         /// </summary>
-        private void ConnectSocks5(string host, IPAddress address, int port)
+        private void SendSocks5(byte command, string host, IPAddress address, int port)
         {
             bool login = !string.IsNullOrEmpty(_userName);
             SendAll(new MemoryStream(login ? new byte[] { 5, 2, 0, 2 } : new byte[] { 5, 1, 0 }));
@@ -312,7 +412,7 @@ namespace Quatezo.Net
                 throw new ProxySocketException("The proxy server accepts none of the offered authentication methods.", ProxySocketExceptionStatus.AuthenticationFailed, null);
             }
             var request = new MemoryStream();
-            Write(request, new byte[] { 5, 1, 0 });
+            Write(request, new byte[] { 5, command, 0 });
             if (address != null)
             {
                 request.WriteByte((byte)(address.AddressFamily == AddressFamily.InterNetwork ? 1 : 4));
@@ -328,14 +428,25 @@ namespace Quatezo.Net
             request.WriteByte((byte)(port >> 8));
             request.WriteByte((byte)port);
             SendAll(request);
-            reply = ReceiveAll(4);
+        }
+
+        private IPEndPoint Socks5Reply()
+        {
+            byte[] reply = ReceiveAll(4);
             if (reply[1] != 0)
             {
                 string error = reply[1] < Socks5Errors.Length ? Socks5Errors[reply[1]] : "error " + reply[1];
                 throw new ProxySocketException("The proxy server could not connect to the host: " + error + ".", reply[1] >= 7 ? ProxySocketExceptionStatus.ProtocolError : ProxySocketExceptionStatus.ConnectionFailed, null);
             }
-            // The address and port that the proxy server connected from.
-            ReceiveAll(reply[3] == 1 ? 6 : reply[3] == 4 ? 18 : ReceiveAll(1)[0] + 2);
+            // The address and port that the proxy server connected from or listens on; a name
+            // stands for no address.
+            byte[] bound = ReceiveAll(reply[3] == 1 ? 6 : reply[3] == 4 ? 18 : ReceiveAll(1)[0] + 2);
+            int port = bound[bound.Length - 2] << 8 | bound[bound.Length - 1];
+            if (reply[3] == 3)
+                return new IPEndPoint(IPAddress.Any, port);
+            var address = new byte[bound.Length - 2];
+            Array.Copy(bound, address, address.Length);
+            return new IPEndPoint(new IPAddress(address), port);
         }
 
         /// <summary>

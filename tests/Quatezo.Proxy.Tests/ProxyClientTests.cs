@@ -80,6 +80,34 @@ namespace Quatezo.Net.Tests
             }
         }
 
+        // danted answers SOCKS4 and SOCKS5 BIND requests (microsocks has no BIND); the host of the
+        // control connection connects to the address that the proxy server listens on.
+        [Theory]
+        [InlineData(ProxyType.Socks4)]
+        [InlineData(ProxyType.Socks5)]
+        public void ListensThroughASocksProxy(ProxyType type)
+        {
+            var proxy = new WebProxyEx(type, ProxyHttpConnectAuthMethod.Basic, "127.0.0.1", Proxies.Port("TEST_SOCKS4_PORT", 1082), null, null, null);
+            INetworkSocket control = proxy.CreateSocket();
+            control.Connect("127.0.0.1", echo.Port);
+            INetworkSocket data = proxy.CreateSocket();
+            var endPoint = (IPEndPoint)data.EndListen(data.BeginListen(control, null, null));
+            Assert.NotEqual(0, endPoint.Port);
+            using (var host = new TcpClient())
+            {
+                host.Connect(endPoint);
+                INetworkSocket accepted = data.EndAccept(data.BeginAccept(null, null));
+                Assert.Equal(proxy.Port, ((IPEndPoint)accepted.RemoteEndPoint).Port);
+                byte[] hello = Encoding.ASCII.GetBytes("hello");
+                host.GetStream().Write(hello, 0, hello.Length);
+                var received = new byte[5];
+                Assert.Equal(5, accepted.Receive(received, 0, 5, SocketFlags.None));
+                Assert.Equal(hello, received);
+            }
+            control.Close();
+            data.Close();
+        }
+
         [Theory]
         [InlineData(ProxyType.Socks5)]
         [InlineData(ProxyType.HttpConnect)]

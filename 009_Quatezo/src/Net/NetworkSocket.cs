@@ -134,7 +134,7 @@ namespace Quatezo.Net
 				((Action<string, int>)call).EndInvoke(asyncResult);
 		}
 
-		public EndPoint Listen(INetworkSocket controlSocket)
+		public virtual EndPoint Listen(INetworkSocket controlSocket)
 		{
 			var local = (IPEndPoint)controlSocket.LocalEndPoint;
 			_listener = new Socket(local.AddressFamily, SocketType.Stream, ProtocolType.Tcp);
@@ -154,17 +154,17 @@ namespace Quatezo.Net
 			return ((Func<INetworkSocket, EndPoint>)((AsyncResult)asyncResult).AsyncDelegate).EndInvoke(asyncResult);
 		}
 
-		public INetworkSocket Accept()
+		public virtual INetworkSocket Accept()
 		{
 			return EndAccept(BeginAccept(null, null));
 		}
 
-		public IAsyncResult BeginAccept(AsyncCallback callback, object state)
+		public virtual IAsyncResult BeginAccept(AsyncCallback callback, object state)
 		{
 			return _listener.BeginAccept(callback, state);
 		}
 
-		public INetworkSocket EndAccept(IAsyncResult asyncResult)
+		public virtual INetworkSocket EndAccept(IAsyncResult asyncResult)
 		{
 			var accepted = new NetworkSocket(_listener.EndAccept(asyncResult));
 			_listener.Close();

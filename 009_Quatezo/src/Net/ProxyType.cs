@@ -34,5 +34,6 @@ namespace Quatezo.Net
 	{
 		public static readonly MethodInfo ConnectEndPoint = typeof(ProxySocket).GetMethod("Connect", new[] { typeof(EndPoint) });
 		public static readonly MethodInfo ConnectHostPort = typeof(ProxySocket).GetMethod("Connect", new[] { typeof(string), typeof(int) });
+		public static readonly MethodInfo AcceptBound = typeof(ProxySocket).GetMethod("AcceptBound", Type.EmptyTypes);
 	}
 }
