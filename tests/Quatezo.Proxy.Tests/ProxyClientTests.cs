@@ -80,6 +80,17 @@ namespace Quatezo.Net.Tests
             }
         }
 
+        [Fact]
+        public void SocketOptionsSetBeforeConnectingReachTheSocket()
+        {
+            using (ProxyClient client = Client(ProxyType.Socks5, false))
+            {
+                client.ReceiveTimeout = 5000;
+                client.Connect("127.0.0.1", echo.Port);
+                Assert.Equal(5000, client.ClientSocket.ReceiveTimeout);
+            }
+        }
+
         // danted answers SOCKS4 and SOCKS5 BIND requests (microsocks has no BIND); the host of the
         // control connection connects to the address that the proxy server listens on.
         [Theory]

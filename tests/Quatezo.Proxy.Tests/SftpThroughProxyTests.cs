@@ -25,13 +25,16 @@ namespace Quatezo.Net.Tests
             }
         }
 
-        [Fact]
-        public void AnUnreachableServerBehindAProxyIsAConnectionFailure()
+        // A SOCKS4 proxy server takes addresses only, so the name is resolved before it is asked.
+        [Theory]
+        [InlineData(ProxyType.HttpConnect, "127.0.0.1", SftpExceptionStatus.ConnectionFailed)]
+        [InlineData(ProxyType.Socks4, "no-such-host.invalid", SftpExceptionStatus.UnknownHost)]
+        public void AFailureBehindAProxyHasItsStatus(ProxyType type, string host, SftpExceptionStatus status)
         {
             var sftp = new Sftp();
-            sftp.Proxy = Proxies.Of(ProxyType.HttpConnect, false);
-            var x = Assert.Throws<SftpException>(() => sftp.Connect("127.0.0.1", Proxies.ClosedPort()));
-            Assert.Equal(SftpExceptionStatus.ConnectionFailed, x.Status);
+            sftp.Proxy = Proxies.Of(type, false);
+            var x = Assert.Throws<SftpException>(() => sftp.Connect(host, Proxies.ClosedPort()));
+            Assert.Equal(status, x.Status);
             Assert.IsType<ProxySocketException>(x.InnerException);
         }
     }
