@@ -6,7 +6,7 @@ using System.Runtime.Remoting.Messaging;
 namespace Quatezo.Net
 {
 	/// <summary>
-	/// A plain TCP connection, made by WebProxyEx when no proxy is used.
+	/// A plain TCP connection, made by WebProxyEx when no proxy is used; ProxySocket builds on it.
 	/// </summary>
 	internal class NetworkSocket : INetworkSocket
 	{
