@@ -104,7 +104,7 @@ internal class FileTransferStream : FtpDataStream
                     secureStream.Send(data, offset, count, SocketFlags.None);
                     // Readable data on the secure data channel during an upload is treated as an
                     // error.
-                    if (socket.Poll(1, SelectMode.SelectRead) && secureStream.GetAvailable() > 0) {
+                    if (socket.Poll(1, SelectMode.SelectRead) && secureStream.Available > 0) {
                         throw new NorraTix.Net.FtpException("Incoming data detected during upload.", NorraTix.Net.FtpExceptionStatus.SocketError);
                     }
                 } else if (!ftp.commandState.IsAsync()) {

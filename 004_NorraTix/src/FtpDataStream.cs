@@ -5,6 +5,7 @@ using System.Net.Sockets;
 using System.Threading;
 using NorraTix.Net;
 using Quatezo.IO;
+using Quatezo.Net;
 
 /// <summary>
 /// The data connection of one transfer command: opened passively (Connect) or actively
@@ -15,8 +16,8 @@ using Quatezo.IO;
 internal class FtpDataStream : Stream
 {
     protected readonly Ftp ftp;
-    protected ControlSocket socket;
-    protected ControlSocket secureStream;
+    protected INetworkSocket socket;
+    protected INetworkSocket secureStream;
     // Room for one block-mode block: a 3-byte header and up to 16384 bytes of data.
     protected readonly byte[] buffer = new byte[16384 + 3];
     protected FtpTransferMode transferMode = FtpTransferMode.Stream;
@@ -30,8 +31,7 @@ internal class FtpDataStream : Stream
     protected int lastUsedTick;
     protected bool closed;
     private FtpDataStream previous;
-    private DefaultSettings settings;
-    private ControlSocket listener;
+    private INetworkSocket listener;
 
     public FtpDataStream(Ftp ftp, FtpDataStream previous, string name, long offset, long length, string path)
     {
@@ -44,12 +44,12 @@ internal class FtpDataStream : Stream
 
     /// <summary>
     /// Takes over the open block-mode connection of the previous transfer and returns true, or
-    /// returns false when a new data connection has to be opened.
+    /// returns false when a new data connection has to be opened (by the Ftp object's socket
+    /// factory, which listens on the local ports of settings).
     /// </summary>
     internal bool PrepareConnection(FtpTransferMode mode, DefaultSettings settings, ConnectionPhase protection)
     {
         transferMode = mode;
-        this.settings = settings;
         FtpDataStream last = previous;
         previous = null;
         if (mode != FtpTransferMode.Block || last == null || last.closed || last.socket == null)
@@ -65,16 +65,18 @@ internal class FtpDataStream : Stream
     internal void Connect(EndPoint endPoint)
     {
         socket = ftp.CreateSocket();
-        socket.Connect(endPoint, ftp.Timeout);
+        socket.Timeout = ftp.Timeout;
+        socket.Connect(endPoint);
     }
 
     /// <summary>
     /// Active mode: listens on the address of the control connection and returns the end point
     /// to name in PORT or EPRT.
     /// </summary>
-    internal EndPoint AcceptConnection(ControlSocket controlSocket)
+    internal EndPoint AcceptConnection(INetworkSocket controlSocket)
     {
-        listener = new HostNameValidator(settings);
+        listener = ftp.CreateSocket();
+        listener.Timeout = ftp.Timeout;
         return listener.Listen(controlSocket);
     }
 
@@ -88,7 +90,7 @@ internal class FtpDataStream : Stream
     /// </summary>
     internal void FinishOperation(IAsyncResult asyncResult, bool abort)
     {
-        ControlSocket waiting = listener;
+        INetworkSocket waiting = listener;
         listener = null;
         if (abort)
             waiting.Close();

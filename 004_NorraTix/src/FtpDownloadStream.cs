@@ -3,6 +3,7 @@ using System.Diagnostics;
 using System.Net.Sockets;
 using Quatezo.IO;
 using NorraTix.Net;
+using Quatezo.Net;
 
 /// <summary>
 ///        Provides the data connection of a download as a readable stream.
@@ -219,7 +220,7 @@ internal class FtpDownloadStream : FtpDataStream {
                 return 0;
             }
             // Pick the secured data channel, if any
-            ControlSocket socket1 = this.socket;
+            INetworkSocket socket1 = this.socket;
             if ((this.secureStream != null)) {
                 socket1 = this.secureStream;
             }

@@ -23,6 +23,18 @@ namespace NorraTix.Tests
             using (var s = new FtpServer())
             {
                 s.Ftp.Passive = passive;
+                // Active data connections listen on the local ports set aside for them.
+                int firstPort = FtpServer.Port + 200;
+                s.Ftp.SetLocalPortRange(firstPort, firstPort + 9);
+                var ports = new System.Collections.Generic.List<int>();
+                s.Ftp.CommandResponse += (sender, e) =>
+                {
+                    if (e.Command != null && e.Command.StartsWith("PORT "))
+                    {
+                        string[] numbers = e.Command.Substring(5).Split(',');
+                        ports.Add(int.Parse(numbers[4]) * 256 + int.Parse(numbers[5]));
+                    }
+                };
                 byte[] data = Data(300000);
                 string local = Path.Combine(s.Temp, "up.bin");
                 File.WriteAllBytes(local, data);
@@ -31,6 +43,8 @@ namespace NorraTix.Tests
                 string back = Path.Combine(s.Temp, "back.bin");
                 Assert.Equal(data.Length, s.Ftp.DownloadFile(s.Dir + "/up.bin", back, 0, 0));
                 Assert.Equal(data, File.ReadAllBytes(back));
+                Assert.Equal(passive ? 0 : 2, ports.Count);
+                Assert.All(ports, port => Assert.InRange(port, firstPort, firstPort + 9));
             }
         }
 

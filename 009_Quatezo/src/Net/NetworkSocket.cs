@@ -14,6 +14,11 @@ namespace Quatezo.Net
 		private Socket _listener;
 		private int _timeout = 60000;
 
+		/// <summary>
+		/// The local ports that Listen takes.
+		/// </summary>
+		internal DefaultSettings LocalPorts = DefaultSettings.Default;
+
 		public NetworkSocket()
 		{
 		}
@@ -138,7 +143,7 @@ namespace Quatezo.Net
 		{
 			var local = (IPEndPoint)controlSocket.LocalEndPoint;
 			_listener = new Socket(local.AddressFamily, SocketType.Stream, ProtocolType.Tcp);
-			_listener.Bind(new IPEndPoint(local.Address, 0));
+			LocalPorts.Bind(_listener, local.Address);
 			_listener.Listen(1);
 			return _listener.LocalEndPoint;
 		}

@@ -15,6 +15,7 @@ namespace Quatezo.Net
 		private string _userName;
 		private string _password;
 		private string _domain;
+		private DefaultSettings _settings = DefaultSettings.Default;
 
 		/// <summary>
 		/// A direct connection, with no proxy server.
@@ -42,11 +43,19 @@ namespace Quatezo.Net
 			return _proxyType == ProxyType.None;
 		}
 
+		/// <summary>
+		/// The local ports that the sockets made from now on listen on.
+		/// </summary>
+		internal void ApplySettings(DefaultSettings settings)
+		{
+			_settings = settings ?? DefaultSettings.Default;
+		}
+
 		public INetworkSocket CreateSocket()
 		{
-			if (_proxyType == ProxyType.None)
-				return new NetworkSocket();
-			return new ProxySocket(_proxyType, _authMethod, _server, _port, _userName, _password, _domain);
+			NetworkSocket socket = _proxyType == ProxyType.None ? new NetworkSocket() : new ProxySocket(_proxyType, _authMethod, _server, _port, _userName, _password, _domain);
+			socket.LocalPorts = _settings;
+			return socket;
 		}
 
 		public override string ToString()

@@ -10,6 +10,7 @@ using System.ComponentModel;
 using System.ComponentModel.Design;
 using Quatezo;
 using Quatezo.IO;
+using Quatezo.Net;
 
 using UltimateFtp = global::NorraTix.Licensing.Ftp.UltimateLicenseManager;
 
@@ -797,7 +798,7 @@ namespace NorraTix.Net
 					serverName = uri.Host;
 				}
 			}
-			if(!HostNameValidator.IsValid(serverName))
+			if(!ProxySocket.IsValidHost(serverName))
 				throw new ArgumentException("Hostname is invalid.", "serverName");
 			if(serverPort < 1 || serverPort > 65535)
 				throw new ArgumentOutOfRangeException("serverPort", serverPort, "Port is out of range of valid values.");

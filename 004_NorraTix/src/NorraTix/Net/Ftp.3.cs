@@ -458,17 +458,17 @@ namespace NorraTix.Net
 				try
 				{
 					EnsureConnected();
-					ControlSocket controlSocket = controlConnection.GetSocket();
-					HostNameValidator tcpConnection = controlSocket as HostNameValidator;
+					INetworkSocket controlSocket = controlConnection.GetSocket();
+					NetworkSocket tcpConnection = controlSocket as NetworkSocket;
 					if (tcpConnection == null)
 					{
-						// Sockets that are not HostNameValidator cannot be probed this way, so
+						// Sockets that are not a NetworkSocket cannot be probed this way, so
 						// their reported state is trusted instead.
-						if (controlSocket.GetState() != ConnectionState.Connected)
+						if (controlSocket.GetConnectionState() != SocketState.Connected)
 							return new SocketException(10054);
 						return null;
 					}
-					Socket socket = tcpConnection.GetSocket();
+					Socket socket = tcpConnection.Socket;
 					bool blocking = socket.Blocking;
 					try
 					{

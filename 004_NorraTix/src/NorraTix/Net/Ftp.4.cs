@@ -12,6 +12,7 @@ using System.Reflection;
 using System.Runtime.CompilerServices;
 using Quatezo;
 using Quatezo.IO;
+using Quatezo.Net;
 
 namespace NorraTix.Net
 {
@@ -328,7 +329,7 @@ namespace NorraTix.Net
 		private EndPoint GetPassiveEndPoint()
 		{
 			string command = "PASV";
-			IPEndPoint controlEndPoint = controlConnection.GetSocket().GetRemoteEndPoint() as IPEndPoint;
+			IPEndPoint controlEndPoint = controlConnection.GetSocket().RemoteEndPoint as IPEndPoint;
 			// PASV returns only IPv4 addresses, so EPSV is used when the control connection is not
 			// IPv4.
 			if (controlEndPoint != null && controlEndPoint.Address.AddressFamily != AddressFamily.InterNetwork)

@@ -6,6 +6,7 @@ using System.ComponentModel;
 using System.Runtime.CompilerServices;
 using Quatezo;
 using Quatezo.IO;
+using Quatezo.Net;
 
 namespace NorraTix.Net
 {

@@ -7,6 +7,7 @@ using System.Security.Cryptography.X509Certificates;
 using System.Threading;
 using Quatezo;
 using Quatezo.IO;
+using Quatezo.Net;
 
 namespace NorraTix.Net
 {
@@ -21,7 +22,7 @@ namespace NorraTix.Net
 		// The local ports that active-mode data connections listen on (SetLocalPortRange).
 		internal DefaultSettings localPortRange;
 		// Connections made by this source instead of through Proxy, while one is set.
-		private ConnectionSource proxyServer;
+		private INetworkSocketFactory proxyServer;
 		private X509Certificate clientCertificate;
 
 		#region Session steps
@@ -143,7 +144,7 @@ namespace NorraTix.Net
 		/// <summary>
 		/// The data connections of the session are made the way its control connection was.
 		/// </summary>
-		internal ControlSocket CreateSocket()
+		internal INetworkSocket CreateSocket()
 		{
 			return proxyServer != null ? proxyServer.CreateSocket() : Proxy2.BuildProxy(localPortRange);
 		}

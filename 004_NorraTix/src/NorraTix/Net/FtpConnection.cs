@@ -3,6 +3,7 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
+using Quatezo.Net;
 
 namespace NorraTix.Net
 {
@@ -13,7 +14,7 @@ namespace NorraTix.Net
 	internal class FtpConnection : IDisposable
 	{
 		private readonly Ftp ftp;
-		private readonly ControlSocket socket;
+		private readonly INetworkSocket socket;
 		private readonly byte[] receiveBuffer = new byte[4096];
 		// Bytes received that do not yet make up a whole reply.
 		private readonly MemoryStream received = new MemoryStream();
@@ -22,16 +23,17 @@ namespace NorraTix.Net
 		/// Connects to the server, or to the FTP proxy (SITE, USER, OPEN) that relays to it, through
 		/// the given connection source, else through the Ftp object's proxy.
 		/// </summary>
-		public FtpConnection(Ftp ftp, ConnectionSource proxyServer, string hostName, int port)
+		public FtpConnection(Ftp ftp, INetworkSocketFactory proxyServer, string hostName, int port)
 		{
 			this.ftp = ftp;
 			FtpProxy proxy = ftp.Proxy2;
 			socket = proxyServer != null ? proxyServer.CreateSocket() : proxy.BuildProxy(ftp.localPortRange);
 			bool ftpProxy = proxyServer == null && (proxy.ProxyType == FtpProxyType.Site || proxy.ProxyType == FtpProxyType.User || proxy.ProxyType == FtpProxyType.Open);
-			socket.Connect(ftpProxy ? proxy.Server : hostName, ftpProxy ? proxy.Port : port, ftp.Timeout);
+			socket.Timeout = ftp.Timeout;
+			socket.Connect(ftpProxy ? proxy.Server : hostName, ftpProxy ? proxy.Port : port);
 		}
 
-		public ControlSocket GetSocket()
+		public INetworkSocket GetSocket()
 		{
 			return socket;
 		}
@@ -43,12 +45,12 @@ namespace NorraTix.Net
 
 		public EndPoint GetLocalEndPoint()
 		{
-			return socket.GetLocalEndPoint();
+			return socket.LocalEndPoint;
 		}
 
 		public EndPoint GetRemoteEndPoint()
 		{
-			return socket.GetRemoteEndPoint();
+			return socket.RemoteEndPoint;
 		}
 
 		public void SendData(byte[] data)

@@ -2,6 +2,7 @@ using System;
 using System.Net;
 using System.Net.Sockets;
 using System.Runtime.Serialization;
+using Quatezo.Net;
 
 
 namespace NorraTix.Net

@@ -3,6 +3,7 @@ using System.Collections;
 using System.Net;
 using System.Net.Sockets;
 using System.Runtime.Serialization;
+using Quatezo.Net;
 
 using NorraTix.Net;
 
@@ -184,25 +185,25 @@ namespace NorraTix.Net
     /// Builds a control socket tunnelled through this proxy. Site, User, Open and None all map to
     /// ProxyType.None here.
     /// </summary>
-    internal ControlSocket BuildProxy(DefaultSettings settings)
+    internal INetworkSocket BuildProxy(DefaultSettings settings)
     {
       ProxyType type;
       switch (proxyType)
       {
         case FtpProxyType.Socks4:
-          type = NorraTix.Net.ProxyType.Socks4;
+          type = Quatezo.Net.ProxyType.Socks4;
           break;
         case FtpProxyType.Socks4A:
-          type = NorraTix.Net.ProxyType.Socks4A;
+          type = Quatezo.Net.ProxyType.Socks4A;
           break;
         case FtpProxyType.Socks5:
-          type = NorraTix.Net.ProxyType.Socks5;
+          type = Quatezo.Net.ProxyType.Socks5;
           break;
         case FtpProxyType.HttpConnect:
-          type = NorraTix.Net.ProxyType.HttpConnect;
+          type = Quatezo.Net.ProxyType.HttpConnect;
           break;
         default:
-          type = NorraTix.Net.ProxyType.None;
+          type = Quatezo.Net.ProxyType.None;
           break;
       }
       string username = null;
@@ -210,7 +211,7 @@ namespace NorraTix.Net
       string domain = null;
       // Credentials are passed on only when a tunnelling proxy type is selected; otherwise all
       // three values stay null.
-      if (type != NorraTix.Net.ProxyType.None && credentials != null)
+      if (type != Quatezo.Net.ProxyType.None && credentials != null)
       {
         username = credentials.UserName;
         password = credentials.Password;
@@ -220,7 +221,7 @@ namespace NorraTix.Net
         ? ProxyHttpConnectAuthMethod.Ntlm : ProxyHttpConnectAuthMethod.Basic;
       WebProxyEx p = new WebProxyEx(type, method, host, port, username, password, domain);
       p.ApplySettings(settings);
-      ConnectionSource source = p;
+      INetworkSocketFactory source = p;
       return source.CreateSocket();
     }
 

@@ -95,9 +95,9 @@ namespace NorraTix.Net
 	}
 
 	/// <summary>
-	/// A TLS connection over a ControlSocket.
+	/// A TLS connection over an INetworkSocket.
 	/// </summary>
-	internal abstract class SslSocket : ControlSocket
+	internal abstract class SslSocket
 	{
 		public abstract SslOptions GetOptions();
 
