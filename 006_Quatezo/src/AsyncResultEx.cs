@@ -20,6 +20,7 @@ namespace Quatezo
         private volatile bool _completed;
         private bool _finished;
         private object _result;
+        private Thread _worker;
 
         public AsyncResultEx(object owner, MethodInfo method, AsyncCallback callback, object state, object[] parameters)
         {
@@ -41,6 +42,7 @@ namespace Quatezo
 
         private void Run(object unused)
         {
+            _worker = Thread.CurrentThread;
             try
             {
                 _result = _method.Invoke(_owner, _parameters);
@@ -82,6 +84,15 @@ namespace Quatezo
             }
             _done.WaitOne();
             return _result;
+        }
+
+        /// <summary>
+        /// True while the call runs on the current thread, so that the object it works on can let
+        /// it through while other callers wait for the call to end.
+        /// </summary>
+        public bool IsRunningOnCurrentThread
+        {
+            get { return !_completed && _worker == Thread.CurrentThread; }
         }
 
         public object AsyncState

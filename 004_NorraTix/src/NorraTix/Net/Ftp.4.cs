@@ -829,7 +829,7 @@ namespace NorraTix.Net
 					// millisecond until the previous one is finished.
 					if (CheckPendingOperation()) {
 						try {
-							asyncOperation = new AsyncOperation(this, method, callback, state, args);
+							asyncOperation = new AsyncResultEx(this, method, callback, state, args);
 							asyncOperation.Start();
 							return asyncOperation;
 						} catch {
@@ -850,7 +850,7 @@ namespace NorraTix.Net
 		
 		private object EndOperation(IAsyncResult asyncResult, MethodBase method, bool typed)
 		{
-			AsyncOperation operation = asyncResult as AsyncOperation;
+			AsyncResultEx operation = asyncResult as AsyncResultEx;
 			MethodInfo methodInfo = method as MethodInfo;
 			// The result must belong to this object's current operation. A result from another
 			// object or another method is rejected.
@@ -859,7 +859,7 @@ namespace NorraTix.Net
 					"returned from the corresponding Begin{0} method on this class.", method.Name), "asyncResult");
 			}
 			
-			object result = operation.WaitForResult(this, methodInfo);
+			object result = operation.Finish(this, methodInfo);
 			
 			lock (syncRoot) {
 				// Clearing asyncOperation allows the next Begin call. A leftover cancel request

@@ -57,7 +57,7 @@ namespace NorraTix.Net
 		{
 			if (isTransferring)
 				return false;
-			AsyncOperation operation = asyncOperation;
+			AsyncResultEx operation = asyncOperation;
 			return operation == null || operation.IsCompleted || operation.IsRunningOnCurrentThread;
 		}
 
@@ -219,6 +219,32 @@ namespace NorraTix.Net
 			}
 		}
 
+		/// <summary>
+		/// Runs the command exchange of a public operation: under the lock, on a connected session,
+		/// with an error passed through ProcessException.
+		/// </summary>
+		private T Locked<T>(Func<T> operation)
+		{
+			Lock();
+			try
+			{
+				try
+				{
+					EnsureConnected();
+					return operation();
+				}
+				catch (Exception e)
+				{
+					ProcessException(e);
+					throw;
+				}
+			}
+			finally
+			{
+				Unlock();
+			}
+		}
+
 		internal IAsyncResult BeginInvoke(AsyncCallback callback, object state, MethodInfo method, params object[] args)
 		{
 			return BeginAsync(callback, state, method, args);
@@ -239,40 +265,27 @@ namespace NorraTix.Net
 				throw new ArgumentNullException("userName");
 			if (userName.Length == 0)
 				throw new ArgumentException("User name cannot be empty.", "userName");
-			Lock();
-			try
+			Locked<object>(() =>
 			{
-				try
+				authParameters = new object[] { userName, password };
+				// Through an FTP USER proxy the target host follows the user name
+				// ("user@host"), and the proxy password follows the password.
+				SendCommand2("USER " + userName + this.password);
+				FtpResponse response = ReceiveResponse(0);
+				if (response.codeGroup == 3)
 				{
-					EnsureConnected();
-					authParameters = new object[] { userName, password };
-					// Through an FTP USER proxy the target host follows the user name
-					// ("user@host"), and the proxy password follows the password.
-					SendCommand2("USER " + userName + this.password);
-					FtpResponse response = ReceiveResponse(0);
-					if (response.codeGroup == 3)
-					{
-						SendCommandLogged("PASS " + password + passwordSuffix, "PASS ********");
-						response = ReceiveResponse(0);
-					}
-					if (response.codeGroup != 2)
-						throw new FtpException(response);
-					this.userName = userName;
-					if (!featuresParsed)
-						DetectFeatures();
-					EnableUtf8();
-					EnforceCommandSecurityPolicy();
+					SendCommandLogged("PASS " + password + passwordSuffix, "PASS ********");
+					response = ReceiveResponse(0);
 				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+				if (response.codeGroup != 2)
+					throw new FtpException(response);
+				this.userName = userName;
+				if (!featuresParsed)
+					DetectFeatures();
+				EnableUtf8();
+				EnforceCommandSecurityPolicy();
+				return null;
+			});
 		}
 
 		public void Authenticate(object[] parameters)
@@ -332,24 +345,7 @@ namespace NorraTix.Net
 		/// </summary>
 		public FtpResponse ReadResponse()
 		{
-			Lock();
-			try
-			{
-				try
-				{
-					EnsureConnected();
-					return ReadResponse(0);
-				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+			return Locked(() => ReadResponse(0));
 		}
 
 		/// <summary>
@@ -366,27 +362,13 @@ namespace NorraTix.Net
 
 		public override string GetCurrentDirectory()
 		{
-			Lock();
-			try
+			return Locked(() =>
 			{
-				try
-				{
-					EnsureConnected();
-					SendCommand2("PWD");
-					string path = FtpResponseParser.ParseQuotedPath(ReadResponse(2).RawResponse);
-					currentDirectory2 = path;
-					return path;
-				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+				SendCommand2("PWD");
+				string path = FtpResponseParser.ParseQuotedPath(ReadResponse(2).RawResponse);
+				currentDirectory2 = path;
+				return path;
+			});
 		}
 
 		public override void DeleteDirectory(string remotePath)
@@ -399,73 +381,26 @@ namespace NorraTix.Net
 		{
 			FileSystemPath.ValidateRemotePath(fromPath, "fromPath");
 			FileSystemPath.ValidateRemotePath(toPath, "toPath");
-			Lock();
-			try
+			Locked<object>(() =>
 			{
-				try
-				{
-					EnsureConnected();
-					SendCommand2("RNFR " + fromPath);
-					ReceiveResponse(3);
-					SendCommand2("RNTO " + toPath);
-					ReadResponse(2);
-				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+				SendCommand2("RNFR " + fromPath);
+				ReceiveResponse(3);
+				SendCommand2("RNTO " + toPath);
+				ReadResponse(2);
+				return null;
+			});
 		}
 
 		public override bool FileExists(string remotePath)
 		{
 			FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
-			Lock();
-			try
-			{
-				try
-				{
-					EnsureConnected();
-					return IsFile(remotePath);
-				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+			return Locked(() => IsFile(remotePath));
 		}
 
 		public override long GetFileLength(string remotePath)
 		{
 			FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
-			Lock();
-			try
-			{
-				try
-				{
-					EnsureConnected();
-					return GetRemoteFileLength(remotePath);
-				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+			return Locked(() => GetRemoteFileLength(remotePath));
 		}
 
 		/// <summary>
@@ -474,25 +409,11 @@ namespace NorraTix.Net
 		public override DateTime GetLastWriteTime(string remotePath)
 		{
 			FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
-			Lock();
-			try
+			return Locked(() =>
 			{
-				try
-				{
-					EnsureConnected();
-					SendCommand2("MDTM " + remotePath);
-					return FtpResponseParser.ParseModifiedTime(ReadResponse(2).RawResponse);
-				}
-				catch (Exception e)
-				{
-					ProcessException(e);
-					throw;
-				}
-			}
-			finally
-			{
-				Unlock();
-			}
+				SendCommand2("MDTM " + remotePath);
+				return FtpResponseParser.ParseModifiedTime(ReadResponse(2).RawResponse);
+			});
 		}
 
 		/// <summary>

@@ -42,7 +42,7 @@ namespace NorraTix.Net
 		private String password;
 		private Byte[] downloadBuffer;
 		private Byte[] blockBuffer;
-		private AsyncOperation asyncOperation;
+		private AsyncResultEx asyncOperation;
 		private Verbosity dataChannel;
 		private ConnectionPhase pretSupport;
 		private Verbosity dataSocket;

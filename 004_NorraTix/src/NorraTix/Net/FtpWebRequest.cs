@@ -4,6 +4,7 @@ using System.IO;
 using System.Net;
 using System.Threading;
 
+using Quatezo;
 using Quatezo.IO;
 using Quatezo.Net;
 using NorraTix.Net;
@@ -13,7 +14,7 @@ namespace NorraTix.Net
   /// <summary>Provides extensible Internet FTP support.</summary>
   public partial class FtpWebRequest : WebRequest
   {
-    private AsyncOperation asyncResult;
+    private AsyncResultEx asyncResult;
     private string contentType;
     private NetworkCredential credentials;
     private Ftp ftp;
@@ -99,7 +100,7 @@ namespace NorraTix.Net
 
       // asyncResult is assigned outside the lock. Two concurrent Begin calls could both pass the
       // check above.
-      asyncResult = new AsyncOperation(this, FtpMethodCache.GetRequestStreamMethod, callback, state, new object[0]);
+      asyncResult = new AsyncResultEx(this, FtpMethodCache.GetRequestStreamMethod, callback, state, new object[0]);
       asyncResult.Start();
       return asyncResult;
     }
@@ -113,7 +114,7 @@ namespace NorraTix.Net
           throw new InvalidOperationException("Previous operation has not finished yet.");
       }
 
-      asyncResult = new AsyncOperation(this, FtpMethodCache.GetResponseMethod, callback, state, new object[0]);
+      asyncResult = new AsyncResultEx(this, FtpMethodCache.GetResponseMethod, callback, state, new object[0]);
       asyncResult.Start();
       return asyncResult;
     }
@@ -165,12 +166,12 @@ namespace NorraTix.Net
     /// <summary>Ends an asynchronous request for a Stream object to use to write data.</summary>
     public override Stream EndGetRequestStream(IAsyncResult asyncResult)
     {
-      AsyncOperation res = asyncResult as AsyncOperation;
+      AsyncResultEx res = asyncResult as AsyncResultEx;
       if(res == null || this.asyncResult != res)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
       // EndInvoke can return an Exception instead of throwing one, so the result is checked below.
-      object result = res.WaitForResult(this, FtpMethodCache.GetRequestStreamMethod);
+      object result = res.Finish(this, FtpMethodCache.GetRequestStreamMethod);
 
       // Both fields are cleared before any error is rethrown, so the request can start another
       // operation afterwards.
@@ -194,11 +195,11 @@ namespace NorraTix.Net
     /// <summary>Returns a response from an Internet FTP resource.</summary>
     public override WebResponse EndGetResponse(IAsyncResult asyncResult)
     {
-      AsyncOperation res = asyncResult as AsyncOperation;
+      AsyncResultEx res = asyncResult as AsyncResultEx;
       if(res == null || this.asyncResult != res)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
-      object result = res.WaitForResult(this, FtpMethodCache.GetResponseMethod);
+      object result = res.Finish(this, FtpMethodCache.GetResponseMethod);
 
       lock(this)
       {
