@@ -12,7 +12,6 @@ using System.Reflection;
 using System.Runtime.CompilerServices;
 using Quatezo;
 using Quatezo.IO;
-using Quatezo.Net;
 
 namespace NorraTix.Net
 {
