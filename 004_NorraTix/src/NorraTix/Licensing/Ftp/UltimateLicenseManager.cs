@@ -12,7 +12,7 @@ namespace NorraTix.Licensing.Ftp
 	{
 		public static void ValidateLicense()
 		{
-			throw new UltimateLicenseException("No licence key for UltimateFtp could be read, so the component cannot be used.", UltimateLicenseExceptionStatus.UnableToRead);
+			throw new UltimateLicenseException("No licence key for the FTP component could be read, so the component cannot be used.", UltimateLicenseExceptionStatus.UnableToRead);
 		}
 	}
 
