@@ -99,11 +99,16 @@ internal class FtpDataStream : Stream
     }
 
     /// <summary>
-    /// TLS on data connections (FTPS) is not written yet.
+    /// Secures the data connection (PROT P) with the TLS settings of the control connection, less
+    /// the flags that CCC sets there; the transfer then reads and writes secureStream.
     /// </summary>
     internal void SecureDataConnection(SslOptions options, string lastResponse, FeatureFlags flags, TransferState state)
     {
-        throw new NotSupportedException("TLS/SSL connections are not supported yet.");
+        options = options.Clone();
+        options.SetFlags(0);
+        SslSocket secure = new SslSocket(socket, options);
+        secure.Authenticate();
+        secureStream = secure;
     }
 
     /// <summary>

@@ -23,11 +23,16 @@ namespace NorraTix.Tests
         public readonly string Temp = Path.Combine(Path.GetTempPath(), "qzftp-" + Guid.NewGuid().ToString("N"));
         public readonly Ftp Ftp;
 
-        public FtpServer()
+        public FtpServer() : this(ftp => ftp.Connect("127.0.0.1", Port))
+        {
+        }
+
+        // Connects as the given step does (FTPS, through a proxy), then logs in.
+        public FtpServer(Action<Ftp> connect)
         {
             Directory.CreateDirectory(Temp);
             Ftp = Create();
-            Ftp.Connect("127.0.0.1", Port);
+            connect(Ftp);
             Ftp.Authenticate(User, Password);
             Ftp.CreateDirectory(Dir);
         }

@@ -14,7 +14,8 @@ namespace NorraTix.Net
 	internal class FtpConnection : IDisposable
 	{
 		private readonly Ftp ftp;
-		private readonly INetworkSocket socket;
+		// The connection to the server; an SslSocket over it while the control connection is secured.
+		private INetworkSocket socket;
 		private readonly byte[] receiveBuffer = new byte[4096];
 		// Bytes received that do not yet make up a whole reply.
 		private readonly MemoryStream received = new MemoryStream();
@@ -158,16 +159,23 @@ namespace NorraTix.Net
 		}
 
 		/// <summary>
-		/// TLS on the control connection (FTPS) is not written yet.
+		/// Secures the control connection with TLS: after AUTH, or first thing in implicit mode.
 		/// </summary>
 		public void SecureConnection(SslOptions options)
 		{
-			throw new NotSupportedException("TLS/SSL connections are not supported yet.");
+			SslSocket secure = new SslSocket(socket, options);
+			secure.Authenticate();
+			socket = secure;
 		}
 
+		/// <summary>
+		/// Ends TLS on the control connection after CCC; the commands go on in plain text.
+		/// </summary>
 		public void UnsecureConnection()
 		{
-			throw new NotSupportedException("TLS/SSL connections are not supported yet.");
+			SslSocket secure = GetSslSocket();
+			secure.Close();
+			socket = secure.GetInnerSocket();
 		}
 
 		public void Dispose()

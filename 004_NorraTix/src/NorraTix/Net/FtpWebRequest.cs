@@ -232,7 +232,7 @@ namespace NorraTix.Net
 
         // The connection is created and events are wired under the lock, so a concurrent call sees
         // ftp as non-null and fails.
-        ftp = new Ftp();
+        ftp = CreateFtp();
         ftp.CommandResponse += OnCommandResponse;
         ftp.Progress += OnProgress;
         ftp.StateChanged += OnStateChanged;
@@ -292,7 +292,7 @@ namespace NorraTix.Net
         if(method != VerbType.Download)
           throw new ProtocolViolationException("Cannot send data with this verb-type.");
 
-        ftp = new Ftp();
+        ftp = CreateFtp();
         ftp.CommandResponse += OnCommandResponse;
         ftp.Progress += OnProgress;
         ftp.StateChanged += OnStateChanged;

@@ -1,11 +1,12 @@
 using System;
+using System.Net.Security;
 using System.Runtime.Serialization;
+using System.Security.Cryptography.X509Certificates;
 using NorraTix.Security;
 
-// FTPS (TLS on the control and data connections) is written by its own issue. Until then these are
-// the TLS types that the plain FTP path is compiled against: SslOptions holds its settings, while
-// SslSocket has no implementation yet, so FtpConnection.SecureConnection and
-// FtpDataStream.SecureDataConnection refuse with NotSupportedException.
+// The TLS types of FTPS: the settings of one secured connection (SslOptions), the raising of the
+// Ftp object's certificate events, and the failure of a handshake. SslSocket (SslSocket.cs) does
+// the TLS itself over the framework's SslStream.
 namespace NorraTix.Net
 {
 	/// <summary>
@@ -20,6 +21,11 @@ namespace NorraTix.Net
 		Implicit = 2
 	}
 
+	/// <summary>
+	/// How an SslSocket treats the end of its TLS session (CCC): AllowNotDisposableData keeps the
+	/// connection below open when the TLS session is closed, for plain data to follow;
+	/// AllowTrustedData reads what arrives in clear text after the server has ended the session.
+	/// </summary>
 	[Flags]
 	internal enum SslOptionFlags
 	{
@@ -37,7 +43,9 @@ namespace NorraTix.Net
 	/// <summary>
 	/// The TLS settings of one connection: the host name that the server certificate is checked
 	/// against (HostName and the target host are the same value), the option flags and the
-	/// certificate handlers.
+	/// certificate handlers. The data connections of a session use the settings of its control
+	/// connection, so they take the server certificate accepted there and the client certificate
+	/// given there without asking again.
 	/// </summary>
 	public class SslOptions
 	{
@@ -46,6 +54,8 @@ namespace NorraTix.Net
 		private CertificateStatus certificateStatus;
 		private CertificateRequiredAdapter certificateRequiredHandler;
 		private CertificateReceivedAdapter certificateReceivedHandler;
+		private X509Certificate acceptedCertificate;
+		private X509Certificate clientCertificate;
 
 		public string HostName
 		{
@@ -78,6 +88,9 @@ namespace NorraTix.Net
 			flags = value;
 		}
 
+		/// <summary>
+		/// Whether the last server certificate checked with these options was accepted.
+		/// </summary>
 		internal CertificateStatus GetCertificateStatus()
 		{
 			return certificateStatus;
@@ -92,28 +105,56 @@ namespace NorraTix.Net
 		{
 			certificateReceivedHandler = handler;
 		}
-	}
-
-	/// <summary>
-	/// A TLS connection over an INetworkSocket.
-	/// </summary>
-	internal abstract class SslSocket
-	{
-		public abstract SslOptions GetOptions();
 
 		/// <summary>
-		/// The negotiated TLS session, or null before the handshake.
+		/// Decides on the server's certificate: the one already accepted is taken again; another is
+		/// accepted when the framework found no fault in it, unless the CertificateReceived handler
+		/// decides otherwise.
 		/// </summary>
-		public abstract object GetSession();
+		internal bool CheckCertificate(X509Certificate certificate, SslPolicyErrors errors)
+		{
+			// A copy: the framework's object does not outlive the handshake.
+			if (certificate != null)
+				certificate = new X509Certificate2(certificate.GetRawCertData());
+			if (certificate != null && certificate.Equals(acceptedCertificate))
+				return true;
+			CertificateReceivedEventArgs e = new CertificateReceivedEventArgs(certificate, errors);
+			if (certificateReceivedHandler != null)
+				certificateReceivedHandler.Raise(e);
+			certificateStatus = e.Accept ? CertificateStatus.Accepted : CertificateStatus.Rejected;
+			if (e.Accept)
+				acceptedCertificate = certificate;
+			return e.Accept;
+		}
+
+		/// <summary>
+		/// The client certificate for a server that asks for one: the CertificateRequired handler's
+		/// answer, or null.
+		/// </summary>
+		internal X509Certificate GetClientCertificate()
+		{
+			if (clientCertificate == null && certificateRequiredHandler != null)
+			{
+				CertificateRequiredEventArgs e = new CertificateRequiredEventArgs();
+				certificateRequiredHandler.Raise(e);
+				clientCertificate = e.Certificate;
+			}
+			return clientCertificate;
+		}
 	}
 
 	/// <summary>
-	/// Raised when a TLS handshake fails.
+	/// Raised when a TLS handshake fails. When the peer answered with something other than TLS,
+	/// GetData gives its first bytes, such as the greeting of a plain FTP server.
 	/// </summary>
 	[Serializable]
 	public class SecureSocketException : ReceiveResult
 	{
 		public SecureSocketException(string message, Exception innerException) : base(message, FtpExceptionStatus.SocketError, innerException)
+		{
+		}
+
+		internal SecureSocketException(string message, Exception innerException, byte[] received) : base(message, FtpExceptionStatus.SocketError, innerException, received, 0, received.Length)
 		{
 		}
 
@@ -170,12 +211,32 @@ namespace NorraTix.Security
 	public delegate void CertificateRequiredEventHandler(object sender, CertificateRequiredEventArgs e);
 
 	/// <summary>
-	/// Data for the CertificateReceived event: a handler sets Accept to trust the server's
-	/// certificate.
+	/// Data for the CertificateReceived event: the server's certificate and what the framework's
+	/// check found wrong with it. Accept starts true when nothing was; a handler sets it to trust
+	/// the certificate or to refuse it, which ends the connection.
 	/// </summary>
 	public class CertificateReceivedEventArgs : EventArgs
 	{
+		private readonly X509Certificate certificate;
+		private readonly SslPolicyErrors errors;
 		private bool accept;
+
+		public CertificateReceivedEventArgs(X509Certificate certificate, SslPolicyErrors errors)
+		{
+			this.certificate = certificate;
+			this.errors = errors;
+			accept = errors == SslPolicyErrors.None;
+		}
+
+		public X509Certificate Certificate
+		{
+			get { return certificate; }
+		}
+
+		public SslPolicyErrors Errors
+		{
+			get { return errors; }
+		}
 
 		public bool Accept
 		{
@@ -185,9 +246,17 @@ namespace NorraTix.Security
 	}
 
 	/// <summary>
-	/// Data for the CertificateRequired event, raised when the server asks for a client certificate.
+	/// Data for the CertificateRequired event, raised when the server asks for a client certificate:
+	/// a handler sets Certificate (with its private key), or leaves it null to go without one.
 	/// </summary>
 	public class CertificateRequiredEventArgs : EventArgs
 	{
+		private X509Certificate certificate;
+
+		public X509Certificate Certificate
+		{
+			get { return certificate; }
+			set { certificate = value; }
+		}
 	}
 }
