@@ -130,16 +130,19 @@ namespace NorraTix.Tests
                 Assert.Throws<InvalidOperationException>(() => s.Ftp.ClearCommandChannel());
         }
 
-        // The same FTPS session through a SOCKS5 proxy (microsocks) and an HTTP CONNECT proxy
-        // (tinyproxy): the control connection ends at the proxy.
+        // The same FTPS session through a SOCKS5 proxy (microsocks), an HTTP CONNECT proxy
+        // (tinyproxy) and, in active mode (the data connections bound at the proxy), through a
+        // SOCKS4 proxy (danted): the control connection ends at the proxy.
         [Theory]
-        [InlineData(FtpProxyType.Socks5, "TEST_SOCKS5_PORT", 21080)]
-        [InlineData(FtpProxyType.HttpConnect, "TEST_HTTP_PROXY_PORT", 23128)]
-        public void FtpsRunsThroughProxies(FtpProxyType type, string portVariable, int defaultPort)
+        [InlineData(FtpProxyType.Socks5, "TEST_SOCKS5_PORT", 21080, true)]
+        [InlineData(FtpProxyType.HttpConnect, "TEST_HTTP_PROXY_PORT", 23128, true)]
+        [InlineData(FtpProxyType.Socks4, "TEST_SOCKS4_PORT", 21082, false)]
+        public void FtpsRunsThroughProxies(FtpProxyType type, string portVariable, int defaultPort, bool passive)
         {
             int proxyPort = int.Parse(Environment.GetEnvironmentVariable(portVariable) ?? defaultPort.ToString());
             using (var s = new FtpServer(ftp =>
             {
+                ftp.Passive = passive;
                 ftp.Proxy = new FtpProxy(type, "127.0.0.1", proxyPort);
                 ftp.Connect("127.0.0.1", FtpServer.Port, SecurityMode.Explicit);
             }))
