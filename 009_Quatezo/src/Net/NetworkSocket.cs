@@ -6,13 +6,18 @@ using System.Runtime.Remoting.Messaging;
 namespace Quatezo.Net
 {
 	/// <summary>
-	/// A plain TCP connection, made by WebProxyEx when no proxy is used.
+	/// A plain TCP connection, made by WebProxyEx when no proxy is used; ProxySocket builds on it.
 	/// </summary>
 	internal class NetworkSocket : INetworkSocket
 	{
 		private Socket _socket;
 		private Socket _listener;
 		private int _timeout = 60000;
+
+		/// <summary>
+		/// The local ports that Listen takes.
+		/// </summary>
+		internal DefaultSettings LocalPorts = DefaultSettings.Default;
 
 		public NetworkSocket()
 		{
@@ -42,7 +47,7 @@ namespace Quatezo.Net
 			get { return _socket != null && _socket.Connected; }
 		}
 
-		public INetworkSocketFactory Factory
+		public virtual INetworkSocketFactory Factory
 		{
 			get { return new WebProxyEx(); }
 		}
@@ -71,9 +76,17 @@ namespace Quatezo.Net
 			}
 		}
 
-		public void Connect(EndPoint remoteEP)
+		public virtual void Connect(EndPoint remoteEP)
 		{
-			var socket = new Socket(remoteEP.AddressFamily, SocketType.Stream, ProtocolType.Tcp);
+			ConnectDirect(remoteEP);
+		}
+
+		/// <summary>
+		/// Opens the TCP connection itself, to the host or to a proxy server.
+		/// </summary>
+		protected void ConnectDirect(EndPoint remoteEP)
+		{
+			var socket = NewSocket(remoteEP.AddressFamily);
 			try
 			{
 				IAsyncResult ar = socket.BeginConnect(remoteEP, null, null);
@@ -91,7 +104,12 @@ namespace Quatezo.Net
 			Timeout = _timeout;
 		}
 
-		public void Connect(string serverName, int serverPort)
+		protected virtual Socket NewSocket(AddressFamily family)
+		{
+			return new Socket(family, SocketType.Stream, ProtocolType.Tcp);
+		}
+
+		public virtual void Connect(string serverName, int serverPort)
 		{
 			IPAddress address;
 			if (!IPAddress.TryParse(serverName, out address))
@@ -99,19 +117,19 @@ namespace Quatezo.Net
 			Connect(new IPEndPoint(address, serverPort));
 		}
 
-		public IAsyncResult BeginConnect(EndPoint remoteEP, AsyncCallback callback, object state)
+		public virtual IAsyncResult BeginConnect(EndPoint remoteEP, AsyncCallback callback, object state)
 		{
 			Action<EndPoint> connect = Connect;
 			return connect.BeginInvoke(remoteEP, callback, state);
 		}
 
-		public IAsyncResult BeginConnect(string serverName, int serverPort, AsyncCallback callback, object state)
+		public virtual IAsyncResult BeginConnect(string serverName, int serverPort, AsyncCallback callback, object state)
 		{
 			Action<string, int> connect = Connect;
 			return connect.BeginInvoke(serverName, serverPort, callback, state);
 		}
 
-		public void EndConnect(IAsyncResult asyncResult)
+		public virtual void EndConnect(IAsyncResult asyncResult)
 		{
 			var call = ((AsyncResult)asyncResult).AsyncDelegate;
 			var byEndPoint = call as Action<EndPoint>;
@@ -121,11 +139,11 @@ namespace Quatezo.Net
 				((Action<string, int>)call).EndInvoke(asyncResult);
 		}
 
-		public EndPoint Listen(INetworkSocket controlSocket)
+		public virtual EndPoint Listen(INetworkSocket controlSocket)
 		{
 			var local = (IPEndPoint)controlSocket.LocalEndPoint;
 			_listener = new Socket(local.AddressFamily, SocketType.Stream, ProtocolType.Tcp);
-			_listener.Bind(new IPEndPoint(local.Address, 0));
+			LocalPorts.Bind(_listener, local.Address);
 			_listener.Listen(1);
 			return _listener.LocalEndPoint;
 		}
@@ -141,17 +159,17 @@ namespace Quatezo.Net
 			return ((Func<INetworkSocket, EndPoint>)((AsyncResult)asyncResult).AsyncDelegate).EndInvoke(asyncResult);
 		}
 
-		public INetworkSocket Accept()
+		public virtual INetworkSocket Accept()
 		{
 			return EndAccept(BeginAccept(null, null));
 		}
 
-		public IAsyncResult BeginAccept(AsyncCallback callback, object state)
+		public virtual IAsyncResult BeginAccept(AsyncCallback callback, object state)
 		{
 			return _listener.BeginAccept(callback, state);
 		}
 
-		public INetworkSocket EndAccept(IAsyncResult asyncResult)
+		public virtual INetworkSocket EndAccept(IAsyncResult asyncResult)
 		{
 			var accepted = new NetworkSocket(_listener.EndAccept(asyncResult));
 			_listener.Close();

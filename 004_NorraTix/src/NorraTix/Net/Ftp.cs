@@ -5,7 +5,9 @@ using System.Security;
 using System.Security.Authentication;
 using System.Security.Cryptography.X509Certificates;
 using System.Text;
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
+using Quatezo.Net;
 using NorraTix.Net;
 using NorraTix.Security;
 
@@ -40,7 +42,7 @@ namespace NorraTix.Net
 		private String password;
 		private Byte[] downloadBuffer;
 		private Byte[] blockBuffer;
-		private AsyncOperation asyncOperation;
+		private AsyncResultEx asyncOperation;
 		private Verbosity dataChannel;
 		private ConnectionPhase pretSupport;
 		private Verbosity dataSocket;

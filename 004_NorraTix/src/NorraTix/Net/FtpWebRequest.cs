@@ -4,7 +4,9 @@ using System.IO;
 using System.Net;
 using System.Threading;
 
-using NorraTix.IO;
+using Quatezo;
+using Quatezo.IO;
+using Quatezo.Net;
 using NorraTix.Net;
 
 namespace NorraTix.Net
@@ -12,7 +14,7 @@ namespace NorraTix.Net
   /// <summary>Provides extensible Internet FTP support.</summary>
   public partial class FtpWebRequest : WebRequest
   {
-    private AsyncOperation asyncResult;
+    private AsyncResultEx asyncResult;
     private string contentType;
     private NetworkCredential credentials;
     private Ftp ftp;
@@ -21,7 +23,7 @@ namespace NorraTix.Net
     private IWebProxy proxy;
     private SecurityMode security;
     private int timeout;
-    private static readonly IWebRequestCreate s_creator = new RequestFactory();
+    private static readonly IWebRequestCreate s_creator = new FtpWebRequestCreator();
     private readonly Uri requestUri;
 
 
@@ -98,7 +100,7 @@ namespace NorraTix.Net
 
       // asyncResult is assigned outside the lock. Two concurrent Begin calls could both pass the
       // check above.
-      asyncResult = new AsyncOperation(this, FtpMethodCache.GetRequestStreamMethod, callback, state, new object[0]);
+      asyncResult = new AsyncResultEx(this, FtpMethodCache.GetRequestStreamMethod, callback, state, new object[0]);
       asyncResult.Start();
       return asyncResult;
     }
@@ -112,7 +114,7 @@ namespace NorraTix.Net
           throw new InvalidOperationException("Previous operation has not finished yet.");
       }
 
-      asyncResult = new AsyncOperation(this, FtpMethodCache.GetResponseMethod, callback, state, new object[0]);
+      asyncResult = new AsyncResultEx(this, FtpMethodCache.GetResponseMethod, callback, state, new object[0]);
       asyncResult.Start();
       return asyncResult;
     }
@@ -164,12 +166,12 @@ namespace NorraTix.Net
     /// <summary>Ends an asynchronous request for a Stream object to use to write data.</summary>
     public override Stream EndGetRequestStream(IAsyncResult asyncResult)
     {
-      AsyncOperation res = asyncResult as AsyncOperation;
+      AsyncResultEx res = asyncResult as AsyncResultEx;
       if(res == null || this.asyncResult != res)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
       // EndInvoke can return an Exception instead of throwing one, so the result is checked below.
-      object result = res.EndInvoke(this, FtpMethodCache.GetRequestStreamMethod);
+      object result = res.Finish(this, FtpMethodCache.GetRequestStreamMethod);
 
       // Both fields are cleared before any error is rethrown, so the request can start another
       // operation afterwards.
@@ -193,11 +195,11 @@ namespace NorraTix.Net
     /// <summary>Returns a response from an Internet FTP resource.</summary>
     public override WebResponse EndGetResponse(IAsyncResult asyncResult)
     {
-      AsyncOperation res = asyncResult as AsyncOperation;
+      AsyncResultEx res = asyncResult as AsyncResultEx;
       if(res == null || this.asyncResult != res)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
-      object result = res.EndInvoke(this, FtpMethodCache.GetResponseMethod);
+      object result = res.Finish(this, FtpMethodCache.GetResponseMethod);
 
       lock(this)
       {
@@ -230,7 +232,7 @@ namespace NorraTix.Net
 
         // The connection is created and events are wired under the lock, so a concurrent call sees
         // ftp as non-null and fails.
-        ftp = new Ftp();
+        ftp = CreateFtp();
         ftp.CommandResponse += OnCommandResponse;
         ftp.Progress += OnProgress;
         ftp.StateChanged += OnStateChanged;
@@ -290,7 +292,7 @@ namespace NorraTix.Net
         if(method != VerbType.Download)
           throw new ProtocolViolationException("Cannot send data with this verb-type.");
 
-        ftp = new Ftp();
+        ftp = CreateFtp();
         ftp.CommandResponse += OnCommandResponse;
         ftp.Progress += OnProgress;
         ftp.StateChanged += OnStateChanged;
