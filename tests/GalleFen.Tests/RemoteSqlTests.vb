@@ -11,8 +11,7 @@ Public Class RemoteSqlTests
     Const Database As String = "GalleFen"
 
     Public Sub New()
-        CreateDatabase(Database,
-            $"INSERT INTO AcUser VALUES ('demo', '{Token("secret")}')",
+        CreateDatabase(Database, "demo", Token("secret"),
             "CREATE TABLE Item (Code TEXT, Price REAL, Day TEXT, At TEXT, Note TEXT)",
             "INSERT INTO Item VALUES ('A1', 2.5, '2024-01-31', NULL, 'first'), ('B2', 10, '2024-02-01', NULL, 'second')")
         SmartIMSSocket.Instance.InitSocketInstance("http", "127.0.0.1", CStr(Port))

@@ -9,19 +9,19 @@ Public Class ConnectionTests
 
     <Fact>
     Public Sub DoUploadSalesLogsInAndReachesUploadDataToServer()
-        CreateDatabase("TouchPOS", "INSERT INTO AcUser VALUES ('SMART', '<password>')")
+        CreateDatabase("TouchPOS", "SMART", "<password>")
         Dim connection = SmartClientSocketConLib.ResetInstance(Url, "SmartIMSClientSocketService")
         connection.DoUploadSales()
-        Assert.Equal(1L, Query("TouchPOS", "SELECT COUNT(*) FROM AcUploadLog WHERE UserID = 'SMART'"))
+        Assert.Equal(1L, Query("TouchPOS", "SELECT COUNT(*) FROM AcUploadLog WHERE UserID = @user", "SMART"))
 
-        Query("TouchPOS", "UPDATE AcUser SET Password = 'changed'")
+        Query("TouchPOS", "UPDATE AcUser SET Password = @password", password:="changed")
         connection.DoUploadSales()
         Assert.Equal(1L, Query("TouchPOS", "SELECT COUNT(*) FROM AcUploadLog"))
     End Sub
 
     <Fact>
     Public Sub GeneratedProxiesCarryCallsSyncAndAsync()
-        CreateDatabase("Proxies", "INSERT INTO AcUser VALUES ('clerk', 'pw')", "CREATE TABLE T (N INTEGER)")
+        CreateDatabase("Proxies", "clerk", "pw", "CREATE TABLE T (N INTEGER)")
         Dim message As New BinMessage With {.UseCompression = True}
         Dim channel As New IpHttpClientChannel With {.TargetUrl = Url}
         Dim login As SmartIMSClientSocketLibrary.ISmartMultiDBLoginService = SmartIMSLibrary.CoSmartMultiDBLoginService.Create(message, channel)

@@ -10,19 +10,25 @@ Public Module SmartIMSTestServer
         Return Path.Combine(Environment.GetEnvironmentVariable("TEST_SMARTIMS_DATA"), connectionName & ".s3db")
     End Function
 
-    ' Makes the connection's database afresh with an AcUser table and runs the statements on it.
-    Public Sub CreateDatabase(connectionName As String, ParamArray statements As String())
+    ' Makes the connection's database afresh with an AcUser table holding the user, and runs the
+    ' statements on it.
+    Public Sub CreateDatabase(connectionName As String, user As String, password As String, ParamArray statements As String())
         File.Delete(DatabaseFile(connectionName))
-        For Each statement In {"CREATE TABLE AcUser (UserID TEXT PRIMARY KEY, Password TEXT)"}.Concat(statements)
+        Query(connectionName, "CREATE TABLE AcUser (UserID TEXT PRIMARY KEY, Password TEXT)")
+        Query(connectionName, "INSERT INTO AcUser VALUES (@user, @password)", user, password)
+        For Each statement In statements
             Query(connectionName, statement)
         Next
     End Sub
 
-    ' Runs one statement on the connection's database and returns the first value it gives.
-    Public Function Query(connectionName As String, sql As String) As Object
+    ' Runs one statement on the connection's database, with its values as the parameters @user
+    ' and @password, and returns the first value it gives.
+    Public Function Query(connectionName As String, sql As String, Optional user As String = Nothing, Optional password As String = Nothing) As Object
         Using connection As New SqliteConnection($"Data Source={DatabaseFile(connectionName)};Version=3;")
             connection.Open()
             Using command As New SqliteCommand(sql, connection)
+                command.Parameters.AddWithValue("@user", user)
+                command.Parameters.AddWithValue("@password", password)
                 Return command.ExecuteScalar()
             End Using
         End Using
