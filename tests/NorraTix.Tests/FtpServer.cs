@@ -15,6 +15,8 @@ namespace NorraTix.Tests
     public sealed class FtpServer : IDisposable
     {
         public static readonly int Port = int.Parse(Environment.GetEnvironmentVariable("TEST_FTP_PORT") ?? "20021");
+        // The test ProFTPD (tests/servers/proftpd.sh), for MODE Z and CCC.
+        public static readonly int ProftpdPort = int.Parse(Environment.GetEnvironmentVariable("TEST_PROFTPD_PORT") ?? "22121");
         public static readonly string User = Environment.GetEnvironmentVariable("TEST_USER") ?? "qztest";
         public static readonly string Password = Environment.GetEnvironmentVariable("TEST_PASSWORD") ?? "Qz-test-pass-1";
         static readonly string Home = Environment.GetEnvironmentVariable("TEST_HOME") ?? "/home/" + User;

@@ -130,6 +130,27 @@ namespace NorraTix.Tests
                 Assert.Throws<InvalidOperationException>(() => s.Ftp.ClearCommandChannel());
         }
 
+        // ProFTPD (mod_tls) answers CCC: the control connection goes on in plain text after an
+        // explicit FTPS login, while the data connections stay protected.
+        [Fact]
+        public void ClearCommandChannelGoesOnInPlainTextWithProtectedData()
+        {
+            List<string> commands = null;
+            using (var s = new FtpServer(ftp =>
+            {
+                commands = Commands(ftp);
+                ftp.Connect("127.0.0.1", FtpServer.ProftpdPort, SecurityMode.Explicit);
+            }))
+            {
+                Assert.True(s.Ftp.IsConnectionSecured);
+                s.Ftp.ClearCommandChannel();
+                Assert.False(s.Ftp.IsConnectionSecured);
+                Transfer(s);
+                Assert.InRange(commands.IndexOf("PROT P"), 0, commands.IndexOf("CCC"));
+                Assert.DoesNotContain("PROT C", commands);
+            }
+        }
+
         // The same FTPS session through a SOCKS5 proxy (microsocks), an HTTP CONNECT proxy
         // (tinyproxy) and, in active mode (the data connections bound at the proxy), through a
         // SOCKS4 proxy (danted): the control connection ends at the proxy.

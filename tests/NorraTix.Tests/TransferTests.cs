@@ -120,6 +120,40 @@ namespace NorraTix.Tests
                 Assert.DoesNotContain(commands, c => c.StartsWith("MODE"));
             }
         }
+
+        // ProFTPD offers MODE Z (mod_deflate): the session switches to it, the data goes
+        // compressed both ways, in whole files and in the transfer streams, and arrives whole.
+        // The data compress about 3:1: ProFTPD 1.3.8 stores an upload wrongly once a read of it
+        // inflates to more than some 128 KB (a repeating pattern, 100:1, breaks at 131243).
+        [Fact]
+        public void CompressedModeTransfersThroughModeZWhereTheServerOffersIt()
+        {
+            using (var s = new FtpServer(ftp => ftp.Connect("127.0.0.1", FtpServer.ProftpdPort)))
+            {
+                var log = new System.Collections.Generic.List<string>();
+                s.Ftp.CommandResponse += (sender, e) => log.Add(e.Command ?? e.Response);
+                s.Ftp.TransferMode = FtpTransferMode.ZlibCompressed;
+                var random = new System.Random(1);
+                byte[] data = new byte[300000];
+                for (int i = 0; i < data.Length; i++)
+                    data[i] = (byte)('a' + random.Next(4));
+                Assert.Equal(data.Length, s.Ftp.UploadFile(new MemoryStream(data), s.Dir + "/z.bin", 0, -1));
+                Assert.Equal(data, File.ReadAllBytes(s.Local("z.bin")));
+                var back = new MemoryStream();
+                Assert.Equal(data.Length, s.Ftp.DownloadFile(s.Dir + "/z.bin", back, 0));
+                Assert.Equal(data, back.ToArray());
+                using (Stream upload = s.Ftp.GetUploadStream(s.Dir + "/w.bin"))
+                    upload.Write(data, 0, data.Length);
+                Assert.Equal(data, File.ReadAllBytes(s.Local("w.bin")));
+                back = new MemoryStream();
+                using (Stream download = s.Ftp.GetDownloadStream(s.Dir + "/w.bin"))
+                    download.CopyTo(back);
+                Assert.Equal(data, back.ToArray());
+                int mode = log.IndexOf("MODE Z");
+                Assert.StartsWith("200 ", log[mode + 1]);
+                Assert.Equal(1, log.FindAll(line => line.StartsWith("MODE")).Count);
+            }
+        }
     }
 
     static class Bytes
