@@ -126,11 +126,13 @@ static class Program
         using (var command = Command(session, sql))
         using (var reader = command.ExecuteReader())
         {
-            for (int i = 0; i < reader.FieldCount; i++) table.Columns.Add(reader.GetName(i), reader.GetFieldType(i));
+            // Mono.Data.Sqlite reads a declared REAL as float; SQLite stores it as a double.
+            for (int i = 0; i < reader.FieldCount; i++) table.Columns.Add(reader.GetName(i), reader.GetFieldType(i) == typeof(float) ? typeof(double) : reader.GetFieldType(i));
             while ((maxRecords < 0 || table.Rows.Count < maxRecords) && reader.Read())
             {
                 var values = new object[reader.FieldCount];
                 reader.GetValues(values);
+                for (int i = 0; i < values.Length; i++) if (values[i] is float) values[i] = reader.GetDouble(i);
                 table.Rows.Add(values);
             }
         }

@@ -13,7 +13,7 @@ Public Class RemoteSqlTests
     Public Sub New()
         CreateDatabase(Database, "demo", Token("secret"),
             "CREATE TABLE Item (Code TEXT, Price REAL, Day TEXT, At TEXT, Note TEXT)",
-            "INSERT INTO Item VALUES ('A1', 2.5, '2024-01-31', NULL, 'first'), ('B2', 10, '2024-02-01', NULL, 'second')")
+            "INSERT INTO Item VALUES ('A1', 1.2, '2024-01-31', NULL, 'first'), ('B2', 10, '2024-02-01', NULL, 'second')")
         SmartIMSSocket.Instance.InitSocketInstance("http", "127.0.0.1", CStr(Port))
     End Sub
 
@@ -54,7 +54,7 @@ Public Class RemoteSqlTests
         Dim table = connection.DBGetTableFromSQL("Items", "SELECT Code, Price FROM Item ORDER BY Code", errors)
         Assert.Equal("Items", table.TableName)
         Assert.Equal({"A1", "B2"}, table.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Code"))))
-        Assert.Equal(20.0, table.Rows(1)("Price"))
+        Assert.Equal({1.2, 20.0}, table.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("Price"))))
         Assert.Single(connection.DBGetTableFromSQL("Items", "SELECT Code FROM Item", errors, 1).Rows)
         Assert.Equal(0, errors.Count)
     End Sub
