@@ -124,7 +124,7 @@ namespace Quatezo.IO
 						totalTransferred,
 						actual,
 						(FileSystem)sourceFileSystem,
-						sourceFile.FullName,
+						sourceFile == null ? null : sourceFile.FullName,
 						sourceFile,
 						this,
 						destFile.FullName,
@@ -135,8 +135,8 @@ namespace Quatezo.IO
 						source.Length,
 						fs);
 					OnProgress(progressEventArgs);
-					// A read shorter than the buffer is taken as the end of the source.
-					if(actual < readLen || length <= 0)
+					// Stops once length bytes are in; a short read is not the end of the source, only 0 is.
+					if(length <= 0)
 						break;
 				}
 			}
@@ -173,7 +173,7 @@ namespace Quatezo.IO
 						totalTransferred,
 						actual,
 						(FileSystem)sourceFileSystem,
-						sourceFile.FullName,
+						sourceFile == null ? null : sourceFile.FullName,
 						sourceFile,
 						this,
 						destFile.FullName,
@@ -181,12 +181,9 @@ namespace Quatezo.IO
 						null,
 						0,
 						0,
-						source.Length,
+						source.CanSeek ? source.Length : -1, // a GZipStream or network stream has no length
 						fs);
 					OnProgress(progressEventArgs);
-					// A chunk shorter than BufferSize ends the copy.
-					if(actual < BufferSize)
-						break;
 				}
 			}
 			finally

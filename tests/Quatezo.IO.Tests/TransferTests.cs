@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.IO.Compression;
+using System.Linq;
 using Xunit;
 
 namespace Quatezo.IO.Tests
@@ -152,6 +154,37 @@ namespace Quatezo.IO.Tests
 
             Assert.Equal(FileOperationExceptionStatus.FileAlreadyExists, x.Status);
             Assert.Equal("old", dst.Read("a.txt"));
+        }
+
+        // A MemoryStream that, like a network stream, returns less than asked on each Read.
+        sealed class ShortReadStream : MemoryStream
+        {
+            public ShortReadStream(byte[] data) : base(data) { }
+
+            public override int Read(byte[] buffer, int offset, int count)
+            {
+                return base.Read(buffer, offset, Math.Min(count, 1000));
+            }
+        }
+
+        [Fact]
+        public void WritesAStreamWholeToAFileEvenWhenItsReadsComeShort()
+        {
+            byte[] data = Enumerable.Range(0, 100000).Select(i => (byte)(i * i % 251)).ToArray();
+            var packed = new MemoryStream();
+            using (var gzip = new GZipStream(packed, CompressionMode.Compress, true))
+            {
+                gzip.Write(data, 0, data.Length);
+            }
+            packed.Position = 0;
+            long reported = 0;
+            destination.Progress += (s, e) => reported = e.BytesTransferred;
+
+            destination.TransferDataFromStreamToFile(new ShortReadStream(data), dst["plain.bin"]);
+            Assert.Equal(data, File.ReadAllBytes(dst["plain.bin"]));
+            destination.TransferDataFromStreamToFile(new GZipStream(packed, CompressionMode.Decompress), dst["unpacked.bin"]);
+            Assert.Equal(data, File.ReadAllBytes(dst["unpacked.bin"]));
+            Assert.Equal(data.Length, reported);
         }
 
         [Fact]
