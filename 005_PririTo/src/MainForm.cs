@@ -163,6 +163,7 @@ namespace PririTo
         {
             var form = new SettingsForm();
             form.ShowDialog(this);
+            form.Dispose();
             SetSchedule();
         }
 
@@ -279,6 +280,7 @@ namespace PririTo
 
             if (form.ShowDialog() == DialogResult.OK)
                 AddPath(form.PathEntry);
+            form.Dispose();
         }
 
         /// <summary>
@@ -665,6 +667,7 @@ namespace PririTo
                     SaveRemovePile();
                 }
             }
+            form.Dispose();
         }
 
         /// <summary>
@@ -682,6 +685,7 @@ namespace PririTo
                 SaveDatabase();
                 PopulatePathButtons();
             }
+            form.Dispose();
         }
 
         /// <summary>
@@ -738,6 +742,7 @@ namespace PririTo
             {
                 var settings = new SettingsForm();
                 settings.ShowDialog();
+                settings.Dispose();
             }
 
             // The ping result decides whether to connect at all. Any ping failure, such as a
@@ -1668,6 +1673,7 @@ namespace PririTo
         {
             var form = new SettingsForm(1);                         //backup tab
             form.ShowDialog(this);
+            form.Dispose();
             SetSchedule();
         }
 

@@ -237,6 +237,47 @@ namespace PririTo.Tests
             }
         }
 
+        // OK on an empty path shows a message owned by the dialog; once it is closed, the folder is
+        // typed in and OK pressed.
+        static void AnswerAfterTheMessage(string folder, List<Form> answered)
+        {
+            var timer = new Timer { Interval = 50 };
+            timer.Tick += (s, e) =>
+            {
+                var form = Application.OpenForms.OfType<FolderOptionsForm>().FirstOrDefault(f => f.Visible);
+                if (form == null || Application.OpenForms.Cast<Form>().Any(f => f.Visible && f.GetType().Name == "MessageBoxForm"))
+                    return;
+                if (answered.Contains(form))
+                {
+                    timer.Stop();
+                    FolderOptions(form, folder, "*.*", true);
+                    return;
+                }
+                answered.Add(form);
+                form.BeginInvoke((Action)(() => FolderOptions(form, "", "*.*", true)));
+            };
+            timer.Start();
+        }
+
+        [Fact]
+        public void FolderOptionsDialogsAreDisposedAfterTheirMessage()
+        {
+            using (var app = new App())
+            {
+                string folder = Path.GetDirectoryName(app.Write("docs/a.txt", "alpha"));
+                var dialogs = new List<Form>();
+                AnswerAfterTheMessage(folder, dialogs);
+                app.Click("menuAddFolderButton");
+                AnswerAfterTheMessage(folder, dialogs);
+                app.Click(0, "options");
+
+                Assert.Equal(new[] { folder }, app.List.Select(e => e.FilePath));
+                // Left undisposed, a dialog was disposed later by Mono's finalizer thread, through
+                // the message box it owned, and that ended the program.
+                Assert.Equal(2, dialogs.Count(f => f.IsDisposed));
+            }
+        }
+
         [Fact]
         public void SettingsDialogSavesTheAccount()
         {
