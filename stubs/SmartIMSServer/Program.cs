@@ -7,9 +7,11 @@
 //   CustomSQLExecuteCommand    runs the SQL there and returns the number of rows affected
 //   UploadDataToServer         records the upload in that database's AcUploadLog and acknowledges it
 // A session belongs to the client id of the message that logged in; the data calls need one.
-// Every other method is refused, and a licence method always refuses.
+// Every other method is refused, and a licence method always refuses. Given a third argument, the
+// program also stands in for SQL Server on that port (TdsServer.cs), on the same databases; both
+// turn the project's T-SQL into SQLite (TSql.cs).
 //
-//   mono SmartIMSServer.exe <port> [<data folder>]
+//   mono SmartIMSServer.exe <port> [<data folder> [<SQL Server port>]]
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -28,7 +30,7 @@ static class Program
     static readonly string[] LoginServices = { "SmartLicenseMultiDBLoginService", "SmartMultiDBLoginService" };
     static readonly string[] LicenceMethods = { "CheckLicense", "CheckUserCount", "LicenseFileEncrypt", "GetGalsaroLicenseInfo", "CheckProduct", "CheckCover" };
 
-    class Session { public string UserID, Database; }
+    internal class Session { public string UserID, Database; }
 
     static readonly Dictionary<Guid, Session> sessions = new Dictionary<Guid, Session>();
     static string dataFolder;
@@ -37,10 +39,11 @@ static class Program
     {
         if (args.Length < 1 || !int.TryParse(args[0], out int port))
         {
-            Console.Error.WriteLine("usage: SmartIMSServer.exe <port> [<data folder>]");
+            Console.Error.WriteLine("usage: SmartIMSServer.exe <port> [<data folder> [<SQL Server port>]]");
             return 2;
         }
         dataFolder = Path.GetFullPath(args.Length > 1 ? args[1] : ".");
+        if (args.Length > 2) TdsServer.Start(int.Parse(args[2]));
         var listener = new HttpListener();
         listener.Prefixes.Add($"http://127.0.0.1:{port}/");
         listener.Start();
@@ -94,12 +97,10 @@ static class Program
     static void Login(BinMessage request, BinMessage reply)
     {
         string user = request.ReadUtf8String("aUserID"), password = request.ReadUtf8String("aPassword");
-        string connection = request.ReadUtf8String("aConnectionName") ?? "";
-        string database = Path.Combine(dataFolder, connection + ".s3db");
-        bool known = connection != "" && Path.GetFileName(connection) == connection && File.Exists(database);
+        string database = DatabaseFile(request.ReadUtf8String("aConnectionName") ?? "");
         UserInfo info = null;
         sessions.Remove(request.ClientID);
-        if (known)
+        if (database != null)
         {
             var session = new Session { UserID = user, Database = database };
             using (var command = Command(session, "SELECT Password FROM AcUser WHERE UserID = @user COLLATE NOCASE"))
@@ -159,12 +160,19 @@ static class Program
         throw new UnauthorizedAccessException("Not logged in: call Login first.");
     }
 
+    // The database that a name names, <data folder>/<name>.s3db, or null when there is none.
+    internal static string DatabaseFile(string name)
+    {
+        string database = Path.Combine(dataFolder, name + ".s3db");
+        return name != "" && Path.GetFileName(name) == name && File.Exists(database) ? database : null;
+    }
+
     // The command owns its connection and closes it when disposed.
-    static SqliteCommand Command(Session session, string sql)
+    internal static SqliteCommand Command(Session session, string sql)
     {
         var connection = new SqliteConnection($"Data Source={session.Database};Version=3;");
         connection.Open();
-        var command = new SqliteCommand(sql, connection);
+        var command = new SqliteCommand(TSql.ToSqlite(sql), connection);
         command.Disposed += (sender, e) => connection.Dispose();
         return command;
     }
