@@ -45,7 +45,7 @@ namespace Quatezo.Net
 			var serverChallenge = new byte[8];
 			Array.Copy(challenge, 24, serverChallenge, 0, 8);
 			byte[] targetInfo = new byte[0];
-			if (challenge.Length >= 48)
+			if (challenge.Length >= 48 && (BitConverter.ToUInt32(challenge, 20) & 0x00800000) != 0)
 			{
 				targetInfo = new byte[BitConverter.ToUInt16(challenge, 40)];
 				Array.Copy(challenge, BitConverter.ToInt32(challenge, 44), targetInfo, 0, targetInfo.Length);
