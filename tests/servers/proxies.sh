@@ -5,12 +5,16 @@
 # - OpenSSH's dynamic forwarding (ssh -D, SOCKS4A; danted takes a SOCKS4A request's 0.0.0.1 for
 #   an address) at PORT_BASE+1083, through the test sshd, started as soon as that answers;
 # - tinyproxy (HTTP CONNECT, every port allowed) at PORT_BASE+3128, and with Basic
-#   authentication at PORT_BASE+3129.
+#   authentication at PORT_BASE+3129;
+# - squid (HTTP CONNECT to every port) with NTLM authentication at PORT_BASE+3130; its helper
+#   ntlm_fake_auth takes any user and password.
 # Exports TEST_SOCKS5_PORT, TEST_SOCKS5_AUTH_PORT, TEST_SOCKS4_PORT, TEST_SOCKS4A_PORT,
-# TEST_HTTP_PROXY_PORT, TEST_HTTP_PROXY_AUTH_PORT, TEST_PROXY_USER and TEST_PROXY_PASSWORD.
+# TEST_HTTP_PROXY_PORT, TEST_HTTP_PROXY_AUTH_PORT, TEST_HTTP_PROXY_NTLM_PORT, TEST_PROXY_USER and
+# TEST_PROXY_PASSWORD.
 export TEST_SOCKS5_PORT=$((PORT_BASE + 1080)) TEST_SOCKS5_AUTH_PORT=$((PORT_BASE + 1081))
 export TEST_SOCKS4_PORT=$((PORT_BASE + 1082)) TEST_SOCKS4A_PORT=$((PORT_BASE + 1083))
 export TEST_HTTP_PROXY_PORT=$((PORT_BASE + 3128)) TEST_HTTP_PROXY_AUTH_PORT=$((PORT_BASE + 3129))
+export TEST_HTTP_PROXY_NTLM_PORT=$((PORT_BASE + 3130))
 export TEST_PROXY_USER=qzproxy TEST_PROXY_PASSWORD=Qz-proxy-pass-1
 proxy_dir=$(mktemp -d /tmp/qz-proxies.XXXXXX) || return 1
 chmod 777 "$proxy_dir"
@@ -73,7 +77,23 @@ CONFIG
   server_pids="$server_pids $!"
 done
 
-for port in $TEST_SOCKS5_PORT $TEST_SOCKS5_AUTH_PORT $TEST_SOCKS4_PORT $TEST_HTTP_PROXY_PORT $TEST_HTTP_PROXY_AUTH_PORT; do
+cat > "$proxy_dir/squid.conf" <<CONFIG
+http_port 127.0.0.1:$TEST_HTTP_PROXY_NTLM_PORT
+pid_filename $proxy_dir/squid.pid
+access_log stdio:$proxy_dir/squid-access.log
+cache_log $proxy_dir/squid-cache.log
+cache deny all
+shutdown_lifetime 0 seconds
+auth_param ntlm program /usr/lib/squid/ntlm_fake_auth
+auth_param ntlm children 2
+acl authed proxy_auth REQUIRED
+http_access allow authed
+http_access deny all
+CONFIG
+squid -N -f "$proxy_dir/squid.conf" >"$proxy_dir/squid.log" 2>&1 &
+server_pids="$server_pids $!"
+
+for port in $TEST_SOCKS5_PORT $TEST_SOCKS5_AUTH_PORT $TEST_SOCKS4_PORT $TEST_HTTP_PROXY_PORT $TEST_HTTP_PROXY_AUTH_PORT $TEST_HTTP_PROXY_NTLM_PORT; do
   for _ in $(seq 50); do
     (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null && break
     sleep 0.1
