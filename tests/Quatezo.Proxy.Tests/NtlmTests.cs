@@ -4,8 +4,9 @@ using Xunit;
 
 namespace Quatezo.Net.Tests
 {
-    // No proxy server here answers NTLM, so its responses are checked against the example
-    // values of the NTLM specification (MS-NLMP 4.2.4: NTLMv2 authentication).
+    // squid's ntlm_fake_auth (tests/servers/proxies.sh) takes any password, so the responses are
+    // checked against the example values of the NTLM specification (MS-NLMP 4.2.4: NTLMv2
+    // authentication).
     public class NtlmTests
     {
         static byte[] Hex(string hex)

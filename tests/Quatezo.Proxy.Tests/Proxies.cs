@@ -22,9 +22,9 @@ namespace Quatezo.Net.Tests
             return port != null ? int.Parse(port) : int.Parse(Environment.GetEnvironmentVariable("PORT_BASE") ?? "20000") + offset;
         }
 
-        // The proxy server of a kind, logged in to when login is set; ssh -D (SOCKS4A) starts
-        // after the sshd, so it is waited for.
-        public static WebProxyEx Of(ProxyType type, bool login)
+        // The proxy server of a kind, logged in to when login is set (HTTP CONNECT with the
+        // method given); ssh -D (SOCKS4A) starts after the sshd, so it is waited for.
+        public static WebProxyEx Of(ProxyType type, bool login, ProxyHttpConnectAuthMethod method = ProxyHttpConnectAuthMethod.Basic)
         {
             int port;
             switch (type)
@@ -32,11 +32,11 @@ namespace Quatezo.Net.Tests
                 case ProxyType.Socks4: port = Port("TEST_SOCKS4_PORT", 1082); break;
                 case ProxyType.Socks4A: port = Port("TEST_SOCKS4A_PORT", 1083); break;
                 case ProxyType.Socks5: port = login ? Port("TEST_SOCKS5_AUTH_PORT", 1081) : Port("TEST_SOCKS5_PORT", 1080); break;
-                default: port = login ? Port("TEST_HTTP_PROXY_AUTH_PORT", 3129) : Port("TEST_HTTP_PROXY_PORT", 3128); break;
+                default: port = !login ? Port("TEST_HTTP_PROXY_PORT", 3128) : method == ProxyHttpConnectAuthMethod.Ntlm ? Port("TEST_HTTP_PROXY_NTLM_PORT", 3130) : Port("TEST_HTTP_PROXY_AUTH_PORT", 3129); break;
             }
             for (int i = 0; i < 100 && !Answers(port); i++)
                 Thread.Sleep(100);
-            return new WebProxyEx(type, ProxyHttpConnectAuthMethod.Basic, "127.0.0.1", port, login ? User : null, login ? Password : null, null);
+            return new WebProxyEx(type, method, "127.0.0.1", port, login ? User : null, login ? Password : null, null);
         }
 
         // A port that nothing listens on.

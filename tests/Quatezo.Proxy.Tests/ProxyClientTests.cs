@@ -17,20 +17,22 @@ namespace Quatezo.Net.Tests
             echo.Dispose();
         }
 
-        // Each proxy server kind, without and with a login where the server has one.
-        public static TheoryData<ProxyType, bool> Kinds = new TheoryData<ProxyType, bool>
+        // Each proxy server kind, without and with a login where the server has one, and HTTP
+        // CONNECT with each login method.
+        public static TheoryData<ProxyType, bool, ProxyHttpConnectAuthMethod> Kinds = new TheoryData<ProxyType, bool, ProxyHttpConnectAuthMethod>
         {
-            { ProxyType.Socks4, false },
-            { ProxyType.Socks4A, false },
-            { ProxyType.Socks5, false },
-            { ProxyType.Socks5, true },
-            { ProxyType.HttpConnect, false },
-            { ProxyType.HttpConnect, true },
+            { ProxyType.Socks4, false, ProxyHttpConnectAuthMethod.Basic },
+            { ProxyType.Socks4A, false, ProxyHttpConnectAuthMethod.Basic },
+            { ProxyType.Socks5, false, ProxyHttpConnectAuthMethod.Basic },
+            { ProxyType.Socks5, true, ProxyHttpConnectAuthMethod.Basic },
+            { ProxyType.HttpConnect, false, ProxyHttpConnectAuthMethod.Basic },
+            { ProxyType.HttpConnect, true, ProxyHttpConnectAuthMethod.Basic },
+            { ProxyType.HttpConnect, true, ProxyHttpConnectAuthMethod.Ntlm },
         };
 
-        static ProxyClient Client(ProxyType type, bool login)
+        static ProxyClient Client(ProxyType type, bool login, ProxyHttpConnectAuthMethod method = ProxyHttpConnectAuthMethod.Basic)
         {
-            WebProxyEx proxy = Proxies.Of(type, login);
+            WebProxyEx proxy = Proxies.Of(type, login, method);
             return new ProxyClient(proxy.ProxyType, proxy.HttpConnectAuthMethod, proxy.Server, proxy.Port, proxy.UserName, proxy.Password, null);
         }
 
@@ -49,9 +51,9 @@ namespace Quatezo.Net.Tests
         }
 
         [Theory, MemberData(nameof(Kinds))]
-        public void ConnectsByNameAndBeginsConnectingByAddressThroughEachProxy(ProxyType type, bool login)
+        public void ConnectsByNameAndBeginsConnectingByAddressThroughEachProxy(ProxyType type, bool login, ProxyHttpConnectAuthMethod method)
         {
-            using (ProxyClient client = Client(type, login))
+            using (ProxyClient client = Client(type, login, method))
             {
                 client.Connect("localhost", echo.Port);
                 Exchange(client, "by name through " + type);

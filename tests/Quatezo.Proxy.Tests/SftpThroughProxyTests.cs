@@ -8,10 +8,10 @@ namespace Quatezo.Net.Tests
     {
         // SOCKS4A is asked for by name, so that the proxy server resolves it.
         [Theory, MemberData(nameof(ProxyClientTests.Kinds), MemberType = typeof(ProxyClientTests))]
-        public void AnSftpSessionRunsThroughEachProxy(ProxyType type, bool login)
+        public void AnSftpSessionRunsThroughEachProxy(ProxyType type, bool login, ProxyHttpConnectAuthMethod method)
         {
             var sftp = new Sftp();
-            sftp.Proxy = Proxies.Of(type, login);
+            sftp.Proxy = Proxies.Of(type, login, method);
             sftp.Connect(type == ProxyType.Socks4A ? "localhost" : "127.0.0.1", Proxies.SshPort);
             try
             {
