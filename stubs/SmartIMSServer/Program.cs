@@ -129,17 +129,20 @@ static class Program
         {
             // Mono.Data.Sqlite reads a declared REAL as float; SQLite stores it as a double.
             for (int i = 0; i < reader.FieldCount; i++) table.Columns.Add(reader.GetName(i), reader.GetFieldType(i) == typeof(float) ? typeof(double) : reader.GetFieldType(i));
-            while ((maxRecords < 0 || table.Rows.Count < maxRecords) && reader.Read())
-            {
-                var values = new object[reader.FieldCount];
-                reader.GetValues(values);
-                for (int i = 0; i < values.Length; i++) if (values[i] is float) values[i] = reader.GetDouble(i);
-                table.Rows.Add(values);
-            }
+            while ((maxRecords < 0 || table.Rows.Count < maxRecords) && reader.Read()) table.Rows.Add(Values(reader));
         }
         var result = new Binary();
         new Bin2DataStreamer().WriteDataTable(result, table);
         reply.Write("Result", result, typeof(Binary), StreamingFormat.Default);
+    }
+
+    // The values of the reader's row, a REAL as the double that SQLite stores.
+    internal static object[] Values(SqliteDataReader reader)
+    {
+        var values = new object[reader.FieldCount];
+        reader.GetValues(values);
+        for (int i = 0; i < values.Length; i++) if (values[i] is float) values[i] = reader.GetDouble(i);
+        return values;
     }
 
     static void Upload(Session session, BinMessage request, BinMessage reply)

@@ -209,14 +209,7 @@ static class TdsServer
     static void Rows(Mono.Data.Sqlite.SqliteDataReader reader, BinaryWriter w)
     {
         var rows = new List<object[]>();
-        while (reader.Read())
-        {
-            var values = new object[reader.FieldCount];
-            reader.GetValues(values);
-            // Mono.Data.Sqlite reads a declared REAL as float; SQLite stores it as a double.
-            for (int i = 0; i < values.Length; i++) if (values[i] is float) values[i] = reader.GetDouble(i);
-            rows.Add(values);
-        }
+        while (reader.Read()) rows.Add(Program.Values(reader));
         var kinds = Enumerable.Range(0, reader.FieldCount).Select(i =>
         {
             var types = rows.Select(row => row[i]).Where(v => !(v is DBNull)).Select(v => v.GetType()).DefaultIfEmpty(reader.GetFieldType(i)).ToList();
