@@ -170,12 +170,14 @@ static class Program
         return name != "" && Path.GetFileName(name) == name && File.Exists(database) ? database : null;
     }
 
-    // The command owns its connection and closes it when disposed.
+    // The command owns its connection and closes it when disposed. A text of white space alone runs
+    // as no statement, as on SQL Server: an unknown PRAGMA, which SQLite ignores, for it gives no
+    // columns, no rows and no error, where SQLite refuses an empty statement.
     internal static SqliteCommand Command(Session session, string sql)
     {
         var connection = new SqliteConnection($"Data Source={session.Database};Version=3;");
         connection.Open();
-        var command = new SqliteCommand(TSql.ToSqlite(sql), connection);
+        var command = new SqliteCommand(string.IsNullOrWhiteSpace(sql) ? "PRAGMA empty_batch" : TSql.ToSqlite(sql), connection);
         command.Disposed += (sender, e) => connection.Dispose();
         return command;
     }

@@ -117,7 +117,7 @@ Public Class SqlServerTests
         Assert.Contains("UNIQUE constraint failed", errors.Text)
 
         Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
-        File.WriteAllText(Path.Combine(folder, "ok.sql"), "CREATE TABLE Step (N INTEGER)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Step VALUES (1)" & vbCrLf)
+        File.WriteAllText(Path.Combine(folder, "ok.sql"), "CREATE TABLE Step (N INTEGER)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Step VALUES (1)" & vbCrLf & "GO" & vbCrLf)
         File.WriteAllText(Path.Combine(folder, "bad.sql"), "INSERT INTO NoSuchTable VALUES (1)")
         SmartUpdaterInfo.Instance.ProgramPath = Path.Combine(folder, "SmartIMSSocket.exe")
         SmartUpdaterInfo.RunUpdateScript()
