@@ -1,5 +1,5 @@
 // Stand-in for DevComponents DotNetBar (not the real library): the ribbon form, style manager,
-// ribbon control, shapes and enums that 005_PririTo uses, on plain Windows Forms. Style values
+// ribbon control, shapes and enums that PririTo uses, on plain Windows Forms. Style values
 // are kept but change nothing; the theme of the real library is not drawn.
 using System.ComponentModel;
 using System.Drawing;

@@ -1,4 +1,4 @@
-// Stand-in for the RemObjects SDK client classes that 001_GalleFen and 002_SmartIMSClientSocketConLib
+// Stand-in for the RemObjects SDK client classes that GalleFen and SmartIMSClientSocketConLib
 // call: only the members those libraries use, written from their callers, over this folder's own
 // binary message format (BinMessage) and an HTTP client channel.
 using System;

@@ -1,6 +1,6 @@
 // Replacement for the SmartIMS application server, which can't be had: a small HTTP server on
-// 127.0.0.1 that answers, in the message format of stubs/RemObjects, the calls that 001_GalleFen
-// and 002_SmartIMSClientSocketConLib make:
+// 127.0.0.1 that answers, in the message format of stubs/RemObjects, the calls that GalleFen
+// and SmartIMSClientSocketConLib make:
 //   Login / Logout             against the AcUser table (UserID, Password) of the database that
 //                              the connection name names: <data folder>/<connection name>.s3db
 //   CustomSQLGetData           runs the SQL there and returns the table "SQLResult" in a Binary
