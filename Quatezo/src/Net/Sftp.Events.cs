@@ -3,7 +3,7 @@ using System;
 namespace Quatezo.Net
 {
     /// <content>
-    /// The delegate fields behind the events that Sftp.2.cs, Sftp.3.cs and Sftp.4.cs declare.
+    /// The delegate fields behind the events that Sftp.AsyncTransfers.cs, Sftp.FileSystem.cs and Sftp.AsyncMethods.cs declare.
     /// </content>
     partial class Sftp
     {
