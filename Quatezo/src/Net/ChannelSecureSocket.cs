@@ -17,8 +17,8 @@ namespace Quatezo.Net
         /// Looked up once by reflection so the Begin/End connect pair can run the synchronous
         /// Connect overloads through AsyncResultEx.
         /// </summary>
-        private static readonly MethodInfo Connect1;
-        private static readonly MethodInfo Connect2;
+        private static readonly MethodInfo ConnectEndPoint;
+        private static readonly MethodInfo ConnectHostPort;
 
         /// <summary>
         /// new client socket
@@ -145,18 +145,14 @@ namespace Quatezo.Net
             {
                 throw new ArgumentException("Only IPEndPoint is supported at the moment.");
             }
-            object[] p = new object[] { remoteEP };
-
-            var asyncResult = new AsyncResultEx(this, Connect1, callback, state, p);
+            var asyncResult = new AsyncResultEx(this, ConnectEndPoint, callback, state, new object[] { remoteEP });
             asyncResult.Start();
             return asyncResult;
         }
 
         public virtual IAsyncResult BeginConnect(string serverName, int serverPort, AsyncCallback callback, object state)
         {
-            object[] p = new object[] { serverName, serverPort };
-
-            var asyncResult = new AsyncResultEx(this, Connect2, callback, state, p);
+            var asyncResult = new AsyncResultEx(this, ConnectHostPort, callback, state, new object[] { serverName, serverPort });
             asyncResult.Start();
             return asyncResult;
         }
@@ -207,9 +203,9 @@ namespace Quatezo.Net
 
         public virtual void EndConnect(IAsyncResult asyncResult)
         {
-            // Connect1 is passed even for calls started with the name/port overload; Finish
+            // ConnectEndPoint is passed even for calls started with the name/port overload; Finish
             // receives it along with the result object.
-            Finish(this, asyncResult, Connect1);
+            Finish(this, asyncResult, ConnectEndPoint);
         }
 
         public virtual EndPoint EndListen(IAsyncResult asyncResult)
@@ -232,13 +228,12 @@ namespace Quatezo.Net
         /// and remote flag of an SSH failure; other failures are reported as
         /// DisconnectByApplication. The original stays as the inner exception.
         /// </summary>
-        private static void Finish(object obj, IAsyncResult asyncResult, MethodInfo method)
+        private static void Finish(object owner, IAsyncResult asyncResult, MethodInfo method)
         {
             // Expects a result from this class's BeginConnect; other IAsyncResult types become
             // null here.
             var ar = asyncResult as AsyncResultEx;
-            object o = ar.Finish(obj, method);
-            var e = o as Exception;
+            var e = ar.Finish(owner, method) as Exception;
             if (e != null)
             {
                 var sshEx = e as SshException;
@@ -312,8 +307,8 @@ namespace Quatezo.Net
         {
             // The parameter type arrays must match the Connect overloads exactly, or GetMethod
             // returns null.
-            Connect1 = typeof(ChannelSecureSocket).GetMethod("Connect", new[] { typeof(EndPoint) });
-            Connect2 = typeof(ChannelSecureSocket).GetMethod("Connect", new[] { typeof(String), typeof(int) });
+            ConnectEndPoint = typeof(ChannelSecureSocket).GetMethod("Connect", new[] { typeof(EndPoint) });
+            ConnectHostPort = typeof(ChannelSecureSocket).GetMethod("Connect", new[] { typeof(String), typeof(int) });
         }
     }
 }
