@@ -173,9 +173,7 @@ namespace Quatezo.Net
 
             EnsuresClientProxySocket();
 
-            IAsyncResult asyncResult = _clientProxySocket.BeginConnect(address, port, requestCallback, state);
-
-            return asyncResult;
+            return _clientProxySocket.BeginConnect(address, port, requestCallback, state);
         }
         [HostProtection(SecurityAction.LinkDemand, ExternalThreading = true)]
         public IAsyncResult BeginConnect(IPAddress address, int port, object state)
@@ -198,9 +196,7 @@ namespace Quatezo.Net
 
             EnsuresClientProxySocket();
 
-            IAsyncResult asyncResult = _clientProxySocket.BeginConnect(host, port, requestCallback, state);
-
-            return asyncResult;
+            return _clientProxySocket.BeginConnect(host, port, requestCallback, state);
         }
         [HostProtection(SecurityAction.LinkDemand, ExternalThreading = true)]
         public IAsyncResult BeginConnect(string host, int port, object state)
@@ -221,8 +217,7 @@ namespace Quatezo.Net
 
             EnsuresClientProxySocket();
 
-            IAsyncResult asyncResult = _clientProxySocket.BeginConnect(remoteEndPoint, requestCallback, state);
-            return asyncResult;
+            return _clientProxySocket.BeginConnect(remoteEndPoint, requestCallback, state);
         }
         [HostProtection(SecurityAction.LinkDemand, ExternalThreading = true)]
         public IAsyncResult BeginConnect(IPEndPoint remoteEndPoint, object state)
@@ -276,8 +271,7 @@ namespace Quatezo.Net
             if (port < 0 || port > 65535)
                 throw new ArgumentOutOfRangeException("port");
 
-            IPEndPoint remoteEndPoint = new IPEndPoint(address, port);
-            Connect(remoteEndPoint);
+            Connect(new IPEndPoint(address, port));
         }
 
         public void Connect(string hostname, int port)
@@ -308,17 +302,17 @@ namespace Quatezo.Net
                 _clientProxySocket.Connect(hostname, port);
                 _active = true;
             }
-            catch (Exception exception2)
+            catch (Exception caught)
             {
                 // Fatal runtime errors escape immediately; other exceptions are held so the
                 // finally block rethrows them.
-                if (exception2 is ThreadAbortException == true
-                    || exception2 is StackOverflowException == true
-                    || exception2 is OutOfMemoryException == true)
+                if (caught is ThreadAbortException == true
+                    || caught is StackOverflowException == true
+                    || caught is OutOfMemoryException == true)
                 {
                     throw;
                 }
-                exception = exception2;
+                exception = caught;
             }
             finally
             {
@@ -434,7 +428,7 @@ namespace Quatezo.Net
             }
         }
 
-        internal ProxySocket CProxy
+        internal ProxySocket ClientProxySocket
         {
             get { return _clientProxySocket; }
             set { _clientProxySocket = value; }
@@ -451,7 +445,7 @@ namespace Quatezo.Net
             }
         }
 
-        #region MyWay
+        #region Socket options
         /// <summary>
         /// Before a socket exists, the stored value is returned, or 0 when the option was never
         /// set; afterwards the value is read from the live socket.
@@ -515,9 +509,9 @@ namespace Quatezo.Net
                     // Keys are expected to hold exactly two integer parts; any other format makes
                     // int.Parse or the index throw before the try block, so it is not wrapped as a
                     // ProxySocketException.
-                    string[] entrykeys = ((string)entry.Key).Split('_');
-                    SocketOptionLevel optionLevel = (SocketOptionLevel)int.Parse(entrykeys[0]);
-                    SocketOptionName optionName = (SocketOptionName)int.Parse(entrykeys[1]);
+                    string[] keyParts = ((string)entry.Key).Split('_');
+                    SocketOptionLevel optionLevel = (SocketOptionLevel)int.Parse(keyParts[0]);
+                    SocketOptionName optionName = (SocketOptionName)int.Parse(keyParts[1]);
                     try
                     {
                         // Each value is cast to its concrete type before the call so the matching
@@ -525,18 +519,15 @@ namespace Quatezo.Net
                         // LingerOption, fall through to the object overload.
                         if (entry.Value is int)
                         {
-                            int value = (int)entry.Value;
-                            socket.SetSocketOption(optionLevel, optionName, value);
+                            socket.SetSocketOption(optionLevel, optionName, (int)entry.Value);
                         }
                         else if (entry.Value is bool)
                         {
-                            bool value = (bool)entry.Value;
-                            socket.SetSocketOption(optionLevel, optionName, value);
+                            socket.SetSocketOption(optionLevel, optionName, (bool)entry.Value);
                         }
                         else if (entry.Value is byte[])
                         {
-                            byte[] value = (byte[])entry.Value;
-                            socket.SetSocketOption(optionLevel, optionName, value);
+                            socket.SetSocketOption(optionLevel, optionName, (byte[])entry.Value);
                         }
                         else
                         {
