@@ -445,7 +445,7 @@ namespace Quatezo.Net
 						if (_channels.TryGetValue(parser.ReadUInt32(), out channel))
 							channel.Dispatch(payload, parser);
 					}
-					else if (type == (byte)PckTransPacketType.SSH_MSG_SERVICE_ACCEPT || (type >= 50 && type < 80) ||
+					else if (type == (byte)PckTransPacketType.SSH_MSG_SERVICE_ACCEPT || (type >= (byte)PckTransPacketType.SSH_MSG_USERAUTH_REQUEST && type < (byte)PckTransPacketType.SSH_MSG_GLOBAL_REQUEST) ||
 						type == (byte)PckTransPacketType.SSH_MSG_REQUEST_SUCCESS || type == (byte)PckTransPacketType.SSH_MSG_REQUEST_FAILURE)
 					{
 						_replies.Enqueue(payload);
