@@ -2,7 +2,7 @@ namespace Quatezo.Net
 {
 	/// <summary>
 	/// The algorithms a session may agree on; each flag set allows the algorithms of that family
-	/// that SshCom knows (see SshCom.KexInit).
+	/// that SshCom knows (see SshCom.KexNames and SshCom.Allowed).
 	/// </summary>
 	internal class SshSecuritySettings
 	{
