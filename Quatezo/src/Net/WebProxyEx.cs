@@ -15,7 +15,7 @@ namespace Quatezo.Net
 		private string _userName;
 		private string _password;
 		private string _domain;
-		private DefaultSettings _settings = DefaultSettings.Default;
+		private DefaultSettings _localPorts = DefaultSettings.Default;
 
 		/// <summary>
 		/// A direct connection, with no proxy server.
@@ -48,13 +48,13 @@ namespace Quatezo.Net
 		/// </summary>
 		internal void ApplySettings(DefaultSettings settings)
 		{
-			_settings = settings ?? DefaultSettings.Default;
+			_localPorts = settings ?? DefaultSettings.Default;
 		}
 
 		public INetworkSocket CreateSocket()
 		{
 			NetworkSocket socket = _proxyType == ProxyType.None ? new NetworkSocket() : new ProxySocket(_proxyType, _authMethod, _server, _port, _userName, _password, _domain);
-			socket.LocalPorts = _settings;
+			socket.LocalPorts = _localPorts;
 			return socket;
 		}
 
