@@ -60,10 +60,10 @@ namespace Quatezo.Net
 		public RSAParameters GetRSAParameters()
 		{
 			SshPacketParser parser = OpenKey("ssh-rsa");
-			var p = new RSAParameters();
-			p.Exponent = parser.ReadMpint().ToUnsignedBigEndian();
-			p.Modulus = parser.ReadMpint().ToUnsignedBigEndian();
-			return p;
+			var rsa = new RSAParameters();
+			rsa.Exponent = parser.ReadMpint().ToUnsignedBigEndian();
+			rsa.Modulus = parser.ReadMpint().ToUnsignedBigEndian();
+			return rsa;
 		}
 
 		public DSAParameters GetDSAParameters()

@@ -47,20 +47,20 @@ namespace Quatezo.Net
             {
                 case SshHostKeyAlgorithm.Rsa:
                     {
-                        RSAParameters p = serverKex.GetRSAParameters();
+                        RSAParameters parameters = serverKex.GetRSAParameters();
                         // In FIPS-only mode the framework providers are used; otherwise the
                         // library's own implementations are used.
                         if (SecuritySettings.FipsAlgorithmsOnly)
                         {
                             var rsa = new RSACryptoServiceProvider();
-                            rsa.ImportParameters(p);
+                            rsa.ImportParameters(parameters);
                             result = rsa.VerifyData(hash, SHA1.Create(), signature);
                         }
                         else
                         {
                             using (var rsa = new AltRsa())
                             {
-                                rsa.ImportParameters(p);
+                                rsa.ImportParameters(parameters);
                                 result = rsa.VerifyData(hash, SHA1.Create(), signature);
                             }
                         }
@@ -69,18 +69,18 @@ namespace Quatezo.Net
 
                 case SshHostKeyAlgorithm.Dss:
                     {
-                        DSAParameters p = serverKex.GetDSAParameters();
+                        DSAParameters parameters = serverKex.GetDSAParameters();
                         if (SecuritySettings.FipsAlgorithmsOnly)
                         {
                             var dsa = new DSACryptoServiceProvider();
-                            dsa.ImportParameters(p);
+                            dsa.ImportParameters(parameters);
                             result = dsa.VerifyData(hash, signature);
                         }
                         else
                         {
                             using (var dsa = new AltDsa())
                             {
-                                dsa.ImportParameters(p);
+                                dsa.ImportParameters(parameters);
                                 result = dsa.VerifyData(hash, SHA1.Create(), signature);
                             }
                         }
