@@ -85,14 +85,12 @@ Public Class SmartCommand
         Dim stringLen As Integer
 
         Dim paramType As Char
-        Dim currChar As String
 
         stringLen = SqlString.Length
 
         Try
 
             For i = 0 To stringLen - 1
-                currChar = SqlString.Substring(i, 1)
 
                 If SqlString.Substring(i, 1) = startChar Then
                     idxStart = i
@@ -148,7 +146,6 @@ EndFind:
         Dim stringLen As Integer
 
         Dim paramType As Char
-        Dim currChar As String
         Dim FmtCriteria As String
         Dim drParamValue As DataRow()
 
@@ -158,7 +155,6 @@ EndFind:
 
         Try
             For i = 0 To stringLen - 1
-                currChar = GenCommand.Substring(i, 1)
                 If GenCommand.Substring(i, 1) = StartChar Then
                     idxStart = i
                     idxEnd = -1
@@ -386,12 +382,11 @@ ReplaceExit:
 
     End Function
     Public Function ExecuteDataTable(ByRef eRsc As EldeNixErrMsgList) As DataTable
-        Dim dtEmpty As DataTable = Nothing
         Try
             Return SmartConnectionLib.Instance.DBGetTableFromSQL("result", GenerateScript(SQL), eRsc, -1)
         Catch ex As Exception
             eRsc.Add("ExecuteDataTable Exception with message: " & ex.Message)
         End Try
-        Return dtEmpty
+        Return Nothing
     End Function
 End Class
