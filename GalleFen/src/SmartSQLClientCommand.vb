@@ -113,7 +113,6 @@ Public Class SmartSQLClientCommand
         Try
             For Ichar = 0 To scriptLength - 1
 
-                Dim sChar As String = SqlString.Substring(Ichar, 1)
                 If SqlString.Substring(Ichar, 1) = startChar Then 'start parsing 
                     posSt = Ichar
                     posEnd = -1
@@ -168,7 +167,6 @@ Public Class SmartSQLClientCommand
 
             For Ichar = 0 To scriptLength - 1
 
-                Dim sChar As String = sqlStr.Substring(Ichar, 1)
                 If sqlStr.Substring(Ichar, 1) = StartChar Then 'start parsing 
                     posSt = Ichar
                     posEnd = -1
