@@ -59,18 +59,18 @@ Public Class SmartSQLClientStock
     End Sub
 
     Public Function TestConnection() As Boolean
-        Dim flag As Boolean = False
+        Dim connected As Boolean = False
         Try
             SmartSQLClientConnection.Close()
             SmartSQLClientConnection.Open()
-            flag = True
+            connected = True
         Catch ex As Exception
-            flag = False
+            connected = False
             MessageBox.Show(ex.ToString, _
                                "Failed to connect to Database. Please ensure the input information is correct.", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
-        Return (flag)
+        Return (connected)
     End Function
 
     Public Function ExecuteNonQuery(ByVal SQL As String) As EldeNixErrMsgList
@@ -109,8 +109,7 @@ Public Class SmartSQLClientStock
         Using cmd As SqlCommand = New SqlCommand()
             cmd.Connection = SmartSQLClientConnection
 
-            Dim strQuery As String = "Select DownCounter From SysSetting NOLOCK"
-            cmd.CommandText = strQuery
+            cmd.CommandText = "Select DownCounter From SysSetting NOLOCK"
 
             Download = CType(cmd.ExecuteScalar, String)
         End Using
@@ -124,8 +123,7 @@ Public Class SmartSQLClientStock
         Using cmd As SqlCommand = New SqlCommand()
             cmd.Connection = SmartSQLClientConnection
 
-            Dim strQuery As String = "Select UpCounter From SysSetting NOLOCK"
-            cmd.CommandText = strQuery
+            cmd.CommandText = "Select UpCounter From SysSetting NOLOCK"
 
             Upload = CType(cmd.ExecuteScalar, String)
         End Using
