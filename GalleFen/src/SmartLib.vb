@@ -115,15 +115,15 @@ Public Class SmartLib
     End Function
 
     Public Shared Function ConvertBooleanToYN(ByVal bValue As Boolean) As String
-        Dim strString As String
+        Dim strYN As String
 
         If bValue Then
-            strString = "Y"
+            strYN = "Y"
         Else
-            strString = "N"
+            strYN = "N"
         End If
 
-        ConvertBooleanToYN = strString
+        ConvertBooleanToYN = strYN
     End Function
 
 
