@@ -18,13 +18,11 @@ Public Class SmartIMSSocket
     End Function
     Public Function GetServerConnectionList() As DataRow()
         Dim ldsServerList As New DataSet()
-        Dim ldrServerList() As DataRow
         ldsServerList.Clear()
         ldsServerList.ReadXml(SmartClientEmbeddedDB.Instance.DatasetFile)
         ' An empty filter keeps every row, sorted by sequence number and then by name. The file is
         ' read again on each call.
-        ldrServerList = ldsServerList.Tables("AcServerConnection").Select("", "AcServerSequenceNo, AcServerConnectionName")
-        Return ldrServerList
+        Return ldsServerList.Tables("AcServerConnection").Select("", "AcServerSequenceNo, AcServerConnectionName")
     End Function
     Public Function Login(ByVal UserID As String, ByVal Password As String, ByVal DatabaseName As String) As Boolean
         Dim lSecurity As EldeNix.Security.EldeNixSecurity = New EldeNix.Security.EldeNixSecurity(EldeNixSecureKey.SmartTripleDesKey, EldeNixSecureKey.SmartTripleDesIV)
