@@ -89,9 +89,9 @@ Public Class SmartUpdaterInfo
     ''' started next is the only one running.
     ''' </summary>
     Public Shared Sub KillSmartUpdater()
-        Dim prss As Process() = System.Diagnostics.Process.GetProcessesByName("SmartUpdater")
+        Dim updaterProcesses As Process() = System.Diagnostics.Process.GetProcessesByName("SmartUpdater")
         Dim p As New Process()
-        For Each p In prss
+        For Each p In updaterProcesses
             p.Kill()
             p.WaitForExit()
 
