@@ -60,13 +60,11 @@ Public Class EldeNixErrMsgList
         Dim bResult As Boolean
         Dim bIsNullNews As Boolean = DateBefore Is DBNull.Value
         Dim bIsNullExpiry As Boolean = DateAfter Is DBNull.Value
-        Dim bIsError As Boolean
         If bIsNullNews OrElse bIsNullExpiry Then
             'do nth
         Else
             bResult = DateAfter <= DateBefore
-            bIsError = bResult
-            If bIsError Then
+            If bResult Then
                 Me.Add("Expiry Date cannot equals to or earlier than the News Date.")
             End If
         End If
