@@ -91,15 +91,15 @@ Public Class EldeNixErrMsgList
         Dim bResult As Boolean = (o Is Nothing)
         If Not bResult Then
             bResult = True
-            Dim s As String = Convert.ToString(o).Trim()
+            Dim sValue As String = Convert.ToString(o).Trim()
             Dim i As Integer = 0
             Do While i < aValues.Length
-                Dim t As String = aValues(i)
-                Dim j As Integer = t.IndexOf("--")
+                Dim sItemValue As String = aValues(i)
+                Dim j As Integer = sItemValue.IndexOf("--")
                 If j >= 0 Then
-                    t = t.Substring(0, j)
+                    sItemValue = sItemValue.Substring(0, j)
                 End If
-                If s.Equals(t.Trim()) Then
+                If sValue.Equals(sItemValue.Trim()) Then
                     bResult = False
                     Exit Do
                 End If
