@@ -71,13 +71,11 @@ Public Class SmartLib
   End Function
 
   Public Shared Function SmartMaxDate() As DateTime
-    Dim dt As New DateTime(3000, 1, 1)
-    Return dt
+    Return New DateTime(3000, 1, 1)
   End Function
 
   Public Shared Function SmartMinDate() As DateTime
-    Dim dt As New DateTime(1899, 1, 1)
-    Return dt
+    Return New DateTime(1899, 1, 1)
   End Function
 
   Public Shared Sub OpenURL(ByVal URL As String)
