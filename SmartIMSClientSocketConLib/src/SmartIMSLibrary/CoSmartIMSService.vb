@@ -6,10 +6,10 @@ Namespace SmartIMSLibrary
   ''' </summary>
   Public Class CoSmartIMSService
     Public Shared Function Create(ByVal aMessage As IMessage, ByVal aClientChannel As IClientChannel) As ISmartIMSService
-      Return CType(New SmartIMSService_Proxy(aMessage, aClientChannel), ISmartIMSService)
+      Return New SmartIMSService_Proxy(aMessage, aClientChannel)
     End Function
     Public Shared Function Create(ByVal aRemoteService As IRemoteService) As ISmartIMSService
-      Return CType(New SmartIMSService_Proxy(aRemoteService), ISmartIMSService)
+      Return New SmartIMSService_Proxy(aRemoteService)
     End Function
   End Class
 End Namespace
