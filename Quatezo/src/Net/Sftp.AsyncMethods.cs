@@ -30,14 +30,14 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                n += value;
+                _connectCompleted += value;
             }
             // Uses the same instance lock as add, so add and remove are serialized with each
             // other.
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                n -= value;
+                _connectCompleted -= value;
             }
         }
 
@@ -51,7 +51,7 @@ namespace Quatezo.Net
             // used, because those pass OnConnectCompleted as the callback. A caller supplying its
             // own AsyncCallback gets that callback and no ConnectCompleted event. The same pattern
             // holds for every other event in this class.
-            if (null != n)
+            if (null != _connectCompleted)
             {
                 if (null != SynchronizingObject)
                 {
@@ -60,11 +60,11 @@ namespace Quatezo.Net
                     // thread, and handlers may run after this method returns. Without it, handlers
                     // run synchronously on whatever thread completed the operation. An exception
                     // from a handler then surfaces in that thread.
-                    SynchronizingObject.BeginInvoke(n, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_connectCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    n(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _connectCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -80,12 +80,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                o += value;
+                _disconnectCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                o -= value;
+                _disconnectCompleted -= value;
             }
         }
 
@@ -97,15 +97,15 @@ namespace Quatezo.Net
         {
             // Raised only through the callback-less BeginDisconnect overloads. Dispatch follows
             // SynchronizingObject in the same way as OnConnectCompleted.
-            if (null != o)
+            if (null != _disconnectCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(o, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_disconnectCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    o(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _disconnectCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -120,12 +120,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                p += value;
+                _downloadFileCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                p -= value;
+                _downloadFileCompleted -= value;
             }
         }
 
@@ -137,15 +137,15 @@ namespace Quatezo.Net
         {
             // Every download overload without a callback argument routes here, whether it targets
             // a stream or a local path. A single event therefore covers both kinds of download.
-            if (null != p)
+            if (null != _downloadFileCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(p, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_downloadFileCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    p(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _downloadFileCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -160,12 +160,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                q += value;
+                _authenticateCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                q -= value;
+                _authenticateCompleted -= value;
             }
         }
 
@@ -178,15 +178,15 @@ namespace Quatezo.Net
             // Both BeginAuthenticate and BeginAuthenticateGssApi use this as their default
             // callback. AuthenticateCompleted therefore fires for either sign-in method, and the
             // handler cannot tell them apart from the event alone.
-            if (null != q)
+            if (null != _authenticateCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(q, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_authenticateCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    q(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _authenticateCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -201,12 +201,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                r += value;
+                _uploadFileCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                r -= value;
+                _uploadFileCompleted -= value;
             }
         }
 
@@ -217,15 +217,15 @@ namespace Quatezo.Net
         protected virtual void OnUploadFileCompleted(IAsyncResult asyncResult)
         {
             // Fires for both stream and local-path uploads started without an explicit callback.
-            if (null != r)
+            if (null != _uploadFileCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(r, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_uploadFileCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    r(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _uploadFileCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -240,12 +240,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                t += value;
+                _getSymlinkPathCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                t -= value;
+                _getSymlinkPathCompleted -= value;
             }
         }
 
@@ -257,15 +257,15 @@ namespace Quatezo.Net
         {
             // Fires only for the callback-less BeginGetSymlinkPath overloads. The link target is
             // obtained by passing the IAsyncResult from the event args to EndGetSymlinkPath.
-            if (null != t)
+            if (null != _getSymlinkPathCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(t, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_getSymlinkPathCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    t(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _getSymlinkPathCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -280,12 +280,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                u += value;
+                _getServerTimeDifferenceCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                u -= value;
+                _getServerTimeDifferenceCompleted -= value;
             }
         }
 
@@ -297,15 +297,15 @@ namespace Quatezo.Net
         {
             // The measured TimeSpan is not in the event args. Handlers must call
             // EndGetServerTimeDifference with the carried IAsyncResult to read it.
-            if (null != u)
+            if (null != _getServerTimeDifferenceCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(u, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_getServerTimeDifferenceCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    u(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _getServerTimeDifferenceCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -320,12 +320,12 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                v += value;
+                _setFileAttributesCompleted += value;
             }
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                v -= value;
+                _setFileAttributesCompleted -= value;
             }
         }
 
@@ -336,15 +336,15 @@ namespace Quatezo.Net
         protected virtual void OnSetFileAttributesCompleted(IAsyncResult asyncResult)
         {
             // Fires only when BeginSetFileAttributes was called without its own callback.
-            if (null != v)
+            if (null != _setFileAttributesCompleted)
             {
                 if (null != SynchronizingObject)
                 {
-                    SynchronizingObject.BeginInvoke(v, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    SynchronizingObject.BeginInvoke(_setFileAttributesCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    v(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _setFileAttributesCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }

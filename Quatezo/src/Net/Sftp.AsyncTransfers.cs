@@ -24,13 +24,13 @@ namespace Quatezo.Net
             {
                 // Delegate combine builds a new delegate, so an invocation already underway keeps
                 // its old handler list.
-                a += value;
+                _uploadFilesCompleted += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                a -= value;
+                _uploadFilesCompleted -= value;
             }
         }
 
@@ -41,7 +41,7 @@ namespace Quatezo.Net
             // The field is read several times and never copied to a local. If a handler is removed
             // on another thread between the null check and the invoke, the later reads see the new
             // value.
-            if (a != null)
+            if (_uploadFilesCompleted != null)
             {
                 // BeginInvoke queues the handler on the synchronizing object's thread and returns
                 // at once, so the completing thread never blocks on UI code.
@@ -50,13 +50,13 @@ namespace Quatezo.Net
                     // The delegate and its arguments are passed as an object array. Its order must
                     // match the EventHandler signature: sender first, then the event args.
                     SynchronizingObject.BeginInvoke(
-                        a, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                        _uploadFilesCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
                     // With no synchronizing object, handlers run on the completing background
                     // thread. They must marshal to the UI themselves if they touch it.
-                    a(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _uploadFilesCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -68,13 +68,13 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                b += value;
+                _downloadFilesCompleted += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                b -= value;
+                _downloadFilesCompleted -= value;
             }
         }
 
@@ -82,16 +82,16 @@ namespace Quatezo.Net
         /// <param name="asyncResult">Provides data for the <b>DownloadFilesCompleted</b> event.</param>
         protected virtual void OnDownloadFilesCompleted(IAsyncResult asyncResult)
         {
-            if (b != null)
+            if (_downloadFilesCompleted != null)
             {
                 if (SynchronizingObject != null)
                 {
                     SynchronizingObject.BeginInvoke(
-                        b, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                        _downloadFilesCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    b(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _downloadFilesCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -103,13 +103,13 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                c += value;
+                _moveFilesCompleted += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                c -= value;
+                _moveFilesCompleted -= value;
             }
         }
 
@@ -117,16 +117,16 @@ namespace Quatezo.Net
         /// <param name="asyncResult">Provides data for the <b>MoveFilesCompleted</b> event.</param>
         protected virtual void OnMoveFilesCompleted(IAsyncResult asyncResult)
         {
-            if (c != null)
+            if (_moveFilesCompleted != null)
             {
                 if (SynchronizingObject != null)
                 {
                     SynchronizingObject.BeginInvoke(
-                        c, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                        _moveFilesCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    c(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _moveFilesCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -1223,13 +1223,13 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                d += value;
+                _resumeUploadFileCompleted += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                d -= value;
+                _resumeUploadFileCompleted -= value;
             }
         }
 
@@ -1239,7 +1239,7 @@ namespace Quatezo.Net
         {
             // Returning early with no subscribers skips allocating the event args. This has the
             // same effect as the nested null check in the other On...Completed methods.
-            if (d == null)
+            if (_resumeUploadFileCompleted == null)
             {
                 return;
             }
@@ -1250,11 +1250,11 @@ namespace Quatezo.Net
             if (SynchronizingObject != null)
             {
                 SynchronizingObject.BeginInvoke(
-                    d, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                    _resumeUploadFileCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
             }
             else
             {
-                d(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                _resumeUploadFileCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
             }
         }
 
@@ -1394,13 +1394,13 @@ namespace Quatezo.Net
             [MethodImpl(MethodImplOptions.Synchronized)]
             add
             {
-                f += value;
+                _resumeDownloadFileCompleted += value;
             }
 
             [MethodImpl(MethodImplOptions.Synchronized)]
             remove
             {
-                f -= value;
+                _resumeDownloadFileCompleted -= value;
             }
         }
 
@@ -1408,16 +1408,16 @@ namespace Quatezo.Net
         /// <param name="asyncResult">Provides data for the <b>ResumeDownloadFileCompleted</b> event.</param>
         protected virtual void OnResumeDownloadFileCompleted(IAsyncResult asyncResult)
         {
-            if (f != null)
+            if (_resumeDownloadFileCompleted != null)
             {
                 if (SynchronizingObject != null)
                 {
                     SynchronizingObject.BeginInvoke(
-                        f, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                        _resumeDownloadFileCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
                 }
                 else
                 {
-                    f(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                    _resumeDownloadFileCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }

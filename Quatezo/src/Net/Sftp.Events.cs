@@ -7,25 +7,25 @@ namespace Quatezo.Net
     /// </content>
     partial class Sftp
     {
-        private EventHandler<AsyncMethodCompletedEventArgs> a;  // UploadFilesCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> b;  // DownloadFilesCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> c;  // MoveFilesCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> d;  // ResumeUploadFileCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> f;  // ResumeDownloadFileCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> g;  // SetMultipleFilesAttributesCompleted
-        private BannerEventHandler h;
-        private HostKeyVerifyingEventHandler i;
-        private CommandResponseEventHandler j;
-        private SftpListingEventHandler k;
-        private Quatezo.IO.RemoteFileSystemStateChangedEventHandler l;
-        private PasswordChangeRequestEventHandler m;
-        private EventHandler<AsyncMethodCompletedEventArgs> n;  // ConnectCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> o;  // DisconnectCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> p;  // DownloadFileCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> q;  // AuthenticateCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> r;  // UploadFileCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> t;  // GetSymlinkPathCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> u;  // GetServerTimeDifferenceCompleted
-        private EventHandler<AsyncMethodCompletedEventArgs> v;  // SetFileAttributesCompleted
+        private EventHandler<AsyncMethodCompletedEventArgs> _uploadFilesCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _downloadFilesCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _moveFilesCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _resumeUploadFileCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _resumeDownloadFileCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _setMultipleFilesAttributesCompleted;
+        private BannerEventHandler _banner;
+        private HostKeyVerifyingEventHandler _hostKeyVerifying;
+        private CommandResponseEventHandler _commandResponse;
+        private SftpListingEventHandler _listing;
+        private Quatezo.IO.RemoteFileSystemStateChangedEventHandler _stateChanged;
+        private PasswordChangeRequestEventHandler _passwordChangeRequest;
+        private EventHandler<AsyncMethodCompletedEventArgs> _connectCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _disconnectCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _downloadFileCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _authenticateCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _uploadFileCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _getSymlinkPathCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _getServerTimeDifferenceCompleted;
+        private EventHandler<AsyncMethodCompletedEventArgs> _setFileAttributesCompleted;
     }
 }

@@ -847,9 +847,9 @@ namespace Quatezo.Net
             clone._transferMode = _transferMode;
             clone._uploadBlockSize = _uploadBlockSize;
             clone._uploadBlocks = _uploadBlocks;
-            clone.j = j;
-            clone.i = i;
-            clone.m = m;
+            clone._commandResponse = _commandResponse;
+            clone._hostKeyVerifying = _hostKeyVerifying;
+            clone._passwordChangeRequest = _passwordChangeRequest;
             return clone;
         }
 
@@ -930,26 +930,26 @@ namespace Quatezo.Net
         public event EventHandler<AsyncMethodCompletedEventArgs> SetMultipleFilesAttributesCompleted
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { g += value; }
+            add { _setMultipleFilesAttributesCompleted += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { g -= value; }
+            remove { _setMultipleFilesAttributesCompleted -= value; }
         }
 
         /// <summary></summary>
         protected virtual void OnSetMultipleFilesAttributesCompleted(IAsyncResult asyncResult)
         {
-            if (g == null)
+            if (_setMultipleFilesAttributesCompleted == null)
             {
                 return;
             }
 
             if (SynchronizingObject != null)
             {
-                SynchronizingObject.BeginInvoke(g, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                SynchronizingObject.BeginInvoke(_setMultipleFilesAttributesCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
             }
             else
             {
-                g(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                _setMultipleFilesAttributesCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
             }
         }
 
@@ -1178,18 +1178,18 @@ namespace Quatezo.Net
         public event BannerEventHandler Banner
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { this.h += value; }
+            add { this._banner += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { this.h -= value; }
+            remove { this._banner -= value; }
         }
 
         /// <summary>Raises the Banner event. </summary>
         /// <param name="e">Event data.</param>
         protected virtual void OnBanner(object sender, BannerEventArgs e)
         {
-            if (h != null)
+            if (_banner != null)
             {
-                h(this, e);
+                _banner(this, e);
             }
         }
 
@@ -1201,9 +1201,9 @@ namespace Quatezo.Net
         public event HostKeyVerifyingEventHandler HostKeyVerifying
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { this.i += value; }
+            add { this._hostKeyVerifying += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { this.i -= value; }
+            remove { this._hostKeyVerifying -= value; }
         }
 
         /// <summary>
@@ -1211,9 +1211,9 @@ namespace Quatezo.Net
         /// </summary>
         protected virtual void OnHostKeyVerifying(object sender, HostKeyVerifyingEventArgs e)
         {
-            if (i != null)
+            if (_hostKeyVerifying != null)
             {
-                i(this, e);
+                _hostKeyVerifying(this, e);
             }
             else
             {
@@ -1229,9 +1229,9 @@ namespace Quatezo.Net
         public event CommandResponseEventHandler CommandResponse
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { this.j += value; }
+            add { this._commandResponse += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { this.j -= value; }
+            remove { this._commandResponse -= value; }
         }
         
         /// <summary>
@@ -1239,9 +1239,9 @@ namespace Quatezo.Net
         /// </summary>
         protected virtual void OnCommandResponse(CommandResponseEventArgs e)
         {
-            if (j != null)
+            if (_commandResponse != null)
             {
-                j(this, e);
+                _commandResponse(this, e);
             }
         }
 
@@ -1253,9 +1253,9 @@ namespace Quatezo.Net
         public event SftpListingEventHandler Listing
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { this.k += value; }
+            add { this._listing += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { this.k -= value; }
+            remove { this._listing -= value; }
         }
      
         /// <summary>
@@ -1263,9 +1263,9 @@ namespace Quatezo.Net
         /// </summary>
         protected virtual void OnListing(SftpListingEventArgs e)
         {
-            if (k != null)
+            if (_listing != null)
             {
-                k(this, e);
+                _listing(this, e);
             }
         }
 
@@ -1277,9 +1277,9 @@ namespace Quatezo.Net
         public event RemoteFileSystemStateChangedEventHandler StateChanged
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { this.l += value; }
+            add { this._stateChanged += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { this.l -= value; }
+            remove { this._stateChanged -= value; }
         }
 
         /// <summary>
@@ -1287,9 +1287,9 @@ namespace Quatezo.Net
         /// </summary>
         protected virtual void OnStateChanged(RemoteFileSystemStateChangedEventArgs e)
         {
-            if (l != null)
+            if (_stateChanged != null)
             {
-                l(this, e);
+                _stateChanged(this, e);
             }
         }
         
@@ -1300,9 +1300,9 @@ namespace Quatezo.Net
         public event PasswordChangeRequestEventHandler PasswordChangeRequest
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { m += value; }
+            add { _passwordChangeRequest += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { m -= value; }
+            remove { _passwordChangeRequest -= value; }
         }
 
         /// <summary>
@@ -1310,9 +1310,9 @@ namespace Quatezo.Net
         /// </summary>
         protected virtual void OnPasswordChangeRequest(object sender, PasswordChangeRequestEventArgs e)
         {
-            if (m != null)
+            if (_passwordChangeRequest != null)
             {
-                m(this, e);
+                _passwordChangeRequest(this, e);
             }
         }
 
