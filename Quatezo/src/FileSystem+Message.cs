@@ -21,7 +21,7 @@ internal class PckFxpInit : Packet
     /// The version sent is capped at 3, whatever the constructor was given. For example,
     /// PckFxpInit(6) writes 3, and PckFxpInit(2) writes 2. The leading byte 1 is the packet type.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)1); Write(writer, Math.Min(this.version, 3u)); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_INIT); Write(writer, Math.Min(this.version, 3u)); }
     #region Fields
     private uint version;
     #endregion
@@ -41,7 +41,7 @@ internal class VersionResponse : Packet
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
         // Every response checks its type byte first and throws InvalidOperationException on a
         // mismatch. This keeps a packet of one kind from being parsed as another.
-        if (reader.ReadByte() != 2)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_VERSION)
             throw new InvalidOperationException("Invalid message.");
         // The 32-bit value from the wire is cast to int, so values above int.MaxValue become
         // negative.
@@ -87,7 +87,7 @@ internal class PckFxpClose : Packet
     /// The handle is sent exactly as returned in a PckFxpHandle. Each request that takes a handle
     /// writes it right after the request id.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)4); Write(writer, this.requestId); Write(writer, this.handle, false); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_CLOSE); Write(writer, this.requestId); Write(writer, this.handle, false); }
     #region Fields
     private Byte[] handle;
     private uint requestId;
@@ -101,7 +101,7 @@ internal class PckFxpAttrs : Packet
     public PckFxpAttrs(Byte[] buffer, int offset, int length, Encoding encoding, int version)
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
-        if (reader.ReadByte() != 105)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_ATTRS)
             throw new InvalidOperationException("Invalid message.");
         // The version is passed on so SftpFileAttributes reads the attribute layout for that
         // protocol version.
@@ -136,7 +136,7 @@ internal class PckFxpDataOffset : Packet
     public PckFxpDataOffset(Byte[] buffer, int offset, int length, Encoding encoding)
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
-        if (reader.ReadByte() != 103)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_DATA)
             throw new InvalidOperationException("Invalid message.");
         this.requestId = reader.ReadUInt32();
         // Data is the caller's own buffer array, not a separate copy, so Offset and Length locate
@@ -179,7 +179,7 @@ internal class PckFxpData : Packet
     public PckFxpData(Byte[] buffer, int offset, int length, Encoding encoding)
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
-        if (reader.ReadByte() != 103)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_DATA)
             throw new InvalidOperationException("Invalid message.");
         this.requestId = reader.ReadUInt32();
         // Unlike PckFxpDataOffset, the payload is exposed as its own array read from the reader, with
@@ -209,7 +209,7 @@ internal class FStatRequest : Packet
 {
     public FStatRequest(uint requestId, Byte[] handle, int version) { this.requestId = requestId; this.handle = handle; }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_FSTAT, Handle:0x{0}, Id:{1}", ToPacketString(this.handle), this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)8); Write(writer, this.requestId); Write(writer, this.handle, false); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_FSTAT); Write(writer, this.requestId); Write(writer, this.handle, false); }
     #region Fields
     private Byte[] handle;
     private uint requestId;
@@ -223,7 +223,7 @@ internal class PckFxpHandle : Packet
     public PckFxpHandle(Byte[] buffer, int offset, int length, Encoding encoding)
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
-        if (reader.ReadByte() != 102)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_HANDLE)
             throw new InvalidOperationException("Invalid message.");
         this.requestId = reader.ReadUInt32();
         // The handle is opaque to the client. It is only passed back in later requests and
@@ -258,7 +258,7 @@ internal class PckFxpName : Packet
     public PckFxpName(Quatezo.IO.FileSystem fileSystem, String path, Byte[] buffer, int offset, int length, Encoding encoding, int version, Boolean option)
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
-        if (reader.ReadByte() != 104)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_NAME)
             throw new InvalidOperationException("Invalid message.");
         this.requestId = reader.ReadUInt32();
         uint count = reader.ReadUInt32();
@@ -308,7 +308,7 @@ internal class PckFxpMkDir : Packet
     /// <summary>
     /// The attributes are written with the flags value as their argument.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)14); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.flags); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_MKDIR); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.flags); }
     #region Fields
     private SftpFileAttributes attributes;
     private string path;
@@ -342,7 +342,7 @@ internal class PckFxpOpen : Packet
     /// Field order is type 3, request id, path, flags, then attributes written for the stored
     /// version.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)3); Write(writer, this.requestId); Write(writer, this.path); Write(writer, this.flags); this.attributes.Write(writer, this.version); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_OPEN); Write(writer, this.requestId); Write(writer, this.path); Write(writer, this.flags); this.attributes.Write(writer, this.version); }
 
     #region Fields
     private SftpFileAttributes attributes;
@@ -366,7 +366,7 @@ internal class PckFxpOpenDir : Packet
     #endregion
 
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_OPENDIR, Path:'{0}', Id: {1}", this.path, this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)11); Write(writer, this.requestId); Write(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_OPENDIR); Write(writer, this.requestId); Write(writer, this.path); }
 
     #region Fields
     private string path;
@@ -387,7 +387,7 @@ internal class PckFxpRead : Packet
     /// The wire order is type 5, request id, handle, 64-bit offset, then 32-bit length. The server
     /// reads the fields in exactly this order.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)5); Write(writer, this.requestId); Write(writer, this.handle, false); Write(writer, this.offset); Write(writer, this.length); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_READ); Write(writer, this.requestId); Write(writer, this.handle, false); Write(writer, this.offset); Write(writer, this.length); }
     #region Fields
     private Byte[] handle;
     private uint length;
@@ -402,7 +402,7 @@ internal class PckFxpReadDir : Packet
 {
     public PckFxpReadDir(UInt32 requestId, Byte[] handle) { this.requestId = requestId; this.handle = handle; }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READDIR, Handle:0x{0}, Id:{1}", ToPacketString(this.handle), this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)12); Write(writer, this.requestId); Write(writer, this.handle, false); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_READDIR); Write(writer, this.requestId); Write(writer, this.handle, false); }
     #region Fields
     private Byte[] handle;
     private uint requestId;
@@ -415,7 +415,7 @@ internal class PckFxpReadLink : Packet
 {
     public PckFxpReadLink(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_READLINK, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)19); Write(writer, this.requestId); Write(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_READLINK); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -428,7 +428,7 @@ internal class PckFxpRealPath : Packet
 {
     public PckFxpRealPath(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REALPATH, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)16); Write(writer, this.requestId); Write(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_REALPATH); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -441,7 +441,7 @@ internal class RemoveRequest : Packet
 {
     public RemoveRequest(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REMOVE, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)13); Write(writer, this.requestId); Write(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_REMOVE); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -457,7 +457,7 @@ internal class PckFxpRename : Packet
     /// <summary>
     /// The old path is written before the new path. Swapping them would reverse the rename.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)18); Write(writer, this.requestId); Write(writer, this.oldPath); Write(writer, this.newPath); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_RENAME); Write(writer, this.requestId); Write(writer, this.oldPath); Write(writer, this.newPath); }
     #region Fields
     private string newPath;
     private uint requestId;
@@ -471,7 +471,7 @@ internal class PckFxpRmDir : Packet
 {
     public PckFxpRmDir(UInt32 requestId, String path) { this.requestId = requestId; this.path = path; }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_RMDIR, Path:'{0}', Id:{1}", this.path, this.requestId); }
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)15); Write(writer, this.requestId); Write(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_RMDIR); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private string path;
     private uint requestId;
@@ -491,7 +491,7 @@ internal class SetStatRequest : Packet
     /// <summary>
     /// The caller's attributes are written for the stored version after the path.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)9); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.version); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_SETSTAT); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.version); }
     #region Fields
     private SftpFileAttributes attributes;
     private string path;
@@ -510,7 +510,7 @@ internal class PckFxpStat : Packet
     /// isStat selects the packet type. True sends 17 (SSH_FXP_STAT) and false sends 7
     /// (SSH_FXP_LSTAT), matching the two texts produced by ToString().
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, this.isStat ? (byte)17 : (byte)7); Write(writer, this.requestId); Write(writer, this.path); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, this.isStat ? (byte)SshPacketType.SSH_FXP_STAT : (byte)SshPacketType.SSH_FXP_LSTAT); Write(writer, this.requestId); Write(writer, this.path); }
     #region Fields
     private bool isStat;
     private string path;
@@ -526,7 +526,7 @@ internal class StatusResponse : Packet
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
         // Type 101 marks a status reply. Its id ties it to the request it answers.
-        if (reader.ReadByte() != 101)
+        if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_STATUS)
             throw new InvalidOperationException("Invalid message.");
         this.responseId = reader.ReadUInt32();
         this.statusCode = reader.ReadUInt32();
@@ -570,7 +570,7 @@ internal class PckFxpWrite : Packet
     /// Only dataLength bytes starting at dataOffset in data are sent. The array is held by
     /// reference, so its contents must stay unchanged until Write runs.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)6); Write(writer, this.requestId); Write(writer, this.handle, false); Write(writer, this.offset); Write(writer, this.data, this.dataOffset, this.dataLength, false); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_WRITE); Write(writer, this.requestId); Write(writer, this.handle, false); Write(writer, this.offset); Write(writer, this.data, this.dataOffset, this.dataLength, false); }
     #region Fields
     private Byte[] data;
     private int dataLength;

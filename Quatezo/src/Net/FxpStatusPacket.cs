@@ -14,9 +14,9 @@ namespace Quatezo.Net {
 
 		public FxpStatusPacket(byte[] buffer, int offset, int count, System.Text.Encoding encoding) {
 			SshPacketParser sshPacketParser = new SshPacketParser(buffer, offset, count, encoding);
-			// 101 is SSH_FXP_STATUS; any other leading type byte means the buffer holds a
-			// different message.
-			if (sshPacketParser.ReadByte() != 101) {
+			// Any leading type byte other than SSH_FXP_STATUS means the buffer holds a different
+			// message.
+			if (sshPacketParser.ReadByte() != (byte)SshPacketType.SSH_FXP_STATUS) {
 				throw new System.InvalidOperationException("Invalid message.");
 			}
 			this._requestId = sshPacketParser.ReadUInt32();

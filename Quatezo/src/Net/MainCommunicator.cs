@@ -357,27 +357,27 @@ namespace Quatezo.Net
 			ReceiveData(packetLength);
 			offset = _receivedBufferOffset - _receivedBytes;
 			var type = _receivedBuffer[offset + 4];
-			// The version reply (type 2) has no request id, so it is reported as id 0, which
+			// The version reply has no request id, so it is reported as id 0, which
 			// GetNextRequestId never hands out.
-			var receiveIdentifier = type == 2 ? 0 : ToUInt32(_receivedBuffer, offset + 5);
+			var receiveIdentifier = type == (byte)SshPacketType.SSH_FXP_VERSION ? 0 : ToUInt32(_receivedBuffer, offset + 5);
 			switch (type)
 			{
-				case 101:
+				case (byte)SshPacketType.SSH_FXP_STATUS:
 					packet = new FxpStatusPacket(_receivedBuffer, offset + 4, packetLength - 4, _encoding);
 					break;
-				case 102:
+				case (byte)SshPacketType.SSH_FXP_HANDLE:
 					packet = new PckFxpHandle(_receivedBuffer, offset + 4, packetLength - 4, _encoding);
 					break;
-				case 103:
+				case (byte)SshPacketType.SSH_FXP_DATA:
 					packet = new PckFxpDataOffset(_receivedBuffer, offset + 4, packetLength - 4, _encoding);
 					break;
-				case 104:
+				case (byte)SshPacketType.SSH_FXP_NAME:
 					packet = new PckFxpName(_sftp, path, _receivedBuffer, offset + 4, packetLength - 4, _encoding, _version.Version, _workaroundWsFtp);
 					break;
-				case 105:
+				case (byte)SshPacketType.SSH_FXP_ATTRS:
 					packet = new PckFxpAttrs(_receivedBuffer, offset + 4, packetLength - 4, _encoding, _version.Version);
 					break;
-				case 2:
+				case (byte)SshPacketType.SSH_FXP_VERSION:
 					packet = new PckFxpVersion(_receivedBuffer, offset + 4, packetLength - 4, _encoding);
 					break;
 				default:

@@ -24,8 +24,8 @@ namespace Quatezo.Net {
 		}
 
 		public override void Write(Quatezo.IO.MemoryStreamEx output) {
-			// 8 is the SSH_FXP_FSTAT type byte; it must precede the request id.
-			Write(output, 8);
+			// The SSH_FXP_FSTAT type byte must precede the request id.
+			Write(output, (byte)SshPacketType.SSH_FXP_FSTAT);
 			Write(output, _requestId);
 			Write(output, _handle, false);
 		}

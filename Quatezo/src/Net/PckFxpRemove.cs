@@ -23,8 +23,8 @@ namespace Quatezo.Net {
 		}
 
 		public override void Write(Quatezo.IO.MemoryStreamEx output) {
-			// 13 is the SSH_FXP_REMOVE type byte, written before the request id and path.
-			Write(output, 13);
+			// The SSH_FXP_REMOVE type byte is written before the request id and path.
+			Write(output, (byte)SshPacketType.SSH_FXP_REMOVE);
 			Write(output, _requestId);
 			Write(output, _filename);
 		}

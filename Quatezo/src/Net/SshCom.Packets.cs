@@ -21,8 +21,8 @@ namespace Quatezo.Net
         public PckFxpVersion(byte[] buffer, int offset, int count, Encoding encoding)
         {
             var parser = new SshPacketParser(buffer, offset, count, encoding);
-            // The first byte must be 2, the SFTP version message type. Any other byte is rejected.
-            if (parser.ReadByte() != 2)
+            // The first byte must be the SFTP version message type. Any other byte is rejected.
+            if (parser.ReadByte() != (byte)SshPacketType.SSH_FXP_VERSION)
             {
                 throw new InvalidOperationException("Invalid message.");
             }
