@@ -24,7 +24,7 @@ namespace Quatezo.Net
 		/// Holds five blocks of BlockSize (5 * 32768 = 163840); ReceiveData grows it when a packet
 		/// is longer.
 		/// </summary>
-		private byte[] _receivedBuffer = new byte[163840];
+		private byte[] _receivedBuffer = new byte[BlockSize * Blocks];
 		private readonly Hashtable _receivedPackets = new Hashtable();
 		private uint _requestId;
 		private readonly MemoryStreamEx _sendBuffer;

@@ -737,7 +737,7 @@ namespace Quatezo.Net
 			{
 				path=ftp.RealPath(path);
 				if(path==null)
-					throw new SftpException(2, "No such directory.");
+					throw new SftpException((int)SftpErrorCode.NoSuchFile, "No such directory.");
 			}
 
 			FxpStatusPacket status;

@@ -646,7 +646,7 @@ namespace Quatezo.Net
             uint dwAttrs = 0;
             if ((attrs & FileAttributes.Directory) != 0)
             {
-                dwAttrs |= 0x4000;
+                dwAttrs |= (uint)SftpFileType.Directory;
             }
 
             SftpFileAttributes fileAttrs = new SftpFileAttributes(dwAttrs);

@@ -220,7 +220,7 @@ namespace Quatezo.Net
 						}
 						else if(_serverBrand != SftpServers.CoreFtp)
 						{
-							throw new SftpException(2, "No such directory.");
+							throw new SftpException((int)SftpErrorCode.NoSuchFile, "No such directory.");
 						}
 						else
 						{
@@ -236,7 +236,7 @@ namespace Quatezo.Net
 						// directory before it becomes current.
 						if(!_ftp.Stat(remotePath, true, true, true, _serverType).IsDirectory)
 						{
-							throw new SftpException(2, "No such directory.");
+							throw new SftpException((int)SftpErrorCode.NoSuchFile, "No such directory.");
 						}
 						_currentPath	= remotePath;
 					}
@@ -703,7 +703,7 @@ namespace Quatezo.Net
 				remotePath				= ftp.RealPath(remotePath);
 				if(remotePath == null && _serverBrand != SftpServers.CoreFtp && _serverBrand != SftpServers.ModSftp)
 				{
-					throw new SftpException(2, "No such directory.");
+					throw new SftpException((int)SftpErrorCode.NoSuchFile, "No such directory.");
 				}
 			}
 			catch(SocketException exc)
@@ -955,9 +955,9 @@ namespace Quatezo.Net
 			{
 				if(socket.GetConnectionState() != SocketState.Connected)
 				{	// Aborted
-					// 10054 is the connection-reset error code, reported when a non-proxy socket
-					// is no longer connected.
-					return new System.Net.Sockets.SocketException(10054);
+					// The connection-reset error code is reported when a non-proxy socket is no
+					// longer connected.
+					return new System.Net.Sockets.SocketException((int)SocketError.ConnectionReset);
 				}
 				return null;
 			}
@@ -973,7 +973,7 @@ namespace Quatezo.Net
 			catch(SocketException exc)
 			{
 				int err	= exc.NativeErrorCode;
-				if(err != 10035)	// SocketError.WouldBlock
+				if(err != (int)SocketError.WouldBlock)
 				{
 					Shutdown();
 					return exc;

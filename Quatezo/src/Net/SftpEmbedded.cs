@@ -561,7 +561,7 @@ namespace Quatezo.Net
                 var status = reply as FxpStatusPacket;
                 // A status code of 0 (success) after a write is logged at Transfer level, so
                 // routine write acknowledgements can be filtered apart from errors.
-                eventType = status.Code == 0 ? TraceEventType.Transfer : TraceEventType.Information;
+                eventType = status.Code == StatusCode.Ok ? TraceEventType.Transfer : TraceEventType.Information;
             }
             else if (commandType == typeof(PckFxpRead) && reply is PckFxpDataOffset)
             {
@@ -598,9 +598,8 @@ namespace Quatezo.Net
                 remotePath = ftp.ReadLink(remotePath);
                 if (remotePath == null)
                 {
-                    // Status 2 follows the SFTP no-such-file code used when the link cannot be
-                    // read.
-                    throw new SftpException(2, "No such directory.");
+                    // The SFTP no-such-file code is used when the link cannot be read.
+                    throw new SftpException((int)SftpErrorCode.NoSuchFile, "No such directory.");
                 }
                 // Trailing slashes are stripped, but the root would become empty, so it is
                 // restored as "/".

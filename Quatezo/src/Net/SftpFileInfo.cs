@@ -177,11 +177,11 @@ namespace Quatezo.Net
             const string letters = "rwxrwxrwx";
             for (int bit = 0; bit < 9; bit++)
                 line.Append((mode & (0x100u >> bit)) != 0 ? letters[bit] : '-');
-            if ((mode & 0x800) != 0)
+            if ((mode & (uint)SftpFilePermissions.SetUid) != 0)
                 line[3] = line[3] == 'x' ? 's' : 'S';
-            if ((mode & 0x400) != 0)
+            if ((mode & (uint)SftpFilePermissions.SetGid) != 0)
                 line[6] = line[6] == 'x' ? 's' : 'S';
-            if ((mode & 0x200) != 0)
+            if ((mode & (uint)SftpFilePermissions.Sticky) != 0)
                 line[9] = line[9] == 'x' ? 't' : 'T';
             DateTime time = LastWriteTime;
             string date = Math.Abs((now - time).TotalDays) < 182
