@@ -14,12 +14,7 @@ namespace Quatezo.Net {
 		}
 
 		public override string ToString() {
-			var value = CultureInfo.InvariantCulture;
-			var format = "SSH_FXP_REMOVE, Path:'{0}', Id:{1}";
-			var args = new object[2];
-			args[0] = _filename;
-			args[1] = _requestId;
-			return string.Format(value, format, args);
+			return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_REMOVE, Path:'{0}', Id:{1}", _filename, _requestId);
 		}
 
 		public override void Write(Quatezo.IO.MemoryStreamEx output) {

@@ -1011,8 +1011,7 @@ namespace Quatezo.Net
                 }
                 catch (Exception x)
                 {
-                    Exception xx = x;
-                    throw new ScpException("Unable to determine input stream length.", xx, ScpExceptionStatus.UnknownError);
+                    throw new ScpException("Unable to determine input stream length.", x, ScpExceptionStatus.UnknownError);
                 }
             }
             catch (Exception x)

@@ -271,8 +271,7 @@ namespace Quatezo.Net
         /// <exception cref="ArgumentException"><paramref name="path"/> has invalid characters or is <see langword="null"/> or its length is zero.</exception>
         public override IFileInfo CreateFileInfo(string path, FileAttributes attrs, long size, DateTime lastWriteTime)
         {
-            var fileInfo = new ScpFileInfo(this, path, attrs, size, lastWriteTime);
-            return fileInfo;
+            return new ScpFileInfo(this, path, attrs, size, lastWriteTime);
         }
 
         /// <summary>Checks whether a specified path is valid.</summary>        

@@ -48,7 +48,7 @@ namespace Quatezo.Net
                     throw new ArgumentNullException("value");
                 }
 
-                if ((object)_encoding != (object)value)
+                if (_encoding != value)
                 {
                     _encoding = value;
                     if (_ftp != null)
@@ -653,8 +653,7 @@ namespace Quatezo.Net
             fileAttrs.LastWriteTime = lastWriteTime;
             fileAttrs.Size = size;
             
-            SftpFileInfo info = new SftpFileInfo(this, path, GetFileName(path), fileAttrs);
-            return info;
+            return new SftpFileInfo(this, path, GetFileName(path), fileAttrs);
         }
 
         /// <summary>

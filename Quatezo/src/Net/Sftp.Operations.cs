@@ -972,8 +972,7 @@ namespace Quatezo.Net
 			}
 			catch(SocketException exc)
 			{
-				int err	= exc.NativeErrorCode;
-				if(err != (int)SocketError.WouldBlock)
+				if(exc.NativeErrorCode != (int)SocketError.WouldBlock)
 				{
 					Shutdown();
 					return exc;

@@ -59,9 +59,8 @@ namespace Quatezo.Net
         /// </returns>
         public override string ToString()
         {
-            var culture = CultureInfo.InvariantCulture;
             return string.Format(
-                culture, 
+                CultureInfo.InvariantCulture, 
                 "SSH_FXP_VERSION, Version:{0}, {1} extension{2}",
                 _version, _extensions.Count, _extensions.Count == 1 ? "" : "s");
         }
@@ -102,8 +101,7 @@ namespace Quatezo.Net
         /// </returns>
         public override string ToString()
         {
-            var culture = CultureInfo.InvariantCulture;
-            return string.Format(culture, "SSH_FXP_SETSTAT, Path:'{0}', Id:{1}", _path, _requestId);
+            return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_SETSTAT, Path:'{0}', Id:{1}", _path, _requestId);
         }
 
         public override void Write(MemoryStreamEx output)
