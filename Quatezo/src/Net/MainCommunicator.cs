@@ -167,10 +167,10 @@ namespace Quatezo.Net
 				return;
 			}
 			ThrowOnError(packet, typeof(PckFxpDataOffset));
-			var pckHandle = (PckFxpDataOffset)packet;
-			buffer = pckHandle.Buffer;
-			offset = pckHandle.Offset;
-			count = pckHandle.Count;
+			var dataReply = (PckFxpDataOffset)packet;
+			buffer = dataReply.Buffer;
+			offset = dataReply.Offset;
+			count = dataReply.Count;
 		}
 
 		public Packet Execute(Packet packet, uint requestId, string path)
@@ -248,9 +248,9 @@ namespace Quatezo.Net
 				return;
 			}
 			ThrowOnError(reply, typeof(PckFxpDataOffset));
-			var pckHandle = (PckFxpDataOffset)reply;
-			buffer = pckHandle.Buffer;
-			outoffset = pckHandle.Offset;
+			var dataReply = (PckFxpDataOffset)reply;
+			buffer = dataReply.Buffer;
+			outoffset = dataReply.Offset;
 		}
 
 		public SftpFileInfo[] ReadDir(SftpHandle handle, string path)

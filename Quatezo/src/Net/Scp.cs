@@ -935,19 +935,19 @@ namespace Quatezo.Net
             {
                 try
                 {
-                    SshClientPrivateKey k;
+                    SshClientPrivateKey pkey;
                     if (privateKey != null)
-                        k = new SshClientPrivateKey(privateKey, privateKeyPasspharse);
+                        pkey = new SshClientPrivateKey(privateKey, privateKeyPasspharse);
                     else if (pkeyStream != null)
-                        k = new SshClientPrivateKey(pkeyStream, privateKeyPasspharse);
+                        pkey = new SshClientPrivateKey(pkeyStream, privateKeyPasspharse);
                     else
-                        k = null;
+                        pkey = null;
                     CheckConnected();
                     if (_connecting)
                         throw new InvalidOperationException("Not connected to the server.");
                     if (_authenticated)
                         throw new InvalidOperationException("Already authenticated to the server.");
-                    _session.Authenticate(userName, password, k);
+                    _session.Authenticate(userName, password, pkey);
                     _authenticated = true;
                     _userName = userName;
                 }
@@ -1182,13 +1182,13 @@ namespace Quatezo.Net
         {
             if (_state == RemoteFileSystemState.Disposed)
                 throw new ObjectDisposedException(Name);
-            int iResult = channel.Receive(buffer, offset, count);
-            if (iResult == 0)
+            int received = channel.Receive(buffer, offset, count);
+            if (received == 0)
             {
                 Log(TraceEventType.Verbose, LogCategory.Info, "Connection closed.");
                 throw new ScpException("The server has closed the connection.", ScpExceptionStatus.ConnectionClosed);
             }
-            return iResult;
+            return received;
         }
         private ScpCommandToken ReceiveCommandToken(SecureChannel channel)
         {            

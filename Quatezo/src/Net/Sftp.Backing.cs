@@ -459,7 +459,7 @@ namespace Quatezo.Net
 		public void AuthenticateGssApi(string userName, string password, string domain)
 		{
 			_authParams=new object[]{userName, password, domain};
-			GssApiCredentials cr=new GssApiCredentials(userName, password, domain);
+			GssApiCredentials credentials=new GssApiCredentials(userName, password, domain);
 
 			lock(_sync)
 			{
@@ -472,18 +472,18 @@ namespace Quatezo.Net
 
 					// Clones the credentials so that filling in TargetName does not change the
 					// caller's object.
-					cr=cr.Clone();
+					credentials=credentials.Clone();
 					// If no target name is given, the host name of the current connection is used.
 					// Authentication fails when neither is known.
-					if(cr.TargetName==null)
+					if(credentials.TargetName==null)
 					{
 						if(_serverName==null)
 							throw new InvalidOperationException("GSSAPI authentication requires target host name.");
 						else
-							cr.TargetName=_serverName;
+							credentials.TargetName=_serverName;
 					}
 
-					_session.Authenticate(cr);
+					_session.Authenticate(credentials);
 					StartSession();
 				}
 				catch(SocketException x)

@@ -643,13 +643,13 @@ namespace Quatezo.Net
         /// </summary>
         public override IFileInfo CreateFileInfo(string path, FileAttributes attrs, long size, DateTime lastWriteTime)
         {
-            uint dwAttrs = 0;
+            uint mode = 0;
             if ((attrs & FileAttributes.Directory) != 0)
             {
-                dwAttrs |= (uint)SftpFileType.Directory;
+                mode |= (uint)SftpFileType.Directory;
             }
 
-            SftpFileAttributes fileAttrs = new SftpFileAttributes(dwAttrs);
+            SftpFileAttributes fileAttrs = new SftpFileAttributes(mode);
             fileAttrs.LastWriteTime = lastWriteTime;
             fileAttrs.Size = size;
             

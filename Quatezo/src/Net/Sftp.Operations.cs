@@ -144,7 +144,7 @@ namespace Quatezo.Net
 		{
 			// Binding an already connected socket skips negotiation; the detected server OS is
 			// used only when no server type was set.
-			RemoteServerOs frameworkType;
+			RemoteServerOs serverType;
 			// Check existence of connection
 			lock(_sync)
 			{
@@ -163,10 +163,10 @@ namespace Quatezo.Net
 					_connected				= true;
 					_ftp					= new MainCommunicator(this, _encoding, SftpServers.Unknown);
 					_ftp.Timeout			= _timeout;
-					frameworkType			= _ftp.Connect(_socket);
+					serverType				= _ftp.Connect(_socket);
 					if(_serverType == RemoteServerOs.Unknown)
 					{
-						_serverType = frameworkType;
+						_serverType = serverType;
 					}
 					DetermineCurrentPath();
 				}
@@ -484,10 +484,10 @@ namespace Quatezo.Net
 				SetState(RemoteFileSystemState.Connecting);
 				// Check whether using proxy and instantiate network object
 				INetworkSocketFactory factory = _factory;
-				WebProxyEx e = factory as WebProxyEx;
+				WebProxyEx proxyFactory = factory as WebProxyEx;
 				// Without a factory, or when the proxy bypasses this host, a plain WebProxyEx is
 				// used for a direct connection.
-				if(factory == null || (e != null && e.IsBypassed(serverName, serverPort)))
+				if(factory == null || (proxyFactory != null && proxyFactory.IsBypassed(serverName, serverPort)))
 				{
 					factory			= new WebProxyEx();
 				}

@@ -152,7 +152,7 @@ namespace Quatezo.Net
                     // The buffer has one spare byte so a carried-over CR can sit at index 0 ahead
                     // of a full block read at index 1.
                     var buf = new byte[_uploadBlockSize + 1];
-                    var endedWithAt = false;
+                    var endedWithCr = false;
                     while (true)
                     {
                         lock (_sync)
@@ -169,7 +169,7 @@ namespace Quatezo.Net
                         var count = _uploadBlockSize;
                         // A CR held back from the previous block must go out before the next read,
                         // so it takes slot 0 and the read fills from slot 1.
-                        if (!endedWithAt)
+                        if (!endedWithCr)
                         {
                             // A length of -1 was replaced above by what remains in the stream, so
                             // this cap is skipped only when the stream length itself gives a
@@ -188,7 +188,7 @@ namespace Quatezo.Net
                         else
                         {
                             // Previous block ended with CR
-                            endedWithAt = false;
+                            endedWithCr = false;
                             if (length >= 0)
                             {
                                 count = (int)Math.Min(length - totalRead, count);
@@ -268,7 +268,7 @@ namespace Quatezo.Net
                             // writes unconverted.
                             if (buf[count - 1] == (byte)'\r')
                             {
-                                endedWithAt = true;
+                                endedWithCr = true;
                                 count--;
                                 // A block made of only a CR writes nothing yet; the loop reads
                                 // again to learn whether an LF follows.
@@ -769,7 +769,7 @@ namespace Quatezo.Net
 
             _ftp = new MainCommunicator(this, _encoding, _serverBrand);
             _ftp.Timeout = _timeout;
-            RemoteServerOs ftpType;
+            RemoteServerOs serverType;
             // These brands are taken to be Windows hosts, and this hint is passed to the connect
             // handshake. A server type already set by the user is kept.
             switch (_serverBrand)
@@ -780,20 +780,20 @@ namespace Quatezo.Net
                 case SftpServers.BitVise:
                 case SftpServers.CoreFtp:
                 {
-                    ftpType = RemoteServerOs.Windows;
+                    serverType = RemoteServerOs.Windows;
                     break;
                 }
 
                 default:
                 {
-                    ftpType = RemoteServerOs.Unknown;
+                    serverType = RemoteServerOs.Unknown;
                     break;
                 }
             }
-            ftpType = _ftp.Connect(_channel, ftpType);
+            serverType = _ftp.Connect(_channel, serverType);
             if (_serverType == RemoteServerOs.Unknown)
             {
-                _serverType = ftpType;
+                _serverType = serverType;
             }
             DetermineCurrentPath();
         }
