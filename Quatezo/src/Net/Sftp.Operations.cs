@@ -18,8 +18,8 @@ namespace Quatezo.Net
 		// Transfer speed optimizing
 		private int _uploadBlocks			= 4;		// Number of blocks to pre-send to reply
 		private int _uploadBlockSize			= 28 *1024;	// Number of bytes to send as block
-		private int _downloadBlocks			= 4;
-		private int _downloadBlockSize		= 28 *1024;
+		private int _downloadBlocks			= DefaultDownloadBlocks;
+		private int _downloadBlockSize		= DefaultDownloadBuffer;
 		// Parameters
 		private bool _enableSftp4			= true;		// Use SFTP v4 when available
 		private SshHostKeyAlgorithm _hostKey	= (SshHostKeyAlgorithm)255;
