@@ -251,11 +251,11 @@ internal class PckFxpHandle : Packet
 #region NAME
 /// <summary>
 /// Parses a name reply into one SftpFileInfo per entry. Each entry is built with the given file
-/// system, path, version and option.
+/// system, path, version and WS_FTP workaround flag.
 /// </summary>
 internal class PckFxpName : Packet
 {
-    public PckFxpName(Quatezo.IO.FileSystem fileSystem, String path, Byte[] buffer, int offset, int length, Encoding encoding, int version, Boolean option)
+    public PckFxpName(Quatezo.IO.FileSystem fileSystem, String path, Byte[] buffer, int offset, int length, Encoding encoding, int version, Boolean workaroundWsFtp)
     {
         SshPacketParser reader = new SshPacketParser(buffer, offset, length, encoding);
         if (reader.ReadByte() != (byte)SshPacketType.SSH_FXP_NAME)
@@ -268,7 +268,7 @@ internal class PckFxpName : Packet
         // an empty array, not null.
         for (int index = 0; index < count; index++)
         {
-            SftpFileInfo info = new SftpFileInfo(fileSystem, path, reader, version, option);
+            SftpFileInfo info = new SftpFileInfo(fileSystem, path, reader, version, workaroundWsFtp);
             list.Add(info);
         }
         // The typed ToArray overload is needed so the cast to SftpFileInfo[] succeeds.
@@ -295,9 +295,9 @@ internal class PckFxpName : Packet
 #region MKDIR
 internal class PckFxpMkDir : Packet
 {
-    public PckFxpMkDir(UInt32 requestId, String path, Int32 flags)
+    public PckFxpMkDir(UInt32 requestId, String path, Int32 version)
     {
-        this.flags = flags;
+        this.version = version;
         this.requestId = requestId;
         this.path = path;
         // A new default SftpFileAttributes is always sent. The request carries no caller-supplied
@@ -306,14 +306,14 @@ internal class PckFxpMkDir : Packet
     }
     public override string ToString() { return string.Format(CultureInfo.InvariantCulture, "SSH_FXP_MKDIR, Path:'{0}', Id:{1}", this.path, this.requestId); }
     /// <summary>
-    /// The attributes are written with the flags value as their argument.
+    /// The attributes are written for the stored version.
     /// </summary>
-    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_MKDIR); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.flags); }
+    public override void Write(MemoryStreamEx writer) { Write(writer, (byte)SshPacketType.SSH_FXP_MKDIR); Write(writer, this.requestId); Write(writer, this.path); this.attributes.Write(writer, this.version); }
     #region Fields
     private SftpFileAttributes attributes;
     private string path;
     private uint requestId;
-    private int flags;
+    private int version;
     #endregion
 }
 #endregion
