@@ -346,9 +346,9 @@ namespace NorraTix.Net
         public event EventHandler<AsyncMethodCompletedEventArgs> SetFilePermissionsCompleted
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { loginCompleted += value; }
+            add { setFilePermissionsCompleted += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { loginCompleted -= value; }
+            remove { setFilePermissionsCompleted -= value; }
         }
 
         /// <summary>
@@ -357,12 +357,12 @@ namespace NorraTix.Net
         /// <param name="asyncResult">The IAsyncResult object returned by the BeginSetFilePermissions method.</param>
         protected virtual void OnSetFilePermissionsCompleted(IAsyncResult asyncResult)
         {
-            if (loginCompleted == null)
+            if (setFilePermissionsCompleted == null)
                 return;
             if (SynchronizingObject != null)
-                SynchronizingObject.BeginInvoke(loginCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                SynchronizingObject.BeginInvoke(setFilePermissionsCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
             else
-                loginCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                setFilePermissionsCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
         }
 
         #endregion
@@ -503,9 +503,9 @@ namespace NorraTix.Net
         public event EventHandler<AsyncMethodCompletedEventArgs> GetServerTimeDifferenceCompleted
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { fileExistsCompleted += value; }
+            add { getServerTimeDifferenceCompleted += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { fileExistsCompleted -= value; }
+            remove { getServerTimeDifferenceCompleted -= value; }
         }
 
         /// <summary>
@@ -514,12 +514,12 @@ namespace NorraTix.Net
         /// <param name="asyncResult">The IAsyncResult object returned by the BeginGetServerTimeDifference method.</param>
         protected virtual void OnGetServerTimeDifferenceCompleted(IAsyncResult asyncResult)
         {
-            if (fileExistsCompleted == null)
+            if (getServerTimeDifferenceCompleted == null)
                 return;
             if (SynchronizingObject != null)
-                SynchronizingObject.BeginInvoke(fileExistsCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                SynchronizingObject.BeginInvoke(getServerTimeDifferenceCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
             else
-                fileExistsCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                getServerTimeDifferenceCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
         }
 
         #endregion
@@ -577,9 +577,9 @@ namespace NorraTix.Net
         public event EventHandler<AsyncMethodCompletedEventArgs> SetMultipleFilesPermissionsCompleted
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { directoryExistsCompleted += value; }
+            add { setMultipleFilesPermissionsCompleted += value; }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { directoryExistsCompleted -= value; }
+            remove { setMultipleFilesPermissionsCompleted -= value; }
         }
 
         /// <summary>
@@ -588,12 +588,12 @@ namespace NorraTix.Net
         /// <param name="asyncResult">The IAsyncResult object returned by the BeginSetMultipleFilesPermissions method.</param>
         protected virtual void OnSetMultipleFilesPermissionsCompleted(IAsyncResult asyncResult)
         {
-            if (directoryExistsCompleted == null)
+            if (setMultipleFilesPermissionsCompleted == null)
                 return;
             if (SynchronizingObject != null)
-                SynchronizingObject.BeginInvoke(directoryExistsCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+                SynchronizingObject.BeginInvoke(setMultipleFilesPermissionsCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
             else
-                directoryExistsCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
+                setMultipleFilesPermissionsCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
         }
 
         #endregion

@@ -51,11 +51,11 @@ namespace NorraTix.Net {
             // removing from several threads cannot lose a subscriber.
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
-                this.deleteFileCompleted += value;
+                this.uploadFileCompleted += value;
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             remove {
-                this.deleteFileCompleted -= value;
+                this.uploadFileCompleted -= value;
             }
         }
         /// <summary>
@@ -63,14 +63,14 @@ namespace NorraTix.Net {
         /// between on another thread, the call can fail.
         /// </summary>
         protected virtual void OnUploadFileCompleted(System.IAsyncResult asyncResult) {
-            if ((this.deleteFileCompleted != null)) {
+            if ((this.uploadFileCompleted != null)) {
                 if ((this.SynchronizingObject != null)) {
-                    this.SynchronizingObject.BeginInvoke(this.deleteFileCompleted, new object[] {
+                    this.SynchronizingObject.BeginInvoke(this.uploadFileCompleted, new object[] {
                                 this,
                                 new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.deleteFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.uploadFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -181,22 +181,22 @@ namespace NorraTix.Net {
         public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> UploadUniqueFileCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
-                this.renameFileCompleted += value;
+                this.uploadUniqueFileCompleted += value;
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             remove {
-                this.renameFileCompleted -= value;
+                this.uploadUniqueFileCompleted -= value;
             }
         }
         protected virtual void OnUploadUniqueFileCompleted(System.IAsyncResult asyncResult) {
-            if ((this.renameFileCompleted != null)) {
+            if ((this.uploadUniqueFileCompleted != null)) {
                 if ((this.SynchronizingObject != null)) {
-                    this.SynchronizingObject.BeginInvoke(this.renameFileCompleted, new object[] {
+                    this.SynchronizingObject.BeginInvoke(this.uploadUniqueFileCompleted, new object[] {
                                 this,
                                 new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.renameFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.uploadUniqueFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -235,22 +235,22 @@ namespace NorraTix.Net {
         public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> ReadResponseCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
-                this.createDirectoryCompleted += value;
+                this.readResponseCompleted += value;
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             remove {
-                this.createDirectoryCompleted -= value;
+                this.readResponseCompleted -= value;
             }
         }
         protected virtual void OnReadResponseCompleted(System.IAsyncResult asyncResult) {
-            if ((this.createDirectoryCompleted != null)) {
+            if ((this.readResponseCompleted != null)) {
                 if ((this.SynchronizingObject != null)) {
-                    this.SynchronizingObject.BeginInvoke(this.createDirectoryCompleted, new object[] {
+                    this.SynchronizingObject.BeginInvoke(this.readResponseCompleted, new object[] {
                                 this,
                                 new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.createDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.readResponseCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -276,22 +276,22 @@ namespace NorraTix.Net {
         public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> SendCommandCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
-                this.deleteDirectoryCompleted += value;
+                this.sendCommandCompleted += value;
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             remove {
-                this.deleteDirectoryCompleted -= value;
+                this.sendCommandCompleted -= value;
             }
         }
         protected virtual void OnSendCommandCompleted(System.IAsyncResult asyncResult) {
-            if ((this.deleteDirectoryCompleted != null)) {
+            if ((this.sendCommandCompleted != null)) {
                 if ((this.SynchronizingObject != null)) {
-                    this.SynchronizingObject.BeginInvoke(this.deleteDirectoryCompleted, new object[] {
+                    this.SynchronizingObject.BeginInvoke(this.sendCommandCompleted, new object[] {
                                 this,
                                 new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.deleteDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.sendCommandCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -489,22 +489,22 @@ namespace NorraTix.Net {
         public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> GetCurrentDirectoryCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
-                this.changeDirectoryCompleted += value;
+                this.getCurrentDirectoryCompleted += value;
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             remove {
-                this.changeDirectoryCompleted -= value;
+                this.getCurrentDirectoryCompleted -= value;
             }
         }
         protected virtual void OnGetCurrentDirectoryCompleted(System.IAsyncResult asyncResult) {
-            if ((this.changeDirectoryCompleted != null)) {
+            if ((this.getCurrentDirectoryCompleted != null)) {
                 if ((this.SynchronizingObject != null)) {
-                    this.SynchronizingObject.BeginInvoke(this.changeDirectoryCompleted, new object[] {
+                    this.SynchronizingObject.BeginInvoke(this.getCurrentDirectoryCompleted, new object[] {
                                 this,
                                 new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.changeDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.getCurrentDirectoryCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }
@@ -542,22 +542,22 @@ namespace NorraTix.Net {
         public event System.EventHandler<Quatezo.AsyncMethodCompletedEventArgs> DownloadFileCompleted {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             add {
-                this.connectCompleted += value;
+                this.downloadFileCompleted += value;
             }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             remove {
-                this.connectCompleted -= value;
+                this.downloadFileCompleted -= value;
             }
         }
         protected virtual void OnDownloadFileCompleted(System.IAsyncResult asyncResult) {
-            if ((this.connectCompleted != null)) {
+            if ((this.downloadFileCompleted != null)) {
                 if ((this.SynchronizingObject != null)) {
-                    this.SynchronizingObject.BeginInvoke(this.connectCompleted, new object[] {
+                    this.SynchronizingObject.BeginInvoke(this.downloadFileCompleted, new object[] {
                                 this,
                                 new Quatezo.AsyncMethodCompletedEventArgs(asyncResult)});
                 }
                 else {
-                    this.connectCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
+                    this.downloadFileCompleted(this, new Quatezo.AsyncMethodCompletedEventArgs(asyncResult));
                 }
             }
         }

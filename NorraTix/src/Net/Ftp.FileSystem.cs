@@ -742,9 +742,9 @@ namespace NorraTix.Net
       // Synchronized accessors lock on the instance, so concurrent subscribe and unsubscribe calls
       // cannot lose a delegate.
       [MethodImpl(MethodImplOptions.Synchronized)]
-      add { openFileCompleted += value; }
+      add { resumeUploadFileCompleted += value; }
       [MethodImpl(MethodImplOptions.Synchronized)]
-      remove { openFileCompleted -= value; }
+      remove { resumeUploadFileCompleted -= value; }
     }
 
     protected virtual void OnResumeUploadFileCompleted(IAsyncResult asyncResult)
@@ -752,15 +752,15 @@ namespace NorraTix.Net
       // If no handler is attached, the method returns at once. With a SynchronizingObject, the
       // handler is posted through BeginInvoke and runs later on that object's thread. Otherwise it
       // runs synchronously on the completing thread.
-      if (openFileCompleted == null) return;
+      if (resumeUploadFileCompleted == null) return;
 
       if (SynchronizingObject != null)
       {
-        SynchronizingObject.BeginInvoke(openFileCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
+        SynchronizingObject.BeginInvoke(resumeUploadFileCompleted, new object[] { this, new AsyncMethodCompletedEventArgs(asyncResult) });
       }
       else
       {
-        openFileCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
+        resumeUploadFileCompleted(this, new AsyncMethodCompletedEventArgs(asyncResult));
       }
     }
 

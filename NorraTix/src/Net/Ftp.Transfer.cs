@@ -924,12 +924,12 @@ namespace NorraTix.Net
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			add
 			{
-				downloadDirectoryCompleted += value;
+				keepAliveCompleted += value;
 			}
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			remove
 			{
-				downloadDirectoryCompleted -= value;
+				keepAliveCompleted -= value;
 			}
 		}
 		
@@ -942,7 +942,7 @@ namespace NorraTix.Net
 		/// </param>
 		protected virtual void OnKeepAliveCompleted(IAsyncResult asyncResult)
 		{
-			EventHandler<AsyncMethodCompletedEventArgs> asyncEvent = downloadDirectoryCompleted;
+			EventHandler<AsyncMethodCompletedEventArgs> asyncEvent = keepAliveCompleted;
 			if (asyncEvent != null) {
 				// With a synchronizing object, handlers run through its BeginInvoke (for example
 				// on a UI thread) and this call does not wait for them.

@@ -91,21 +91,21 @@ namespace NorraTix.Net
 		private Boolean isReadyForCommands;
 		private String currentDirectory2;
 		internal Int32 abortState;
-		private EventHandler<AsyncMethodCompletedEventArgs> downloadDirectoryCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> keepAliveCompleted;
 		private EventHandler<AsyncMethodCompletedEventArgs> authenticateCompletedHandler;
-		private EventHandler<AsyncMethodCompletedEventArgs> deleteFileCompleted;
-		private EventHandler<AsyncMethodCompletedEventArgs> renameFileCompleted;
-		private EventHandler<AsyncMethodCompletedEventArgs> createDirectoryCompleted;
-		private EventHandler<AsyncMethodCompletedEventArgs> deleteDirectoryCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> uploadFileCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> uploadUniqueFileCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> readResponseCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> sendCommandCompleted;
 		private EventHandler<AsyncMethodCompletedEventArgs> clearCommandChannelCompletedHandler;
 		private EventHandler<AsyncMethodCompletedEventArgs> connectCompletedHandler;
 		private EventHandler<AsyncMethodCompletedEventArgs> disconnectCompletedHandler;
-		private EventHandler<AsyncMethodCompletedEventArgs> changeDirectoryCompleted;
-		private EventHandler<AsyncMethodCompletedEventArgs> connectCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> getCurrentDirectoryCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> downloadFileCompleted;
 		private EventHandler<AsyncMethodCompletedEventArgs> appendFileCompletedHandler;
-		private EventHandler<AsyncMethodCompletedEventArgs> loginCompleted;
-		private EventHandler<AsyncMethodCompletedEventArgs> fileExistsCompleted;
-		private EventHandler<AsyncMethodCompletedEventArgs> directoryExistsCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> setFilePermissionsCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> getServerTimeDifferenceCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> setMultipleFilesPermissionsCompleted;
 		private CommandResponseEventHandler commandResponseHandler;
 		private FtpListingEventHandler listingHandler;
 		private RemoteFileSystemStateChangedEventHandler stateChangedHandler;
@@ -117,7 +117,7 @@ namespace NorraTix.Net
 		private Boolean changeDirBeforeFileOperation;
 		private Int32 port;
 		private String userName;
-		private EventHandler<AsyncMethodCompletedEventArgs> openFileCompleted;
+		private EventHandler<AsyncMethodCompletedEventArgs> resumeUploadFileCompleted;
 		private EventHandler<AsyncMethodCompletedEventArgs> resumeDownloadHandler;
 
 		public void DownloadFiles(String remoteDirectoryPath, IFileInfo[] remoteFilesToTransfer, FileSystem destinationFileSystem, String destinationDirectoryPath, TransferOptions options)
