@@ -398,23 +398,22 @@ namespace NorraTix.Net
 			// them. A change to one list must be made in the other too.
 			abortTimeout = 3000;
 			downloadBuffer = new byte[65536];
-			blockBuffer = new byte[65536];
+			uploadBuffer = new byte[65536];
 			localPortRange = DefaultSettings.Default;
-			transferMode2 = FtpTransferMode.Stream;
+			requestedTransferMode = FtpTransferMode.Stream;
 			// Every protocol feature is enabled except Mode1.
 			features = ProtocolFeatures.All & ~ProtocolFeatures.Mode1;
 			encoding = Encoding.Default;
 			keepAliveMilliseconds = 600000;
 			commandState = new FeatureFlags();
-			isListing = true;
+			passive = true;
 			proxy = new FtpProxy();
-			isDisposed = true;
+			secureDataTransfers = true;
 			syncRoot = new object();
 			connectionTimeoutMilliseconds = 60000;
-			// 65536 in the timeout and port fields is just past the largest valid port, 65535. It
-			// likely acts as a "not set" marker.
-			commandTimeout2 = 65536;
-			activePort = 65536;
+			// Both block sizes start at 65536 bytes, the length of the two buffers above.
+			uploadBlockSize = 65536;
+			downloadBlockSize = 65536;
 			changeDirBeforeListing = true;
 
 			#region Validate parameters
@@ -454,20 +453,20 @@ namespace NorraTix.Net
 		{
 			abortTimeout = 3000;
 			downloadBuffer = new byte[65536];
-			blockBuffer = new byte[65536];
+			uploadBuffer = new byte[65536];
 			localPortRange = DefaultSettings.Default;
-			transferMode2 = FtpTransferMode.Stream;
+			requestedTransferMode = FtpTransferMode.Stream;
 			features = ProtocolFeatures.All & ~ProtocolFeatures.Mode1;
 			encoding = Encoding.Default;
 			keepAliveMilliseconds = 600000;
 			commandState = new FeatureFlags();
-			isListing = true;
+			passive = true;
 			proxy = new FtpProxy();
-			isDisposed = true;
+			secureDataTransfers = true;
 			syncRoot = new object();
 			connectionTimeoutMilliseconds = 60000;
-			commandTimeout2 = 65536;
-			activePort = 65536;
+			uploadBlockSize = 65536;
+			downloadBlockSize = 65536;
 			changeDirBeforeListing = true;
 
 			CFCreate();
@@ -654,7 +653,7 @@ namespace NorraTix.Net
 
 				// CCC on its own leaves data-channel protection as it was. The protection setting
 				// is applied first, while the command channel is still encrypted.
-				SetDataProtection(isDisposed);
+				SetDataProtection(secureDataTransfers);
 
 				SslOptions flagsSocket = ss.GetOptions();
 				flagsSocket.SetFlags(flagsSocket.GetFlags() | SslOptionFlags.AllowNotDisposableData);

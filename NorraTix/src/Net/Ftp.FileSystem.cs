@@ -131,7 +131,7 @@ namespace NorraTix.Net
       result.hostName = hostName;
       result.port = port;
       result.asyncArgs = asyncArgs;
-      result.activePort = activePort;
+      result.downloadBlockSize = downloadBlockSize;
       result.encoding = encoding;
       result.serverType = serverType;
       result.connectionTimeoutMilliseconds = connectionTimeoutMilliseconds;
@@ -278,24 +278,24 @@ namespace NorraTix.Net
     [Category("Data Transfer"), Description("Specifies the maximum allowed upload speed, in kilobytes. For unlimited speed, set this to zero."), DefaultValue(0)]
     public int MaxUploadSpeed
     {
-      get { return activeThreads; }
+      get { return uploadSpeedLimit; }
       set
       {
         if (value < 0) throw new ArgumentOutOfRangeException("value", value, "Argument is out of range of valid values.");
         ThrottledStream bc;
         lock (syncRoot)
         {
-          activeThreads = value;
+          uploadSpeedLimit = value;
           bc = transferStream;
-          if (bc != null) bc.SetWriteLimit(activeThreads);
+          if (bc != null) bc.SetWriteLimit(uploadSpeedLimit);
         }
       }
     }
     [Description("Specifies the value which specifies the way data transfers are made."), Category("Data Transfer"), DesignerSerializationVisibility(DesignerSerializationVisibility.Content), DefaultValue(true)]
     public bool Passive
     {
-      get { return isListing; }
-      set { isListing = value; }
+      get { return passive; }
+      set { passive = value; }
     }
     /// <summary>
     /// Gets or sets an object that controls proxy settings of the current Ftp.
@@ -341,8 +341,8 @@ namespace NorraTix.Net
     [Description("Indicates whether data transfers are secure."), Category("Data Transfer"), DefaultValue(true)]
     public bool SecureDataTransfers
     {
-      get { return isDisposed; }
-      set { isDisposed = value; }
+      get { return secureDataTransfers; }
+      set { secureDataTransfers = value; }
     }
     /// <summary>
     /// When connected, holds the type of the server.
@@ -389,7 +389,7 @@ namespace NorraTix.Net
     [Description("Specifies the data transfer mode."), Category("Data Transfer"), DefaultValue(FtpTransferMode.Stream)]
     public FtpTransferMode TransferMode
     {
-      get { return transferMode2; }
+      get { return requestedTransferMode; }
       set
       {
         // The switch rejects casts of undefined integers to the enum, which the type system alone
@@ -400,7 +400,7 @@ namespace NorraTix.Net
           case FtpTransferMode.ZlibCompressed:
           case FtpTransferMode.Block:
             Lock();
-            transferMode2 = value;
+            requestedTransferMode = value;
             Unlock();
             break;
           default:
@@ -430,29 +430,29 @@ namespace NorraTix.Net
     [Category("Data Transfer"), Description("Specifies the size of the upload buffer. Allowed values are 2048 to 16777216."), DefaultValue(65536)]
     public int UploadBlockSize
     {
-      get { return commandTimeout2; }
+      get { return uploadBlockSize; }
       set
       {
         // The buffer is reallocated together with the size under the lock, so the stored size and
         // the buffer length always match.
         if (value < 2048 || value > 16777216) throw new ArgumentOutOfRangeException("value", value, "Argument is out of range of valid values.");
         Lock();
-        commandTimeout2 = value;
-        blockBuffer = new byte[value];
+        uploadBlockSize = value;
+        uploadBuffer = new byte[value];
         Unlock();
       }
     }
     [DefaultValue(65536), Category("Data Transfer"), Description("Specifies the size of the download buffer. Allowed values are 2048 to 65536.")]
     public int DownloadBlockSize
     {
-      get { return activePort; }
+      get { return downloadBlockSize; }
       set
       {
         // The buffer is replaced with the size under the lock, so no transfer reads a buffer whose
         // length differs from the stored size.
         if (value < 2048 || value > 16777216) throw new ArgumentOutOfRangeException("value", value, "Argument is out of range of valid values.");
         Lock();
-        activePort = value;
+        downloadBlockSize = value;
         downloadBuffer = new byte[value];
         Unlock();
       }

@@ -176,7 +176,7 @@ namespace NorraTix.Net
 				commandQueue = new FtpDownloadStream(this, commandQueue, receiveCommand, beginOffset, 0);
 				transferStream = new ThrottledStream(commandQueue);
 				transferStream.SetReadLimit(downloadSpeedLimit);
-				transferStream.SetWriteLimit(activeThreads);
+				transferStream.SetWriteLimit(uploadSpeedLimit);
 				TransferData(true, receiveCommand, commandQueue, destinationFileSystem, destinationPath, beginOffset, 0, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, remotePath, null, fileLength, rDataChannel);
 			}
 			catch (Exception exception)
@@ -198,9 +198,9 @@ namespace NorraTix.Net
 					bool aborting = false;
 					for (; ; )
 					{
-						// activePort is used as the read size for downloadBuffer, so it must not
-						// exceed the buffer length.
-						int bytesRead = stream.Read(downloadBuffer, 0, activePort);
+						// downloadBlockSize is used as the read size for downloadBuffer, so it must
+						// not exceed the buffer length.
+						int bytesRead = stream.Read(downloadBuffer, 0, downloadBlockSize);
 						if (bytesRead == 0)
 							break;
 						rDataChannel.Write(downloadBuffer, 0, bytesRead);
@@ -839,7 +839,7 @@ namespace NorraTix.Net
 				serverFeatures = ProtocolFeatures.None;
 				transferType = FtpTransferType.Binary;
 				commandTimeout = -1;
-				transferMode2 = FtpTransferMode.Stream;
+				requestedTransferMode = FtpTransferMode.Stream;
 				transferMode = FtpTransferMode.Stream;
 				Proxy2 = null;
 				password = null;

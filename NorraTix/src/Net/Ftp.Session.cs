@@ -644,7 +644,7 @@ namespace NorraTix.Net
 				EnsureConnected();
 				commandQueue = new FileTransferStream(this, commandQueue, command, remoteOffset, -1, remotePath);
 				transferStream = new ThrottledStream(commandQueue);
-				transferStream.SetWriteLimit(activeThreads);
+				transferStream.SetWriteLimit(uploadSpeedLimit);
 				TransferData(false, command, commandQueue, null, null, remoteOffset, 0, TransferState.Uploading, remotePath, null, -1, null);
 			}
 			catch (Exception e)

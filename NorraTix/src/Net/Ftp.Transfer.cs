@@ -369,7 +369,7 @@ namespace NorraTix.Net
 			TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer started.");
 			
 			if (authRequired)
-				SetDataProtection(isDisposed);
+				SetDataProtection(secureDataTransfers);
 			
 			FtpTransferType type;
 			bool raiseEvent;
@@ -388,8 +388,8 @@ namespace NorraTix.Net
 			if ((int)type != commandTimeout)
 				SetTransferType(type);
 			
-			if (transferMode2 != transferMode)
-				SetTransferMode(transferMode2);
+			if (requestedTransferMode != transferMode)
+				SetTransferMode(requestedTransferMode);
 			
 			// When PrepareConnection returns true the data connection is already set up, for
 			// example a reused block-mode connection, so no PASV or PORT is sent.
@@ -407,7 +407,7 @@ namespace NorraTix.Net
 						throw new FtpException(response);
 				} else {
 					bool xfb = serverType == ServerType.Xfb;
-					if (isListing || Proxy2.ProxyType == FtpProxyType.HttpConnect) {
+					if (passive || Proxy2.ProxyType == FtpProxyType.HttpConnect) {
 						// Passive mode.
 						if ((serverFeatures & features & ProtocolFeatures.Mode8) != 0)
 							SendPret(command);
@@ -476,9 +476,9 @@ namespace NorraTix.Net
 						RaiseTransferProgress(download, raiseEvent, state, remotePath, stream, localFileSystem, localPath, remoteOffset, localOffset, length, targetStream);
 					}
 					
-					// Xfb listings were already secured before the command was sent and are
-					// skipped here.
-					if (dataProtection == ConnectionPhase.Connecting && (!xfb || !isListing)) {
+					// Xfb passive connections were already secured before the command was sent and
+					// are skipped here.
+					if (dataProtection == ConnectionPhase.Connecting && (!xfb || !passive)) {
 						try {
 							dataStream.SecureDataConnection(sslOptions, lastResponse, commandState, state);
 						} catch (SecureSocketException ex) {
@@ -620,7 +620,7 @@ namespace NorraTix.Net
 				transferStream.SetReadLimit(downloadSpeedLimit);
 				// Argument checks run before Lock, so invalid input never takes the lock. Failures
 				// after Lock release it before the exception propagates.
-				transferStream.SetWriteLimit(activeThreads);
+				transferStream.SetWriteLimit(uploadSpeedLimit);
 				TransferData(false, command, commandQueue, sourceFileSystem, sourcePath, remoteOffset, sourceOffset, TransferState.Uploading, remotePath, source, length, null);
 			} catch (Exception ex) {
 				Unlock();
@@ -644,11 +644,11 @@ namespace NorraTix.Net
 					while (true) {
 						int count = UploadBlockSize;
 						if (deflateStream != null) {
-							count = source.Read(blockBuffer, 0, count);
+							count = source.Read(uploadBuffer, 0, count);
 							if (count == 0)
 								break;
 							
-							transferStream.Write(blockBuffer, 0, count);
+							transferStream.Write(uploadBuffer, 0, count);
 							ResetLastTickCount();
 							// With compression, Write takes the compressed bytes, but progress
 							// reports the uncompressed bytes consumed from the source. The
@@ -663,11 +663,11 @@ namespace NorraTix.Net
 							if (length >= 0L)
 								count = (int)Math.Min(length - transferred, (long)count);
 							if (count != 0)
-								count = source.Read(blockBuffer, 0, count);
+								count = source.Read(uploadBuffer, 0, count);
 							if (count == 0)
 								break;
 							
-							transferStream.Write(blockBuffer, 0, count);
+							transferStream.Write(uploadBuffer, 0, count);
 							transferred += count;
 							ResetLastTickCount();
 						}

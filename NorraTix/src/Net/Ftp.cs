@@ -41,7 +41,7 @@ namespace NorraTix.Net
 		private String passwordSuffix;
 		private String password;
 		private Byte[] downloadBuffer;
-		private Byte[] blockBuffer;
+		private Byte[] uploadBuffer;
 		private AsyncResultEx asyncOperation;
 		private Verbosity dataChannel;
 		private ConnectionPhase pretSupport;
@@ -51,7 +51,7 @@ namespace NorraTix.Net
 		private FtpConnection controlConnection;
 		private FtpDataStream commandQueue;
 		private ThrottledStream transferStream;
-		private FtpTransferMode transferMode2;
+		private FtpTransferMode requestedTransferMode;
 		private FtpTransferType transferType;
 		private ProtocolFeatures features;
 		private Encoding encoding;
@@ -63,16 +63,16 @@ namespace NorraTix.Net
 		private Int64 restOffset;
 		private Boolean isTransferring;
 		private Int32 downloadSpeedLimit;
-		private Int32 activeThreads;
+		private Int32 uploadSpeedLimit;
 		private static Int32 instanceCount;
 		private Int32 pendingCommands;
 		private Int32 lastCommandTick;
 		internal FeatureFlags commandState;
-		private Boolean isListing;
+		private Boolean passive;
 		private FtpProxy proxy;
 		private Boolean authRequired;
 		private ConnectionPhase dataProtection;
-		private Boolean isDisposed;
+		private Boolean secureDataTransfers;
 		private SecurityMode securityMode;
 		private String hostName;
 		private ServerType serverType;
@@ -85,8 +85,8 @@ namespace NorraTix.Net
 		private Int32 lastActivityTick;
 		private TransferState transferState;
 		private AccessMode certificateVerification;
-		private Int32 commandTimeout2;
-		private Int32 activePort;
+		private Int32 uploadBlockSize;
+		private Int32 downloadBlockSize;
 		private Boolean commandBusy;
 		private Boolean isReadyForCommands;
 		private String currentDirectory2;
