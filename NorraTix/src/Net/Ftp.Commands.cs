@@ -594,12 +594,12 @@ namespace NorraTix.Net
 			// The cached directory is updated before validation. It is kept only for rooted paths
 			// without "..", because a relative or ".."-containing path cannot be resolved without
 			// asking the server. Null clears it.
-			if(remotePath == currentDirectory2)
+			if(remotePath == workingDirectory)
 				return;
 			if(this.IsPathRooted(remotePath) && remotePath.IndexOf("..") == -1)
-				currentDirectory2 = remotePath;
+				workingDirectory = remotePath;
 			else
-				currentDirectory2 = null;
+				workingDirectory = null;
 
 			#region Validate parameters
 			if(remotePath == null)
@@ -684,8 +684,8 @@ namespace NorraTix.Net
 				// restored instead.
 				ss = null;
 
-				// authRequired is cleared because the command channel is now plain.
-				this.authRequired = false;
+				// connectionSecured is cleared because the command channel is now plain.
+				this.connectionSecured = false;
 			}
 			catch(Exception ex)
 			{
@@ -869,10 +869,10 @@ namespace NorraTix.Net
 							throw new SecureSocketException(e.Message, e);
 						}
 
-						certificateVerification = AccessMode.Write;
+						authMechanism = AccessMode.Write;
 						sslOptions = secureSocketClientConnection;
 						securityMode = security;
-						authRequired = true;
+						connectionSecured = true;
 					}
 
 					SetState(RemoteFileSystemState.Connected);
@@ -895,10 +895,10 @@ namespace NorraTix.Net
 							throw new FtpException(e);
 					}
 
-					// The proxy switch below may put a prefix and suffix around the login
-					// password. Both are reset first so values from an earlier connection on this
-					// instance never carry over.
-					password = "";
+					// The proxy switch below may put a suffix after the login user name and one
+					// after the password. Both are reset first so values from an earlier connection
+					// on this instance never carry over.
+					userNameSuffix = "";
 					passwordSuffix = "";
 
 					// The proxy type is captured before the switch because each proxy branch
@@ -930,9 +930,9 @@ namespace NorraTix.Net
 							break;
 
 						// USER proxy: nothing is sent now. The target host is folded into the
-						// password for the later login, for example "@ftp.host:2121".
+						// user name for the later login, for example "@ftp.host:2121".
 						case FtpProxyType.User:
-							password = "@" + serverName;
+							userNameSuffix = "@" + serverName;
 
 							if (!String.IsNullOrEmpty(Proxy2.UserName))
 							{
@@ -945,10 +945,10 @@ namespace NorraTix.Net
 									serverType = ServerType.BlueCoat;
 
 								if (serverType == ServerType.BlueCoat)
-									password = "@" + serverName + " " + Proxy2.UserName;
+									userNameSuffix = "@" + serverName + " " + Proxy2.UserName;
 								else
 								{
-									password = "@" + Proxy2.UserName + password;
+									userNameSuffix = "@" + Proxy2.UserName + userNameSuffix;
 									if (!String.IsNullOrEmpty(Proxy2.Password))
 										passwordSuffix = "@" + Proxy2.Password;
 								}
@@ -1029,22 +1029,22 @@ namespace NorraTix.Net
 						else if(response_rawResponse.IndexOf("Gene6") >= 0)
 						{
 							serverType = ServerType.Gene6;
-							// For Gene6 and vsFTPd, responseCode records a version band taken from
+							// For Gene6 and vsFTPd, serverVersion records a version band taken from
 							// the greeting. Elsewhere it can select server-specific behaviour. The
 							// vsFTPd checks go from the most specific version text to a catch-all
 							// of 21.
 							if(response_rawResponse.IndexOf("v3.0") >= 0 || response_rawResponse.IndexOf("v3.1") >= 0)
-								responseCode = 30;
+								serverVersion = 30;
 						}
 						else if(response_rawResponse.IndexOf("vsFTPd") >= 0)
 						{
 							serverType = ServerType.VsFtpd;
 							if(response_rawResponse.IndexOf("vsFTPd 1.") >= 0)
-								responseCode = 10;
+								serverVersion = 10;
 							else if(response_rawResponse.IndexOf("vsFTPd 2.0") >= 0)
-								responseCode = 20;
+								serverVersion = 20;
 							else
-								responseCode = 21;
+								serverVersion = 21;
 						}
 					}
 

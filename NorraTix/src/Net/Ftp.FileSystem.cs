@@ -143,7 +143,7 @@ namespace NorraTix.Net
     {
       // The current working directory is known to exist, so the base check, which may issue server
       // commands, is skipped for it.
-      if (directoryPath == currentDirectory2) return;
+      if (directoryPath == workingDirectory) return;
       base.EnsuresDirectoryCreated(directoryPath);
     }
     /// <summary>
@@ -197,7 +197,7 @@ namespace NorraTix.Net
           // The check and the read are done under syncRoot, so a concurrent disconnect cannot
           // clear controlConnection between them.
           if (controlConnection == null) throw new InvalidOperationException("Not connected to the server.");
-          result = authRequired;
+          result = connectionSecured;
         }
         return result;
       }

@@ -71,7 +71,7 @@ namespace NorraTix.Net
 			// enables; otherwise UTF-8 stays off and GetEncoding uses the configured encoding.
 			if (((long) serverFeatures & (long) features & 1024L) == 0L)
 			{
-				isReadyForCommands = false;
+				utf8Enabled = false;
 				return;
 			}
 			if (serverType == ServerType.Gene6)
@@ -81,14 +81,14 @@ namespace NorraTix.Net
 				ReceiveResponse(0);
 			}
 			SendCommand2("OPTS UTF8 ON");
-			isReadyForCommands = ReceiveResponse(0).codeGroup == 2;
+			utf8Enabled = ReceiveResponse(0).codeGroup == 2;
 		}
 		private bool IsDirectory(string path)
 		{
 			FtpResponse response;
-			// Gene6 uses MLST only when responseCode is 32 or more; other servers use it whenever
+			// Gene6 uses MLST only when serverVersion is 32 or more; other servers use it whenever
 			// bit 1 is enabled on both sides.
-			if (serverType != ServerType.Gene6 || serverType == ServerType.Gene6 && responseCode >= 32)
+			if (serverType != ServerType.Gene6 || serverType == ServerType.Gene6 && serverVersion >= 32)
 			{
 				if (((long) serverFeatures & (long) features & 1L) != 0L)
 				{
@@ -97,11 +97,11 @@ namespace NorraTix.Net
 					return response.Code == 250 && FtpListParser.ParseTypeFact(FtpResponseParser.ParseMlstLine(response.RawResponse)) == "dir";
 				}
 			}
-			if (commandTimeout != 1)
+			if (currentTransferType != (int)FtpTransferType.Binary)
 				SetTransferType(FtpTransferType.Binary);
 			CheckSizeSupport();
 			CheckMdtmSupport();
-			if (dataChannel == Verbosity.Error && dataSocket == Verbosity.Off)
+			if (mdtmProbe == Verbosity.Error && sizeProbe == Verbosity.Off)
 			{
 				// For FileZilla the root path skips the MDTM/SIZE probe and goes straight to CWD.
 				if (serverType != ServerType.FileZilla || path != "/")
@@ -365,7 +365,7 @@ namespace NorraTix.Net
 				response = ReceiveResponse(0);
 				return response.Code == 250 && FtpListParser.ParseTypeFact(FtpResponseParser.ParseMlstLine(response.RawResponse)) == "file";
 			}
-			if (commandTimeout != 1)
+			if (currentTransferType != (int)FtpTransferType.Binary)
 				SetTransferType(FtpTransferType.Binary);
 			if (sizeCommandSupport != ConnectionPhase.Closed)
 			{
@@ -374,7 +374,7 @@ namespace NorraTix.Net
 				response = ReceiveResponse(0);
 				// With bit 1 off, a 2xx SIZE counts as a file only when SIZE on directories is
 				// known to fail; the reply text is not checked.
-				if (response.codeGroup == 2 && dataSocket == Verbosity.Off)
+				if (response.codeGroup == 2 && sizeProbe == Verbosity.Off)
 				{
 					sizeCommandSupport = ConnectionPhase.Connecting;
 					return true;
@@ -391,7 +391,7 @@ namespace NorraTix.Net
 						return false;
 					// When SIZE might also succeed on directories, any other non-2xx, non-550
 					// reply goes to CWD; a CWD failure means a file.
-					return dataSocket != Verbosity.Off && !ChangeWorkingDirectory(path);
+					return sizeProbe != Verbosity.Off && !ChangeWorkingDirectory(path);
 				}
 			}
 			int separatorIndex = path.LastIndexOfAny(FileSystemPath.WindowsDirectorySeparators);
@@ -412,16 +412,16 @@ namespace NorraTix.Net
 					// and looks for "a.txt".
 					directory = separatorIndex == 0 ? path[0].ToString() : path.Substring(0, separatorIndex);
 					name = path.Substring(separatorIndex + 1);
-					// The working directory from PWD is cached in currentDirectory2 so later
+					// The working directory from PWD is cached in workingDirectory so later
 					// lookups skip PWD.
-					if (currentDirectory2 == null)
+					if (workingDirectory == null)
 					{
 						SendCommand2("PWD");
 						previousDirectory = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
-						currentDirectory2 = previousDirectory;
+						workingDirectory = previousDirectory;
 					}
 					else
-						previousDirectory = currentDirectory2;
+						previousDirectory = workingDirectory;
 					// previousDirectory stays set only when CWD moved away, so finally changes
 					// back only then.
 					if (directory != previousDirectory)
@@ -506,7 +506,7 @@ namespace NorraTix.Net
 		}
 		internal Encoding GetEncoding()
 		{
-			if (isReadyForCommands)
+			if (utf8Enabled)
 				return Encoding.UTF8;
 			return encoding;
 		}
@@ -514,13 +514,13 @@ namespace NorraTix.Net
 		{
 			// Null means no feature list has been read yet, so every feature lookup returns null
 			// rather than "".
-			if (currentDirectory == null)
+			if (featureLines == null)
 				return null;
 			string rawWithImage = "^{0}(?:\\x20(.*))?$";
 			// Feature lines are matched per line, case-insensitively; "SITE ABOUT;FEAT" under
 			// "SITE" yields "ABOUT;FEAT", a name with no argument yields "", and a missing name
 			// yields null.
-			Match match = new Regex(string.Format(CultureInfo.InvariantCulture, rawWithImage, featureName), RegexOptions.IgnoreCase | RegexOptions.Multiline).Match(currentDirectory);
+			Match match = new Regex(string.Format(CultureInfo.InvariantCulture, rawWithImage, featureName), RegexOptions.IgnoreCase | RegexOptions.Multiline).Match(featureLines);
 			if (!match.Success)
 				return null;
 			return match.Result("$1");
@@ -530,7 +530,7 @@ namespace NorraTix.Net
 			FtpResponse response;
 			if (sizeCommandSupport != ConnectionPhase.Closed)
 			{
-				if (commandTimeout != 1)
+				if (currentTransferType != (int)FtpTransferType.Binary)
 					SetTransferType(FtpTransferType.Binary);
 				SendCommand2("SIZE " + path);
 				response = ReceiveResponse(0);
@@ -563,14 +563,14 @@ namespace NorraTix.Net
 				{
 					directory = separatorIndex == 0 ? path[0].ToString() : path.Substring(0, separatorIndex);
 					name = path.Substring(separatorIndex + 1);
-					if (currentDirectory2 == null)
+					if (workingDirectory == null)
 					{
 						SendCommand2("PWD");
 						previousDirectory = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
-						currentDirectory2 = previousDirectory;
+						workingDirectory = previousDirectory;
 					}
 					else
-						previousDirectory = currentDirectory2;
+						previousDirectory = workingDirectory;
 					if (directory != previousDirectory)
 					{
 						SendCommand2("CWD " + directory);
@@ -602,7 +602,7 @@ namespace NorraTix.Net
 			FtpResponse response = null;
 			// MLST is tried first; 500 falls back to MDTM/SIZE probing, 550 means the item does
 			// not exist.
-			if (serverType != ServerType.Gene6 || serverType == ServerType.Gene6 && responseCode >= 32)
+			if (serverType != ServerType.Gene6 || serverType == ServerType.Gene6 && serverVersion >= 32)
 			{
 				if (((long) serverFeatures & (long) features & 1L) != 0L)
 				{
@@ -618,7 +618,7 @@ namespace NorraTix.Net
 					}
 				}
 			}
-			if (commandTimeout != 1)
+			if (currentTransferType != (int)FtpTransferType.Binary)
 				SetTransferType(FtpTransferType.Binary);
 			CheckSizeSupport();
 			CheckMdtmSupport();
@@ -628,40 +628,40 @@ namespace NorraTix.Net
 			DateTime lastWriteTimeUtc = DateTime.MinValue;
 			// Trace marks MDTM unsupported. With Off, MDTM success means a file; with Error,
 			// failure means missing.
-			if (dataChannel != Verbosity.Trace)
+			if (mdtmProbe != Verbosity.Trace)
 			{
 				SendCommand2("MDTM " + remotePath);
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
-					if (dataChannel == Verbosity.Off)
+					if (mdtmProbe == Verbosity.Off)
 						isFile = ConnectionPhase.Connecting;
 					exists = ConnectionPhase.Connecting;
 					lastWriteTimeUtc = FtpResponseParser.ParseModifiedTime(response.RawResponse);
 				}
-				else if (dataChannel == Verbosity.Off)
+				else if (mdtmProbe == Verbosity.Off)
 					isFile = ConnectionPhase.Closed;
-				else if (dataChannel == Verbosity.Error)
+				else if (mdtmProbe == Verbosity.Error)
 					exists = ConnectionPhase.Closed;
 			}
 			bool listBasedOnSize = false;
-			// dataSocket is read as for MDTM: Off means SIZE succeeds only on files, Error means
+			// sizeProbe is read as for MDTM: Off means SIZE succeeds only on files, Error means
 			// it works on both.
-			if (exists != ConnectionPhase.Closed && dataSocket != Verbosity.Trace)
+			if (exists != ConnectionPhase.Closed && sizeProbe != Verbosity.Trace)
 			{
 				listBasedOnSize = true;
 				SendCommand2("SIZE " + remotePath);
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
-					if (dataSocket == Verbosity.Off)
+					if (sizeProbe == Verbosity.Off)
 						isFile = ConnectionPhase.Connecting;
 					exists = ConnectionPhase.Connecting;
 					length = FtpResponseParser.ParseSize(response.RawResponse);
 				}
-				else if (dataSocket == Verbosity.Off)
+				else if (sizeProbe == Verbosity.Off)
 					isFile = ConnectionPhase.Closed;
-				else if (dataSocket == Verbosity.Error)
+				else if (sizeProbe == Verbosity.Error)
 					exists = ConnectionPhase.Closed;
 			}
 			if (!listBasedOnSize)
@@ -709,14 +709,14 @@ namespace NorraTix.Net
 							{
 								searchPath = lastDirectorySeparatorCharacterIndex == 0 ? remotePath[0].ToString() : remotePath.Substring(0, lastDirectorySeparatorCharacterIndex);
 								callerPath = remotePath.Substring(lastDirectorySeparatorCharacterIndex + 1);
-								if (currentDirectory2 == null)
+								if (workingDirectory == null)
 								{
 									SendCommand2("PWD");
 									searchPathPrefix = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
-									currentDirectory2 = searchPathPrefix;
+									workingDirectory = searchPathPrefix;
 								}
 								else
-									searchPathPrefix = currentDirectory2;
+									searchPathPrefix = workingDirectory;
 								if (searchPath != searchPathPrefix)
 								{
 									SendCommand2("CWD " + searchPath);
@@ -781,7 +781,7 @@ namespace NorraTix.Net
 		}
 		private void CheckMdtmSupport()
 		{
-			if (dataChannel == Verbosity.Warning)
+			if (mdtmProbe == Verbosity.Warning)
 			{
 				// "." is probed once to learn how MDTM treats a directory: success means it works
 				// on directories too, 500 or "not supported" means unavailable, 550 means files
@@ -790,37 +790,37 @@ namespace NorraTix.Net
 				FtpResponse response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
-					dataChannel = Verbosity.Error;
+					mdtmProbe = Verbosity.Error;
 					return;
 				}
 				if (response.Code == 500 || response.InfoText.IndexOf("not supported") != -1 && response.codeGroup == 5)
 				{
-					dataChannel = Verbosity.Trace;
+					mdtmProbe = Verbosity.Trace;
 					return;
 				}
 				if (response.Code == 550)
-					dataChannel = Verbosity.Off;
+					mdtmProbe = Verbosity.Off;
 			}
 		}
 		private void CheckSizeSupport()
 		{
-			if (dataSocket == Verbosity.Warning)
+			if (sizeProbe == Verbosity.Warning)
 			{
-				// Same one-time probe for SIZE, stored in dataSocket.
+				// Same one-time probe for SIZE, stored in sizeProbe.
 				SendCommand2("SIZE .");
 				FtpResponse response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
-					dataSocket = Verbosity.Error;
+					sizeProbe = Verbosity.Error;
 					return;
 				}
 				if (response.Code == 500 || response.InfoText.IndexOf("not supported") != -1 && response.codeGroup == 5)
 				{
-					dataSocket = Verbosity.Trace;
+					sizeProbe = Verbosity.Trace;
 					return;
 				}
 				if (response.Code == 550)
-					dataSocket = Verbosity.Off;
+					sizeProbe = Verbosity.Off;
 			}
 		}
 		private void ClearState()
@@ -833,35 +833,35 @@ namespace NorraTix.Net
 				cancelRequested = false;
 				lastActivityTick = 0;
 				connected = false;
-				currentDirectory = null;
-				isReadyForCommands = false;
+				featureLines = null;
+				utf8Enabled = false;
 				featuresParsed = false;
 				serverFeatures = ProtocolFeatures.None;
 				transferType = FtpTransferType.Binary;
-				commandTimeout = -1;
+				currentTransferType = -1;
 				requestedTransferMode = FtpTransferMode.Stream;
 				transferMode = FtpTransferMode.Stream;
 				Proxy2 = null;
-				password = null;
+				userNameSuffix = null;
 				passwordSuffix = null;
 				lastCommandTick = 0;
 				pendingCommands = 0;
 				serverType = ServerType.Unknown;
-				responseCode = 0;
-				dataSocket = Verbosity.Warning;
+				serverVersion = 0;
+				sizeProbe = Verbosity.Warning;
 				sizeCommandSupport = ConnectionPhase.Connected;
-				dataChannel = Verbosity.Warning;
+				mdtmProbe = Verbosity.Warning;
 				pretSupport = ConnectionPhase.Connected;
 				hostName = null;
-				authRequired = false;
+				connectionSecured = false;
 				dataProtection = ConnectionPhase.Connected;
 				clientCertificate = null;
-				certificateVerification = AccessMode.ReadWrite;
+				authMechanism = AccessMode.ReadWrite;
 				lastResponse = null;
 				securityMode = SecurityMode.None;
 				userName = null;
 				port = 0;
-				currentDirectory2 = null;
+				workingDirectory = null;
 			}
 		}
 		private static bool IsPrivateAddress(IPAddress address)
@@ -915,7 +915,7 @@ namespace NorraTix.Net
 		}
 		private void EnforceCommandSecurityPolicy()
 		{
-			if (serverType == ServerType.Tumbleweed && authRequired)
+			if (serverType == ServerType.Tumbleweed && connectionSecured)
 			{
 				SslSocket sslSocket = controlConnection.GetSslSocket();
 				if (sslSocket != null && sslSocket.GetSession() != null)

@@ -124,7 +124,7 @@ namespace NorraTix.Net
 				for (int i = 1; i < raw.Length - 2; i++)
 					lines.Append(raw[i].Trim()).Append('\n');
 			}
-			currentDirectory = lines.ToString();
+			featureLines = lines.ToString();
 			featuresParsed = true;
 			serverFeatures = ProtocolFeatures.None;
 			if (GetFeature("MLST") != null)
@@ -160,7 +160,7 @@ namespace NorraTix.Net
 		/// </summary>
 		private bool DirectoryExistsFtp(string remotePath)
 		{
-			string previousDirectory = currentDirectory2;
+			string previousDirectory = workingDirectory;
 			if (previousDirectory == null)
 			{
 				SendCommand2("PWD");
@@ -270,7 +270,7 @@ namespace NorraTix.Net
 				authParameters = new object[] { userName, password };
 				// Through an FTP USER proxy the target host follows the user name
 				// ("user@host"), and the proxy password follows the password.
-				SendCommand2("USER " + userName + this.password);
+				SendCommand2("USER " + userName + userNameSuffix);
 				FtpResponse response = ReceiveResponse(0);
 				if (response.codeGroup == 3)
 				{
@@ -366,7 +366,7 @@ namespace NorraTix.Net
 			{
 				SendCommand2("PWD");
 				string path = FtpResponseParser.ParseQuotedPath(ReadResponse(2).RawResponse);
-				currentDirectory2 = path;
+				workingDirectory = path;
 				return path;
 			});
 		}
@@ -467,7 +467,7 @@ namespace NorraTix.Net
 			string directory = remotePath;
 			if (directory == null || !IsPathRooted(directory))
 			{
-				string current = currentDirectory2 ?? GetCurrentDirectory();
+				string current = workingDirectory ?? GetCurrentDirectory();
 				directory = directory == null ? current : FileSystemPath.Combine(current, directory);
 			}
 			FtpListingCollector collector = new FtpListingCollector(this, searchCondition, alwaysIncludeDirectories, directory, listingHandler, command);

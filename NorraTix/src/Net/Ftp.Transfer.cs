@@ -143,7 +143,7 @@ namespace NorraTix.Net
 			
 			// Records which AUTH variant succeeded. SetDataProtection later relaxes the PBSZ reply
 			// check for the SSL variant.
-			certificateVerification = mode == AccessMode.Write ? AccessMode.Write : AccessMode.Read;
+			authMechanism = mode == AccessMode.Write ? AccessMode.Write : AccessMode.Read;
 			if (string.IsNullOrEmpty(options.GetTargetHost()))
 				options.SetTargetHost(hostName);
 			
@@ -152,7 +152,7 @@ namespace NorraTix.Net
 			// The control channel is now encrypted. Data channel protection is negotiated
 			// separately, before the first transfer.
 			dataProtection = ConnectionPhase.Connected;
-			authRequired = true;
+			connectionSecured = true;
 		}
 		
 		/// <summary>
@@ -293,7 +293,7 @@ namespace NorraTix.Net
 			
 			SendCommand2("TYPE " + code);
 			ReadResponse(2);
-			commandTimeout = (int)type;
+			currentTransferType = (int)type;
 		}
 		
 		/// <summary>
@@ -368,7 +368,7 @@ namespace NorraTix.Net
 		{
 			TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer started.");
 			
-			if (authRequired)
+			if (connectionSecured)
 				SetDataProtection(secureDataTransfers);
 			
 			FtpTransferType type;
@@ -385,7 +385,7 @@ namespace NorraTix.Net
 				raiseEvent = true;
 			}
 			
-			if ((int)type != commandTimeout)
+			if ((int)type != currentTransferType)
 				SetTransferType(type);
 			
 			if (requestedTransferMode != transferMode)
@@ -522,7 +522,7 @@ namespace NorraTix.Net
 			FtpResponse response = ReadResponse(0);
 			// A non-2xx reply to PBSZ is tolerated after AUTH SSL and in implicit mode. Otherwise
 			// it aborts the command.
-			if (certificateVerification != AccessMode.Write && securityMode != SecurityMode.Implicit && response.codeGroup != 2)
+			if (authMechanism != AccessMode.Write && securityMode != SecurityMode.Implicit && response.codeGroup != 2)
 				throw new FtpException(response);
 			
 			if (enable)
