@@ -107,7 +107,7 @@ internal class FileTransferStream : FtpDataStream
                     if (socket.Poll(1, SelectMode.SelectRead) && secureStream.Available > 0) {
                         throw new NorraTix.Net.FtpException("Incoming data detected during upload.", NorraTix.Net.FtpExceptionStatus.SocketError);
                     }
-                } else if (!ftp.commandState.IsAsync()) {
+                } else if (!ftp.optionFlags.IsAsync()) {
                     socket.Send(data, offset, count, SocketFlags.None);
                 } else {
                     IAsyncResult asyncResult = socket.BeginSend(data, offset, count, SocketFlags.None, null, null);

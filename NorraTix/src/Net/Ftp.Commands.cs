@@ -405,7 +405,7 @@ namespace NorraTix.Net
 			features = ProtocolFeatures.All & ~ProtocolFeatures.Mode1;
 			encoding = Encoding.Default;
 			keepAliveMilliseconds = 600000;
-			commandState = new FeatureFlags();
+			optionFlags = new FeatureFlags();
 			passive = true;
 			proxy = new FtpProxy();
 			secureDataTransfers = true;
@@ -459,7 +459,7 @@ namespace NorraTix.Net
 			features = ProtocolFeatures.All & ~ProtocolFeatures.Mode1;
 			encoding = Encoding.Default;
 			keepAliveMilliseconds = 600000;
-			commandState = new FeatureFlags();
+			optionFlags = new FeatureFlags();
 			passive = true;
 			proxy = new FtpProxy();
 			secureDataTransfers = true;
@@ -486,7 +486,7 @@ namespace NorraTix.Net
 				base.Cancel();
 				// Cancelling the transfer only applies while one is running. Otherwise only the
 				// base cancel state is set.
-				if(isTransferring && !cancelRequested)
+				if(locked && !cancelRequested)
 				{
 					ObjectCancel();
 					cancelRequested = true;
@@ -660,7 +660,7 @@ namespace NorraTix.Net
 				// The CCC reply arrives in cleartext, or during the TLS shutdown. For the listed
 				// products, and when the flags ask for it, data received during the shutdown is
 				// accepted as trusted.
-				bool trustReply = commandState.TrustCccReply();
+				bool trustReply = optionFlags.TrustCccReply();
 				if(!trustReply &&
 					(serverType == ServerType.GlobalScape ||
 					serverType == ServerType.ConnectEnterpriseUnix ||
@@ -814,14 +814,14 @@ namespace NorraTix.Net
 					// FTP-level proxy is skipped. In both cases the connection uses a fresh
 					// FtpProxy with no settings.
 					if(proxy.IsBypassed(serverName, serverPort) || proxyServer != null)
-						Proxy2 = new FtpProxy(); // No proxy.
+						sessionProxy = new FtpProxy(); // No proxy.
 					else
-						Proxy2 = proxy;
+						sessionProxy = proxy;
 
 					// SITE, USER and OPEN proxies relay FTP commands in plain text, so any TLS
 					// mode is rejected for them before anything is sent.
 					if(security != SecurityMode.Clear)
-						if(Proxy2.ProxyType == FtpProxyType.Site || Proxy2.ProxyType == FtpProxyType.User || Proxy2.ProxyType == FtpProxyType.Open)
+						if(sessionProxy.ProxyType == FtpProxyType.Site || sessionProxy.ProxyType == FtpProxyType.User || sessionProxy.ProxyType == FtpProxyType.Open)
 							throw new InvalidOperationException("Invalid operation. TLS/SSL cannot be used with FTP proxy.");
 
 					// Set the current state.
@@ -902,8 +902,9 @@ namespace NorraTix.Net
 					passwordSuffix = "";
 
 					// The proxy type is captured before the switch because each proxy branch
-					// replaces Proxy2 with a fresh FtpProxy. Without this, the type would be lost.
-					FtpProxyType actualProxyType = Proxy2.ProxyType;
+					// replaces sessionProxy with a fresh FtpProxy. Without this, the type would be
+					// lost.
+					FtpProxyType actualProxyType = sessionProxy.ProxyType;
 					// From here on serverName carries ":port" when the port is not the default
 					// one. The SITE, USER, OPEN and HOST commands below all send this combined
 					// form.
@@ -922,11 +923,11 @@ namespace NorraTix.Net
 							response = ReadResponse(2);
 
 							//Not used any more
-							Proxy2 = new FtpProxy();
+							sessionProxy = new FtpProxy();
 							// Only the proxy type is kept on the new empty proxy. Later code can
 							// still tell how the connection was made, while the proxy settings are
 							// no longer applied.
-							Proxy2.ProxyType = actualProxyType;
+							sessionProxy.ProxyType = actualProxyType;
 							break;
 
 						// USER proxy: nothing is sent now. The target host is folded into the
@@ -934,7 +935,7 @@ namespace NorraTix.Net
 						case FtpProxyType.User:
 							userNameSuffix = "@" + serverName;
 
-							if (!String.IsNullOrEmpty(Proxy2.UserName))
+							if (!String.IsNullOrEmpty(sessionProxy.UserName))
 							{
 								// A greeting containing "Blue Coat" marks the proxy as BlueCoat.
 								// That type expects the proxy user after the host, separated by a
@@ -945,18 +946,18 @@ namespace NorraTix.Net
 									serverType = ServerType.BlueCoat;
 
 								if (serverType == ServerType.BlueCoat)
-									userNameSuffix = "@" + serverName + " " + Proxy2.UserName;
+									userNameSuffix = "@" + serverName + " " + sessionProxy.UserName;
 								else
 								{
-									userNameSuffix = "@" + Proxy2.UserName + userNameSuffix;
-									if (!String.IsNullOrEmpty(Proxy2.Password))
-										passwordSuffix = "@" + Proxy2.Password;
+									userNameSuffix = "@" + sessionProxy.UserName + userNameSuffix;
+									if (!String.IsNullOrEmpty(sessionProxy.Password))
+										passwordSuffix = "@" + sessionProxy.Password;
 								}
 							}
 
 							//Not used any more
-							Proxy2 = new FtpProxy();
-							Proxy2.ProxyType = actualProxyType;
+							sessionProxy = new FtpProxy();
+							sessionProxy.ProxyType = actualProxyType;
 							break;
 
 						// OPEN proxy: the target host is named with an OPEN command. Its reply
@@ -968,8 +969,8 @@ namespace NorraTix.Net
 							response = ReadResponse(2);
 
 							//Not used any more
-							Proxy2 = new FtpProxy();
-							Proxy2.ProxyType = actualProxyType;
+							sessionProxy = new FtpProxy();
+							sessionProxy.ProxyType = actualProxyType;
 							break;
 
 						// Direct connection. Feature detection runs here only for implicit TLS,
@@ -995,7 +996,7 @@ namespace NorraTix.Net
 
 							// The proxy is cloned so the connection keeps its own copy, and later
 							// edits to the public proxy settings do not affect the live session.
-							Proxy2 = Proxy2.Clone();
+							sessionProxy = sessionProxy.Clone();
 							break;
 					}
 

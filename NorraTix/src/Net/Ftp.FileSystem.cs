@@ -207,11 +207,11 @@ namespace NorraTix.Net
     {
       get
       {
-        return commandState.GetKeepAlive();
+        return optionFlags.GetKeepAlive();
       }
       set
       {
-        commandState.SetKeepAlive(value);
+        optionFlags.SetKeepAlive(value);
       }
     }
     [Category("Behavior"), Description("Specifies the length of interval between NOOP commands sent during transfer."), DefaultValue(10 * 60)]
@@ -471,7 +471,7 @@ namespace NorraTix.Net
       {
         // The instance counts as busy during a transfer or in any in-between state, such as
         // connecting or disconnecting. Only the three settled states count as idle.
-        return isTransferring
+        return locked
           || (
             connectionState != RemoteFileSystemState.Connected
             && connectionState != RemoteFileSystemState.Unconnected
@@ -567,10 +567,10 @@ namespace NorraTix.Net
       get
       {
         // The stored flag has the opposite sense, so it is negated both ways.
-        return !commandState.GetNoTelnetInterrupt();
+        return !optionFlags.GetNoTelnetInterrupt();
       }
       set {
-        commandState.SetNoTelnetInterrupt(!value);
+        optionFlags.SetNoTelnetInterrupt(!value);
       }
     }
     [DefaultValue(true), Category("Data Transfer"), Description("Indicates whether to send the ABOR command when aborting download.")]
@@ -578,10 +578,10 @@ namespace NorraTix.Net
     {
       get
       {
-        return !commandState.GetNoAbortCommand();
+        return !optionFlags.GetNoAbortCommand();
       }
       set {
-        commandState.SetNoAbortCommand(!value);
+        optionFlags.SetNoAbortCommand(!value);
       }
     }
     #endregion

@@ -173,11 +173,11 @@ namespace NorraTix.Net
 			Lock();
 			try
 			{
-				commandQueue = new FtpDownloadStream(this, commandQueue, receiveCommand, beginOffset, 0);
-				transferStream = new ThrottledStream(commandQueue);
+				currentDataStream = new FtpDownloadStream(this, currentDataStream, receiveCommand, beginOffset, 0);
+				transferStream = new ThrottledStream(currentDataStream);
 				transferStream.SetReadLimit(downloadSpeedLimit);
 				transferStream.SetWriteLimit(uploadSpeedLimit);
-				TransferData(true, receiveCommand, commandQueue, destinationFileSystem, destinationPath, beginOffset, 0, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, remotePath, null, fileLength, rDataChannel);
+				TransferData(true, receiveCommand, currentDataStream, destinationFileSystem, destinationPath, beginOffset, 0, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, remotePath, null, fileLength, rDataChannel);
 			}
 			catch (Exception exception)
 			{
@@ -241,10 +241,10 @@ namespace NorraTix.Net
 					transferStream.Close();
 					transferStream = null;
 				}
-				// In Block mode the download stream stays in commandQueue for reuse; other modes
-				// drop it.
+				// In Block mode the download stream stays in currentDataStream for reuse; other
+				// modes drop it.
 				if (transferMode != FtpTransferMode.Block)
-					commandQueue = null;
+					currentDataStream = null;
 			}
 			if (fileReception)
 			{
@@ -276,14 +276,14 @@ namespace NorraTix.Net
 					// FileZilla can answer 426 after an upload whose data all arrived; when SIZE
 					// then reports the expected length, the transfer counts as complete and no
 					// exception is thrown.
-					if (serverType == ServerType.FileZilla && response.Code == 426 && dataProtection == ConnectionPhase.Connecting && transferState == TransferState.SendingFile && remotePath != null && !commandState.AllDataTransferred() && !command.StartsWith("APPE "))
+					if (serverType == ServerType.FileZilla && response.Code == 426 && dataProtection == ConnectionPhase.Connecting && transferState == TransferState.SendingFile && remotePath != null && !optionFlags.AllDataTransferred() && !command.StartsWith("APPE "))
 					{
 						SendCommand2("SIZE " + remotePath);
 						FtpResponse sizeResponse = ReceiveResponse(0);
 						if (sizeResponse.codeGroup == 2 && FtpResponseParser.ParseSize(sizeResponse.RawResponse) == expectedLength)
 							transferComplete = true;
 					}
-					else if (serverType == ServerType.Cerberus && response.Code == 550 && dataProtection == ConnectionPhase.Connecting && transferState == TransferState.ReceivingFile && !commandState.AllDataTransferred() && command.StartsWith("RETR "))
+					else if (serverType == ServerType.Cerberus && response.Code == 550 && dataProtection == ConnectionPhase.Connecting && transferState == TransferState.ReceivingFile && !optionFlags.AllDataTransferred() && command.StartsWith("RETR "))
 					{
 						SendCommand2(command.Replace("RETR ", "SIZE "));
 						FtpResponse sizeResponse = ReceiveResponse(0);
@@ -301,7 +301,7 @@ namespace NorraTix.Net
 					throw new SocketException(10054);
 				}
 				this.TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data transfer completed.");
-				if (commandState.AllDataTransferred() && pendingCommands > 0)
+				if (optionFlags.AllDataTransferred() && pendingCommands > 0)
 				{
 					// Replies still queued for commands sent during the transfer are read and
 					// dropped here, so the next ReceiveResponse does not pick up a reply meant for
@@ -318,7 +318,7 @@ namespace NorraTix.Net
 				try
 				{
 					if (transferMode != FtpTransferMode.Block)
-						commandQueue = null;
+						currentDataStream = null;
 					transferStream = null;
 					RaiseTransferProgress(false, false, TransferState.Unknown, null, null, null, null, 0, 0, 0, null);
 				}
@@ -829,7 +829,7 @@ namespace NorraTix.Net
 			{
 				controlConnection = null;
 				asyncOperation = null;
-				isTransferring = false;
+				locked = false;
 				cancelRequested = false;
 				lastActivityTick = 0;
 				connected = false;
@@ -841,7 +841,7 @@ namespace NorraTix.Net
 				currentTransferType = -1;
 				requestedTransferMode = FtpTransferMode.Stream;
 				transferMode = FtpTransferMode.Stream;
-				Proxy2 = null;
+				sessionProxy = null;
 				userNameSuffix = null;
 				passwordSuffix = null;
 				lastCommandTick = 0;
@@ -894,7 +894,7 @@ namespace NorraTix.Net
 						throw new ObjectDisposedException("Ftp", "Ftp object was disposed.");
 					if (CheckPendingOperation())
 					{
-						isTransferring = true;
+						locked = true;
 						break;
 					}
 				}

@@ -55,7 +55,7 @@ namespace NorraTix.Net
 		/// </summary>
 		private bool CheckPendingOperation()
 		{
-			if (isTransferring)
+			if (locked)
 				return false;
 			AsyncResultEx operation = asyncOperation;
 			return operation == null || operation.IsCompleted || operation.IsRunningOnCurrentThread;
@@ -83,7 +83,7 @@ namespace NorraTix.Net
 		{
 			lock (syncRoot)
 			{
-				if (isTransferring && !cancelRequested)
+				if (locked && !cancelRequested)
 				{
 					ObjectCancel();
 					cancelRequested = true;
@@ -146,7 +146,7 @@ namespace NorraTix.Net
 		/// </summary>
 		internal INetworkSocket CreateSocket()
 		{
-			return proxyServer != null ? proxyServer.CreateSocket() : Proxy2.BuildProxy(localPortRange);
+			return proxyServer != null ? proxyServer.CreateSocket() : sessionProxy.BuildProxy(localPortRange);
 		}
 
 		private void CreateDirectoryPath(string remotePath)
@@ -182,14 +182,14 @@ namespace NorraTix.Net
 			try
 			{
 				TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Aborting the transfer after {0} bytes.", transferred);
-				if (!commandState.GetNoAbortCommand())
+				if (!optionFlags.GetNoAbortCommand())
 					Abort();
 				abortState = 1;
 			}
 			finally
 			{
 				if (transferMode != FtpTransferMode.Block)
-					commandQueue = null;
+					currentDataStream = null;
 				transferStream = null;
 				RaiseTransferProgress(false, false, TransferState.Unknown, null, null, null, null, 0, 0, 0, null);
 				Unlock();
@@ -310,7 +310,7 @@ namespace NorraTix.Net
 				{
 					try
 					{
-						if (!commandState.GetNoTelnetInterrupt())
+						if (!optionFlags.GetNoTelnetInterrupt())
 							controlConnection.SendData(new byte[] { 0xFF, 0xF4 });
 						SendCommand2("QUIT");
 						ReadResponse(0);
@@ -608,10 +608,10 @@ namespace NorraTix.Net
 			try
 			{
 				EnsureConnected();
-				commandQueue = new FtpDownloadStream(this, commandQueue, command, remoteOffset, 0);
-				transferStream = new ThrottledStream(commandQueue);
+				currentDataStream = new FtpDownloadStream(this, currentDataStream, command, remoteOffset, 0);
+				transferStream = new ThrottledStream(currentDataStream);
 				transferStream.SetReadLimit(downloadSpeedLimit);
-				TransferData(true, command, commandQueue, null, null, remoteOffset, 0, TransferState.ReceivingFile, remotePath, null, -1, null);
+				TransferData(true, command, currentDataStream, null, null, remoteOffset, 0, TransferState.ReceivingFile, remotePath, null, -1, null);
 			}
 			catch (Exception e)
 			{
@@ -642,10 +642,10 @@ namespace NorraTix.Net
 			try
 			{
 				EnsureConnected();
-				commandQueue = new FileTransferStream(this, commandQueue, command, remoteOffset, -1, remotePath);
-				transferStream = new ThrottledStream(commandQueue);
+				currentDataStream = new FileTransferStream(this, currentDataStream, command, remoteOffset, -1, remotePath);
+				transferStream = new ThrottledStream(currentDataStream);
 				transferStream.SetWriteLimit(uploadSpeedLimit);
-				TransferData(false, command, commandQueue, null, null, remoteOffset, 0, TransferState.Uploading, remotePath, null, -1, null);
+				TransferData(false, command, currentDataStream, null, null, remoteOffset, 0, TransferState.Uploading, remotePath, null, -1, null);
 			}
 			catch (Exception e)
 			{

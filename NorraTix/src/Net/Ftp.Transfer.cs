@@ -25,7 +25,7 @@ namespace NorraTix.Net
 			switch (connectionState) {
 				case RemoteFileSystemState.Ready:
 				case RemoteFileSystemState.Reading:
-					if (commandState.KeepAliveDuringTransfer()) {
+					if (optionFlags.KeepAliveDuringTransfer()) {
 						int now = Environment.TickCount;
 						// Subtracting two TickCount values stays correct when the counter wraps
 						// past Int32.MaxValue, because the difference is taken in unchecked int
@@ -63,7 +63,7 @@ namespace NorraTix.Net
 					}
 					
 					// Swallow replies to the keep-alive commands sent above.
-					if (response != null && commandState.KeepAliveDuringTransfer()) {
+					if (response != null && optionFlags.KeepAliveDuringTransfer()) {
 						// These are the replies a server may give to NOOP: 211 to 213, a 200 with
 						// one of the known texts, or a 451 refusing it while a transfer runs. They
 						// are dropped only while pendingCommands is above zero, so a real reply
@@ -163,7 +163,7 @@ namespace NorraTix.Net
 			bool urgent = true;
 			// The urgent form of ABOR is skipped when the command state says so, when no proxy is
 			// used, or for the two server types listed, so a plain ABOR is sent instead.
-			if (commandState.SkipAbortSignal())
+			if (optionFlags.SkipAbortSignal())
 				urgent = false;
 			else if (proxy.ProxyType == FtpProxyType.None)
 				urgent = false;
@@ -307,7 +307,7 @@ namespace NorraTix.Net
 			if (connection != null)
 				connection.Dispose();
 			
-			FtpDataStream dataStream = commandQueue;
+			FtpDataStream dataStream = currentDataStream;
 			if (dataStream != null)
 				dataStream.CloseDataConnection();
 			
@@ -348,10 +348,10 @@ namespace NorraTix.Net
 			
 			// The address fix is applied only to direct IPv4 connections. Through a proxy, the
 			// reported address is the one to use.
-			if (controlEndPoint != null && controlEndPoint.AddressFamily == AddressFamily.InterNetwork && Proxy2.ProxyType == FtpProxyType.None) {
+			if (controlEndPoint != null && controlEndPoint.AddressFamily == AddressFamily.InterNetwork && sessionProxy.ProxyType == FtpProxyType.None) {
 				// Servers behind NAT often report their private address; use the control connection address instead.
-				bool useControlAddress = commandState.UseControlAddressForPassive();
-				if (!useControlAddress && !commandState.IgnorePassiveAddressFix())
+				bool useControlAddress = optionFlags.UseControlAddressForPassive();
+				if (!useControlAddress && !optionFlags.IgnorePassiveAddressFix())
 					useControlAddress = !IsPrivateAddress(controlEndPoint.Address) && IsPrivateAddress(endPoint.Address);
 				
 				if (useControlAddress)
@@ -407,7 +407,7 @@ namespace NorraTix.Net
 						throw new FtpException(response);
 				} else {
 					bool xfb = serverType == ServerType.Xfb;
-					if (passive || Proxy2.ProxyType == FtpProxyType.HttpConnect) {
+					if (passive || sessionProxy.ProxyType == FtpProxyType.HttpConnect) {
 						// Passive mode.
 						if ((serverFeatures & features & ProtocolFeatures.Mode8) != 0)
 							SendPret(command);
@@ -423,7 +423,7 @@ namespace NorraTix.Net
 						// the transfer command is sent. For all other servers it happens after the
 						// reply.
 						if (dataProtection == ConnectionPhase.Connecting && xfb)
-							dataStream.SecureDataConnection(sslOptions, lastResponse, commandState, state);
+							dataStream.SecureDataConnection(sslOptions, lastResponse, optionFlags, state);
 						
 						SendCommand2(command);
 						response = ReadResponse(0);
@@ -480,7 +480,7 @@ namespace NorraTix.Net
 					// are skipped here.
 					if (dataProtection == ConnectionPhase.Connecting && (!xfb || !passive)) {
 						try {
-							dataStream.SecureDataConnection(sslOptions, lastResponse, commandState, state);
+							dataStream.SecureDataConnection(sslOptions, lastResponse, optionFlags, state);
 						} catch (SecureSocketException ex) {
 							// A failed TLS handshake often means the server refused the transfer.
 							// Its 4xx or 5xx reply, if one arrives within a second, is a more
@@ -550,12 +550,12 @@ namespace NorraTix.Net
 			lock (syncRoot) {
 				// Unlocking an object that is not locked is an error, except after disconnection
 				// or disposal, where the lock may already have been cleared.
-				if (!isTransferring && connectionState != RemoteFileSystemState.Disconnected && connectionState != RemoteFileSystemState.Disposed) {
+				if (!locked && connectionState != RemoteFileSystemState.Disconnected && connectionState != RemoteFileSystemState.Disposed) {
 					TraceEvent(TraceEventType.Error, FtpTraceCategory.Info, "Ftp object is not locked.");
 					throw new InvalidOperationException("Ftp object is not locked.");
 				}
 				
-				isTransferring = false;
+				locked = false;
 				cancelRequested = false;
 			}
 		}
@@ -615,13 +615,13 @@ namespace NorraTix.Net
 			Lock();
 			try {
 				EnsureConnected();
-				commandQueue = new FileTransferStream(this, commandQueue, command, remoteOffset, length, remotePath);
-				transferStream = new ThrottledStream(commandQueue);
+				currentDataStream = new FileTransferStream(this, currentDataStream, command, remoteOffset, length, remotePath);
+				transferStream = new ThrottledStream(currentDataStream);
 				transferStream.SetReadLimit(downloadSpeedLimit);
 				// Argument checks run before Lock, so invalid input never takes the lock. Failures
 				// after Lock release it before the exception propagates.
 				transferStream.SetWriteLimit(uploadSpeedLimit);
-				TransferData(false, command, commandQueue, sourceFileSystem, sourcePath, remoteOffset, sourceOffset, TransferState.Uploading, remotePath, source, length, null);
+				TransferData(false, command, currentDataStream, sourceFileSystem, sourcePath, remoteOffset, sourceOffset, TransferState.Uploading, remotePath, source, length, null);
 			} catch (Exception ex) {
 				Unlock();
 				ProcessException(ex);
@@ -693,7 +693,7 @@ namespace NorraTix.Net
 					TransferResult completed = default(TransferResult);
 					// The server's final reply is read only after the loop has written every
 					// block.
-					completed.Response = commandQueue.GetResponse();
+					completed.Response = currentDataStream.GetResponse();
 					completed.Bytes = transferred;
 					result = completed;
 				} catch (Exception ex) {
@@ -711,7 +711,7 @@ namespace NorraTix.Net
 				// In Block mode the data stream is kept for the next transfer. In other modes it
 				// is dropped after each file.
 				if (transferMode != FtpTransferMode.Block)
-					commandQueue = null;
+					currentDataStream = null;
 			}
 			
 			if (raiseEvents) {

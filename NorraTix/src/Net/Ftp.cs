@@ -35,7 +35,7 @@ namespace NorraTix.Net
 		private EventHandler<AsyncMethodCompletedEventArgs> downloadFilesCompleted;
 		private Boolean cancelRequested;
 		private Int32 abortTimeout;
-		internal FtpProxy Proxy2;
+		internal FtpProxy sessionProxy;
 		private FtpTransferMode transferMode;
 		private Int32 currentTransferType;
 		private String passwordSuffix;
@@ -49,7 +49,7 @@ namespace NorraTix.Net
 		private ConnectionPhase sizeCommandSupport;
 		private Boolean connected;
 		private FtpConnection controlConnection;
-		private FtpDataStream commandQueue;
+		private FtpDataStream currentDataStream;
 		private ThrottledStream transferStream;
 		private FtpTransferMode requestedTransferMode;
 		private FtpTransferType transferType;
@@ -61,13 +61,13 @@ namespace NorraTix.Net
 		internal Boolean fileTransferActive;
 		private Int32 keepAliveMilliseconds;
 		private Int64 restOffset;
-		private Boolean isTransferring;
+		private Boolean locked;
 		private Int32 downloadSpeedLimit;
 		private Int32 uploadSpeedLimit;
 		private static Int32 instanceCount;
 		private Int32 pendingCommands;
 		private Int32 lastCommandTick;
-		internal FeatureFlags commandState;
+		internal FeatureFlags optionFlags;
 		private Boolean passive;
 		private FtpProxy proxy;
 		private Boolean connectionSecured;

@@ -27,7 +27,7 @@ namespace NorraTix.Net
 		public FtpConnection(Ftp ftp, INetworkSocketFactory proxyServer, string hostName, int port)
 		{
 			this.ftp = ftp;
-			FtpProxy proxy = ftp.Proxy2;
+			FtpProxy proxy = ftp.sessionProxy;
 			socket = proxyServer != null ? proxyServer.CreateSocket() : proxy.BuildProxy(ftp.localPortRange);
 			bool ftpProxy = proxyServer == null && (proxy.ProxyType == FtpProxyType.Site || proxy.ProxyType == FtpProxyType.User || proxy.ProxyType == FtpProxyType.Open);
 			socket.Timeout = ftp.Timeout;
