@@ -84,7 +84,7 @@ internal class FileTransferStream : FtpDataStream
             int elapsed = now - lastCheckTick;
             if (elapsed < 0 || elapsed > 5000) {
                 lastCheckTick = now;
-                NorraTix.Net.FtpResponse serverResponse = ftp.ReadResponse2(true);
+                NorraTix.Net.FtpResponse serverResponse = ftp.TryReadResponse(true);
                 if (serverResponse != null) {
                     // Any reply during an upload means the server aborted it, so the data
                     // connection is dropped and the reply is raised as an error.

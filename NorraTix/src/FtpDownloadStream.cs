@@ -136,7 +136,7 @@ internal class FtpDownloadStream : FtpDataStream {
     /// as it was.
     /// </summary>
     private void ReadDataResponse() {
-        FtpResponse response = this.ftp.ReadResponse2(true);
+        FtpResponse response = this.ftp.TryReadResponse(true);
         if ((response != null)) {
             // This checks the reply stored before, not the one just read: if the transfer was
             // already no longer preliminary, any further reply counts as a failure.

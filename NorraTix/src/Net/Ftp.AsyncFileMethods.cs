@@ -785,7 +785,7 @@ namespace NorraTix.Net
                     DateTime clientTimezone = DateTime.Now;
                     // Retrieves the "last write time" of that file from the server.
                     // RawResponse = "213" WHITESPACE date WHITESPACE time SEPARATOR remote_path NEWLINE
-                    SendCommand2("MDTM " + remotePath);
+                    WriteCommand("MDTM " + remotePath);
                     FtpResponse response = ReadResponse(2);
                     DateTime serverTimezone = FtpResponseParser.ParseModifiedTime(response.RawResponse);
                     return clientTimezone - serverTimezone;
@@ -830,7 +830,7 @@ namespace NorraTix.Net
                 {
                     EnsureConnected();
                     // Send the command to set it's permissions.
-                    SendCommand2("SITE CHMOD " + permissions + " " + remotePath);
+                    WriteCommand("SITE CHMOD " + permissions + " " + remotePath);
                     // If the response is a positive completion the command executed properly.
                     if (ReadResponse(0).codeGroup != 2)
                         throw new FtpException("The requested operation is not supported.", FtpExceptionStatus.OperationFailed);

@@ -529,7 +529,7 @@ namespace NorraTix.Net
 		{
 			// APPE appends to the remote file and creates it if it does not exist. The remote
 			// offset of 0 is not used for appends.
-			return UploadFile2("APPE", remotePath, localPath, 0, 0, -1, false).Bytes;
+			return UploadLocalFile("APPE", remotePath, localPath, 0, 0, -1, false).Bytes;
 		}
 		/// <summary>
 		/// Appends the data starting at the specified local offset to a remote file.
@@ -552,7 +552,7 @@ namespace NorraTix.Net
 		/// <returns>The number of bytes appended to the remote file.</returns>
 		public long AppendFile(string localPath, string remotePath, long localOffset, long length)
 		{
-			return UploadFile2("APPE", remotePath, localPath, 0, localOffset, length, false).Bytes;
+			return UploadLocalFile("APPE", remotePath, localPath, 0, localOffset, length, false).Bytes;
 		}
 		/// <summary>
 		/// Appends the data starting at the specified local offset and the specified number of bytes to a remote file.
@@ -584,7 +584,7 @@ namespace NorraTix.Net
 
 		internal bool ChangeWorkingDirectory(string remotePath)
 		{
-			SendCommand2("CWD " + remotePath);
+			WriteCommand("CWD " + remotePath);
 			// Only a 2xx reply counts as success. A failure is reported as false and not thrown.
 			return ReadResponse(0).codeGroup == 2;
 		}
@@ -674,7 +674,7 @@ namespace NorraTix.Net
 					SslOptions flagsSocket2 = ss.GetOptions();
 					flagsSocket2.SetFlags(flagsSocket2.GetFlags() | SslOptionFlags.AllowTrustedData);
 				}
-				SendCommand2("CCC");
+				WriteCommand("CCC");
 				ReadResponse(2);
 
 				// Close channel.
@@ -917,7 +917,7 @@ namespace NorraTix.Net
 						// replaces the greeting as the response used for server detection and as
 						// the method's return value.
 						case FtpProxyType.Site:
-							SendCommand2("SITE " + serverName);
+							WriteCommand("SITE " + serverName);
 
 							//save last response
 							response = ReadResponse(2);
@@ -963,7 +963,7 @@ namespace NorraTix.Net
 						// OPEN proxy: the target host is named with an OPEN command. Its reply
 						// replaces the greeting, as in the SITE case.
 						case FtpProxyType.Open:
-							SendCommand2("OPEN " + serverName);
+							WriteCommand("OPEN " + serverName);
 
 							//save last response
 							response = ReadResponse(2);
@@ -1052,7 +1052,7 @@ namespace NorraTix.Net
 					//HOST <server> <CRLF>
 					if((serverFeatures & features & ProtocolFeatures.Mode512) != 0)
 					{
-						SendCommand2("HOST " + serverName);
+						WriteCommand("HOST " + serverName);
 						ReadResponse(0);
 					}
 

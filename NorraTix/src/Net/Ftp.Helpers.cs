@@ -24,7 +24,7 @@ namespace NorraTix.Net
 			string FEATUS = (";" + GetFeature("SITE") + ";").ToUpper();
 			if (FEATUS.IndexOf(";ABOUT;") >= 0)
 			{
-				SendCommand2("SITE ABOUT");
+				WriteCommand("SITE ABOUT");
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2 && response.RawResponse.IndexOf("Nofeel FTP") >= 0)
 				{
@@ -35,7 +35,7 @@ namespace NorraTix.Net
 			// SYST is sent only to servers that do not advertise CLNT, and never to Gene6.
 			if (GetFeature("CLNT") == "" && serverType != ServerType.Gene6)
 			{
-				SendCommand2("SYST");
+				WriteCommand("SYST");
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2 && response.RawResponse.IndexOf("FileZilla") >= 0)
 				{
@@ -48,14 +48,14 @@ namespace NorraTix.Net
 			{
 				if (authenticationSecurityMechanisms == "TLS;TLS-C;SSL;TLS-P;")
 				{
-					SendCommand2("SITE");
+					WriteCommand("SITE");
 					response = ReceiveResponse(0);
 					if (response.codeGroup == 2 && response.RawResponse.IndexOf("DIRSTYLE") >= 0)
 						serverType = ServerType.MsFtp7;
 				}
 				else if (authenticationSecurityMechanisms == "" && FEATUS == ";;" && GetFeature("SYST") == "" && GetFeature("QUIT") == "")
 				{
-					SendCommand2("SITE FEAT");
+					WriteCommand("SITE FEAT");
 					response = ReceiveResponse(0);
 					if (response.codeGroup == 2 && response.RawResponse.IndexOf("FEATURES") >= 0)
 					{
@@ -77,10 +77,10 @@ namespace NorraTix.Net
 			if (serverType == ServerType.Gene6)
 			{
 				// Gene6 gets a CLNT before OPTS UTF8 ON; the CLNT reply code is not checked.
-				SendCommand2("CLNT UltimateFtp");
+				WriteCommand("CLNT UltimateFtp");
 				ReceiveResponse(0);
 			}
-			SendCommand2("OPTS UTF8 ON");
+			WriteCommand("OPTS UTF8 ON");
 			utf8Enabled = ReceiveResponse(0).codeGroup == 2;
 		}
 		private bool IsDirectory(string path)
@@ -92,7 +92,7 @@ namespace NorraTix.Net
 			{
 				if (((long) serverFeatures & (long) features & 1L) != 0L)
 				{
-					SendCommand2("MLST " + QuotePath(path));
+					WriteCommand("MLST " + QuotePath(path));
 					response = ReceiveResponse(0);
 					return response.Code == 250 && FtpListParser.ParseTypeFact(FtpResponseParser.ParseMlstLine(response.RawResponse)) == "dir";
 				}
@@ -106,7 +106,7 @@ namespace NorraTix.Net
 				// For FileZilla the root path skips the MDTM/SIZE probe and goes straight to CWD.
 				if (serverType != ServerType.FileZilla || path != "/")
 				{
-					SendCommand2("MDTM " + path);
+					WriteCommand("MDTM " + path);
 					response = ReceiveResponse(0);
 					// 500 means MDTM is unknown, so the check falls through to CWD; a failing MDTM
 					// otherwise means not a directory, and a failing SIZE means a directory unless
@@ -115,7 +115,7 @@ namespace NorraTix.Net
 					{
 						if (response.codeGroup != 2)
 							return false;
-						SendCommand2("SIZE " + path);
+						WriteCommand("SIZE " + path);
 						response = ReceiveResponse(0);
 						if (response.codeGroup == 2)
 							return false;
@@ -278,14 +278,14 @@ namespace NorraTix.Net
 					// exception is thrown.
 					if (serverType == ServerType.FileZilla && response.Code == 426 && dataProtection == ConnectionPhase.Connecting && transferState == TransferState.SendingFile && remotePath != null && !optionFlags.AllDataTransferred() && !command.StartsWith("APPE "))
 					{
-						SendCommand2("SIZE " + remotePath);
+						WriteCommand("SIZE " + remotePath);
 						FtpResponse sizeResponse = ReceiveResponse(0);
 						if (sizeResponse.codeGroup == 2 && FtpResponseParser.ParseSize(sizeResponse.RawResponse) == expectedLength)
 							transferComplete = true;
 					}
 					else if (serverType == ServerType.Cerberus && response.Code == 550 && dataProtection == ConnectionPhase.Connecting && transferState == TransferState.ReceivingFile && !optionFlags.AllDataTransferred() && command.StartsWith("RETR "))
 					{
-						SendCommand2(command.Replace("RETR ", "SIZE "));
+						WriteCommand(command.Replace("RETR ", "SIZE "));
 						FtpResponse sizeResponse = ReceiveResponse(0);
 						if (sizeResponse.codeGroup == 2 && FtpResponseParser.ParseSize(sizeResponse.RawResponse) == expectedLength)
 							transferComplete = true;
@@ -343,7 +343,7 @@ namespace NorraTix.Net
 			try
 			{
 				EnsureConnected();
-				SendCommand2(command);
+				WriteCommand(command);
 				return ReceiveResponse(2);
 			}
 			catch (Exception e)
@@ -361,7 +361,7 @@ namespace NorraTix.Net
 			FtpResponse response;
 			if (((long) serverFeatures & (long) features & 1L) != 0L)
 			{
-				SendCommand2("MLST " + QuotePath(path));
+				WriteCommand("MLST " + QuotePath(path));
 				response = ReceiveResponse(0);
 				return response.Code == 250 && FtpListParser.ParseTypeFact(FtpResponseParser.ParseMlstLine(response.RawResponse)) == "file";
 			}
@@ -370,7 +370,7 @@ namespace NorraTix.Net
 			if (sizeCommandSupport != ConnectionPhase.Closed)
 			{
 				CheckSizeSupport();
-				SendCommand2("SIZE " + path);
+				WriteCommand("SIZE " + path);
 				response = ReceiveResponse(0);
 				// With bit 1 off, a 2xx SIZE counts as a file only when SIZE on directories is
 				// known to fail; the reply text is not checked.
@@ -416,7 +416,7 @@ namespace NorraTix.Net
 					// lookups skip PWD.
 					if (workingDirectory == null)
 					{
-						SendCommand2("PWD");
+						WriteCommand("PWD");
 						previousDirectory = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
 						workingDirectory = previousDirectory;
 					}
@@ -426,7 +426,7 @@ namespace NorraTix.Net
 					// back only then.
 					if (directory != previousDirectory)
 					{
-						SendCommand2("CWD " + directory);
+						WriteCommand("CWD " + directory);
 						ReceiveResponse(2);
 					}
 					else
@@ -442,7 +442,7 @@ namespace NorraTix.Net
 			{
 				if (previousDirectory != null)
 				{
-					SendCommand2("CWD " + previousDirectory);
+					WriteCommand("CWD " + previousDirectory);
 					ReceiveResponse(2);
 				}
 				fileTransferActive = false;
@@ -532,7 +532,7 @@ namespace NorraTix.Net
 			{
 				if (currentTransferType != (int)FtpTransferType.Binary)
 					SetTransferType(FtpTransferType.Binary);
-				SendCommand2("SIZE " + path);
+				WriteCommand("SIZE " + path);
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
@@ -565,7 +565,7 @@ namespace NorraTix.Net
 					name = path.Substring(separatorIndex + 1);
 					if (workingDirectory == null)
 					{
-						SendCommand2("PWD");
+						WriteCommand("PWD");
 						previousDirectory = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
 						workingDirectory = previousDirectory;
 					}
@@ -573,7 +573,7 @@ namespace NorraTix.Net
 						previousDirectory = workingDirectory;
 					if (directory != previousDirectory)
 					{
-						SendCommand2("CWD " + directory);
+						WriteCommand("CWD " + directory);
 						ReceiveResponse(2);
 					}
 					else
@@ -590,7 +590,7 @@ namespace NorraTix.Net
 			{
 				if (previousDirectory != null)
 				{
-					SendCommand2("CWD " + previousDirectory);
+					WriteCommand("CWD " + previousDirectory);
 					ReceiveResponse(2);
 				}
 				fileTransferActive = false;
@@ -606,7 +606,7 @@ namespace NorraTix.Net
 			{
 				if (((long) serverFeatures & (long) features & 1L) != 0L)
 				{
-					SendCommand2("MLST " + QuotePath(remotePath));
+					WriteCommand("MLST " + QuotePath(remotePath));
 					response = ReceiveResponse(0);
 					if (response.Code != 500)
 					{
@@ -630,7 +630,7 @@ namespace NorraTix.Net
 			// failure means missing.
 			if (mdtmProbe != Verbosity.Trace)
 			{
-				SendCommand2("MDTM " + remotePath);
+				WriteCommand("MDTM " + remotePath);
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
@@ -650,7 +650,7 @@ namespace NorraTix.Net
 			if (exists != ConnectionPhase.Closed && sizeProbe != Verbosity.Trace)
 			{
 				listBasedOnSize = true;
-				SendCommand2("SIZE " + remotePath);
+				WriteCommand("SIZE " + remotePath);
 				response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
@@ -670,7 +670,7 @@ namespace NorraTix.Net
 				{
 					if (sizeCommandSupport != ConnectionPhase.Closed)
 					{
-						SendCommand2("SIZE " + remotePath);
+						WriteCommand("SIZE " + remotePath);
 						response = ReceiveResponse(0);
 						if (response.codeGroup == 2)
 						{
@@ -711,7 +711,7 @@ namespace NorraTix.Net
 								callerPath = remotePath.Substring(lastDirectorySeparatorCharacterIndex + 1);
 								if (workingDirectory == null)
 								{
-									SendCommand2("PWD");
+									WriteCommand("PWD");
 									searchPathPrefix = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
 									workingDirectory = searchPathPrefix;
 								}
@@ -719,7 +719,7 @@ namespace NorraTix.Net
 									searchPathPrefix = workingDirectory;
 								if (searchPath != searchPathPrefix)
 								{
-									SendCommand2("CWD " + searchPath);
+									WriteCommand("CWD " + searchPath);
 									ReceiveResponse(2);
 								}
 								else
@@ -741,7 +741,7 @@ namespace NorraTix.Net
 						{
 							if (searchPathPrefix != null)
 							{
-								SendCommand2("CWD " + searchPathPrefix);
+								WriteCommand("CWD " + searchPathPrefix);
 								ReceiveResponse(2);
 							}
 							fileTransferActive = false;
@@ -786,7 +786,7 @@ namespace NorraTix.Net
 				// "." is probed once to learn how MDTM treats a directory: success means it works
 				// on directories too, 500 or "not supported" means unavailable, 550 means files
 				// only.
-				SendCommand2("MDTM .");
+				WriteCommand("MDTM .");
 				FtpResponse response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
@@ -807,7 +807,7 @@ namespace NorraTix.Net
 			if (sizeProbe == Verbosity.Warning)
 			{
 				// Same one-time probe for SIZE, stored in sizeProbe.
-				SendCommand2("SIZE .");
+				WriteCommand("SIZE .");
 				FtpResponse response = ReceiveResponse(0);
 				if (response.codeGroup == 2)
 				{
@@ -920,7 +920,7 @@ namespace NorraTix.Net
 				SslSocket sslSocket = controlConnection.GetSslSocket();
 				if (sslSocket != null && sslSocket.GetSession() != null)
 				{
-					SendCommand2("SITE AUTH");
+					WriteCommand("SITE AUTH");
 					ReceiveResponse(0);
 				}
 			}
@@ -931,14 +931,14 @@ namespace NorraTix.Net
 			if (ipEndPoint == null)
 				throw new FtpException("The FTP control channel is running over a non-TCP socket.", FtpExceptionStatus.OperationFailed);
 			string command = FtpResponseParser.CreatePortCommand(ipEndPoint);
-			SendCommand2(command);
+			WriteCommand(command);
 			ReceiveResponse(2);
 		}
 		private void SendPret(string command)
 		{
 			if (pretSupport == ConnectionPhase.Closed)
 				return;
-			SendCommand2("PRET " + command);
+			WriteCommand("PRET " + command);
 			FtpResponse response = ReceiveResponse(0);
 			// After one success, any later PRET failure throws; 5xx disables PRET for the session.
 			if (response.codeGroup != 2 || pretSupport == ConnectionPhase.Connecting)
@@ -1050,7 +1050,7 @@ namespace NorraTix.Net
 				// earlier nonzero one; APPE never gets REST.
 				if (restOffset != offset || offset != 0)
 				{
-					SendCommand2("REST " + offset);
+					WriteCommand("REST " + offset);
 					ReceiveResponse(3);
 					restOffset = offset;
 				}

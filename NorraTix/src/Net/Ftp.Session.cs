@@ -99,7 +99,7 @@ namespace NorraTix.Net
 		{
 			ResetLastTickCount();
 			FtpResponse response;
-			while ((response = ReadResponse2(false)) == null)
+			while ((response = TryReadResponse(false)) == null)
 			{
 				CheckTimeouts();
 				Thread.Sleep(1);
@@ -115,7 +115,7 @@ namespace NorraTix.Net
 		/// </summary>
 		private void DetectFeatures()
 		{
-			SendCommand2("FEAT");
+			WriteCommand("FEAT");
 			FtpResponse response = ReadResponse(0);
 			System.Text.StringBuilder lines = new System.Text.StringBuilder();
 			if (response.codeGroup == 2)
@@ -151,7 +151,7 @@ namespace NorraTix.Net
 
 		private void CreateDirectoryPath(string remotePath)
 		{
-			SendCommand2("MKD " + QuotePath(remotePath));
+			WriteCommand("MKD " + QuotePath(remotePath));
 			ReadResponse(2);
 		}
 
@@ -163,7 +163,7 @@ namespace NorraTix.Net
 			string previousDirectory = workingDirectory;
 			if (previousDirectory == null)
 			{
-				SendCommand2("PWD");
+				WriteCommand("PWD");
 				previousDirectory = FtpResponseParser.ParseQuotedPath(ReadResponse(2).RawResponse);
 			}
 			if (!IsDirectory(remotePath))
@@ -270,7 +270,7 @@ namespace NorraTix.Net
 				authParameters = new object[] { userName, password };
 				// Through an FTP USER proxy the target host follows the user name
 				// ("user@host"), and the proxy password follows the password.
-				SendCommand2("USER " + userName + userNameSuffix);
+				WriteCommand("USER " + userName + userNameSuffix);
 				FtpResponse response = ReceiveResponse(0);
 				if (response.codeGroup == 3)
 				{
@@ -312,7 +312,7 @@ namespace NorraTix.Net
 					{
 						if (!optionFlags.GetNoTelnetInterrupt())
 							controlConnection.SendData(new byte[] { 0xFF, 0xF4 });
-						SendCommand2("QUIT");
+						WriteCommand("QUIT");
 						ReadResponse(0);
 					}
 					catch (Exception e)
@@ -364,7 +364,7 @@ namespace NorraTix.Net
 		{
 			return Locked(() =>
 			{
-				SendCommand2("PWD");
+				WriteCommand("PWD");
 				string path = FtpResponseParser.ParseQuotedPath(ReadResponse(2).RawResponse);
 				workingDirectory = path;
 				return path;
@@ -383,9 +383,9 @@ namespace NorraTix.Net
 			FileSystemPath.ValidateRemotePath(toPath, "toPath");
 			Locked<object>(() =>
 			{
-				SendCommand2("RNFR " + fromPath);
+				WriteCommand("RNFR " + fromPath);
 				ReceiveResponse(3);
-				SendCommand2("RNTO " + toPath);
+				WriteCommand("RNTO " + toPath);
 				ReadResponse(2);
 				return null;
 			});
@@ -411,7 +411,7 @@ namespace NorraTix.Net
 			FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
 			return Locked(() =>
 			{
-				SendCommand2("MDTM " + remotePath);
+				WriteCommand("MDTM " + remotePath);
 				return FtpResponseParser.ParseModifiedTime(ReadResponse(2).RawResponse);
 			});
 		}
@@ -561,7 +561,7 @@ namespace NorraTix.Net
 		public long UploadFile(string localPath, string remotePath, long localOffset, long remoteOffset, long length)
 		{
 			FileSystemPath.ValidateRemotePath(remotePath, "remotePath");
-			return UploadFile2("STOR", remotePath, localPath, remoteOffset, localOffset, length, false).Bytes;
+			return UploadLocalFile("STOR", remotePath, localPath, remoteOffset, localOffset, length, false).Bytes;
 		}
 
 		/// <summary>
@@ -577,7 +577,7 @@ namespace NorraTix.Net
 		/// </summary>
 		public string UploadUniqueFile(string localPath)
 		{
-			return GetUniqueName(UploadFile2("STOU", null, localPath, 0, 0, -1, false));
+			return GetUniqueName(UploadLocalFile("STOU", null, localPath, 0, 0, -1, false));
 		}
 
 		public string UploadUniqueFile(Stream sourceStream)

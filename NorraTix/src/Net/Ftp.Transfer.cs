@@ -20,7 +20,7 @@ namespace NorraTix.Net
 		/// <summary>
 		/// Reads a response from the control connection, sending keep-alive commands while waiting if enabled.
 		/// </summary>
-		internal FtpResponse ReadResponse2(bool immediate)
+		internal FtpResponse TryReadResponse(bool immediate)
 		{
 			switch (connectionState) {
 				case RemoteFileSystemState.Ready:
@@ -117,9 +117,9 @@ namespace NorraTix.Net
 			while (true) {
 				// Write selects AUTH SSL. Read and ReadWrite start with AUTH TLS.
 				if (mode == AccessMode.Write)
-					SendCommand2("AUTH SSL");
+					WriteCommand("AUTH SSL");
 				else
-					SendCommand2("AUTH TLS");
+					WriteCommand("AUTH TLS");
 				
 				FtpResponse response = ReadResponse(0);
 				if (response.codeGroup == 2)
@@ -239,7 +239,7 @@ namespace NorraTix.Net
 					throw new ArgumentOutOfRangeException("transferMode", mode, "Argument is out of range of valid values.");
 			}
 			
-			SendCommand2("MODE " + code);
+			WriteCommand("MODE " + code);
 			// The cached mode changes only on a 2xx reply, so a refused MODE command is sent again
 			// on the next transfer.
 			if (ReadResponse(0).codeGroup == 2)
@@ -291,7 +291,7 @@ namespace NorraTix.Net
 					throw new ArgumentOutOfRangeException("transferType", type, "Argument is out of range of valid values.");
 			}
 			
-			SendCommand2("TYPE " + code);
+			WriteCommand("TYPE " + code);
 			ReadResponse(2);
 			currentTransferType = (int)type;
 		}
@@ -334,7 +334,7 @@ namespace NorraTix.Net
 			if (controlEndPoint != null && controlEndPoint.Address.AddressFamily != AddressFamily.InterNetwork)
 				command = "EPSV";
 			
-			SendCommand2(command);
+			WriteCommand(command);
 			FtpResponse response = ReadResponse(2);
 			
 			// The EdiPubnet server type may send an extra reply after the passive reply. It is
@@ -399,7 +399,7 @@ namespace NorraTix.Net
 				if (connected) {
 					SendRestart(command, remoteOffset);
 					RaiseTransferProgress(download, raiseEvent, state, remotePath, stream, localFileSystem, localPath, remoteOffset, localOffset, length, targetStream);
-					SendCommand2(command);
+					WriteCommand(command);
 					response = ReadResponse(0);
 					// Both 1xx (transfer starting) and 2xx (already complete) are accepted as
 					// replies to the transfer command.
@@ -425,7 +425,7 @@ namespace NorraTix.Net
 						if (dataProtection == ConnectionPhase.Connecting && xfb)
 							dataStream.SecureDataConnection(sslOptions, lastResponse, optionFlags, state);
 						
-						SendCommand2(command);
+						WriteCommand(command);
 						response = ReadResponse(0);
 						if (response.codeGroup != 1 && response.codeGroup != 2)
 							throw new FtpException(response);
@@ -434,7 +434,7 @@ namespace NorraTix.Net
 						EndPoint endPoint = dataStream.AcceptConnection(controlConnection.GetSocket());
 						SendPortCommand(endPoint);
 						SendRestart(command, remoteOffset);
-						SendCommand2(command);
+						WriteCommand(command);
 						
 						try {
 							response = ReadResponse(0);
@@ -518,7 +518,7 @@ namespace NorraTix.Net
 			if (phase == dataProtection)
 				return;
 			
-			SendCommand2("PBSZ 0");
+			WriteCommand("PBSZ 0");
 			FtpResponse response = ReadResponse(0);
 			// A non-2xx reply to PBSZ is tolerated after AUTH SSL and in implicit mode. Otherwise
 			// it aborts the command.
@@ -526,9 +526,9 @@ namespace NorraTix.Net
 				throw new FtpException(response);
 			
 			if (enable)
-				SendCommand2("PROT P");
+				WriteCommand("PROT P");
 			else
-				SendCommand2("PROT C");
+				WriteCommand("PROT C");
 			
 			response = ReadResponse(0);
 			if (securityMode != SecurityMode.Implicit && response.codeGroup != 2)
@@ -542,7 +542,7 @@ namespace NorraTix.Net
 		/// </summary>
 		internal void Unlock()
 		{
-			// While UploadFile2 keeps the transfer active, the inner call must not release the
+			// While UploadLocalFile keeps the transfer active, the inner call must not release the
 			// lock.
 			if (fileTransferActive)
 				return;
@@ -725,7 +725,7 @@ namespace NorraTix.Net
 		/// <summary>
 		/// Uploads a local file to the specified remote path.
 		/// </summary>
-		internal TransferResult UploadFile2(string command, string remotePath, string localPath, long remoteOffset, long localOffset, long length, bool keepTransferActive)
+		internal TransferResult UploadLocalFile(string command, string remotePath, string localPath, long remoteOffset, long localOffset, long length, bool keepTransferActive)
 		{
 			FileSystemPath.ValidateLocalPath(localPath, "localPath");
 			if (localOffset < 0L)
@@ -770,7 +770,7 @@ namespace NorraTix.Net
 			return result;
 		}
 		
-		private void SendCommand2(string command)
+		private void WriteCommand(string command)
 		{
 			SendCommandLogged(command, null);
 		}
