@@ -637,26 +637,26 @@ namespace NorraTix.Net
 		/// </summary>
 		public void ClearCommandChannel()
 		{
-			SslSocket ss = null;
-			SslOptionFlags ssflags = 0;
+			SslSocket sslSocket = null;
+			SslOptionFlags savedFlags = 0;
 
 			Lock();
 			try
 			{
 				EnsureConnected();
-				ss = controlConnection.GetSslSocket();
-				if(ss == null)
+				sslSocket = controlConnection.GetSslSocket();
+				if(sslSocket == null)
 					throw new InvalidOperationException("TLS/SSL not present.");
 
 				// Save the current flags.
-				ssflags = ss.GetOptions().GetFlags();
+				savedFlags = sslSocket.GetOptions().GetFlags();
 
 				// CCC on its own leaves data-channel protection as it was. The protection setting
 				// is applied first, while the command channel is still encrypted.
 				SetDataProtection(secureDataTransfers);
 
-				SslOptions flagsSocket = ss.GetOptions();
-				flagsSocket.SetFlags(flagsSocket.GetFlags() | SslOptionFlags.AllowNotDisposableData);
+				SslOptions options = sslSocket.GetOptions();
+				options.SetFlags(options.GetFlags() | SslOptionFlags.AllowNotDisposableData);
 				// The CCC reply arrives in cleartext, or during the TLS shutdown. For the listed
 				// products, and when the flags ask for it, data received during the shutdown is
 				// accepted as trusted.
@@ -671,18 +671,18 @@ namespace NorraTix.Net
 				}
 				if(trustReply)
 				{
-					SslOptions flagsSocket2 = ss.GetOptions();
-					flagsSocket2.SetFlags(flagsSocket2.GetFlags() | SslOptionFlags.AllowTrustedData);
+					SslOptions trustedOptions = sslSocket.GetOptions();
+					trustedOptions.SetFlags(trustedOptions.GetFlags() | SslOptionFlags.AllowTrustedData);
 				}
 				WriteCommand("CCC");
 				ReadResponse(2);
 
 				// Close channel.
 				controlConnection.UnsecureConnection();
-				// After the unsecure call the socket is no longer TLS. Clearing ss stops the
+				// After the unsecure call the socket is no longer TLS. Clearing sslSocket stops the
 				// finally block from restoring flags onto it. On failure the saved flags are
 				// restored instead.
-				ss = null;
+				sslSocket = null;
 
 				// connectionSecured is cleared because the command channel is now plain.
 				this.connectionSecured = false;
@@ -695,8 +695,8 @@ namespace NorraTix.Net
 			finally
 			{
 				// Restore the flags.
-				if(ss != null)
-					ss.GetOptions().SetFlags(ssflags);
+				if(sslSocket != null)
+					sslSocket.GetOptions().SetFlags(savedFlags);
 
 				Unlock();
 			}
@@ -847,21 +847,21 @@ namespace NorraTix.Net
 						}
 						catch(SecureSocketException e)
 						{
-							object obj = e.GetData(null);
-							string resp;
+							object data = e.GetData(null);
+							string reply;
 							// Implicit mode failed during the TLS handshake. If the exception
 							// carries the peer's first plain-text reply, that reply is inspected
 							// to tell the caller what kind of server answered, so the error can
 							// say more than a bare handshake failure.
-							if((resp = obj as string) != null)
+							if((reply = data as string) != null)
 							{
-								if(resp.StartsWith("SSH-"))
+								if(reply.StartsWith("SSH-"))
 									throw new FtpException("You are trying to connect to an SSH server that is not supported by UltimateFtp. Please use UltimateSftp or UltimateSshShellTelnet instead. It is available at http://www.vendor.example/component/sftp/", e, FtpExceptionStatus.InvalidResponse);
 								// Three digits followed by a space or hyphen is the form of an FTP
 								// reply line. Getting one here means the server talks plain FTP on
 								// this port and expects explicit negotiation, not a TLS handshake
 								// at connect time.
-								if (resp.Length >= 4 && Char.IsNumber(resp[0]) && Char.IsNumber(resp[1]) && Char.IsNumber(resp[2]) && (resp[3] == ' ' || resp[3] == '-'))
+								if (reply.Length >= 4 && Char.IsNumber(reply[0]) && Char.IsNumber(reply[1]) && Char.IsNumber(reply[2]) && (reply[3] == ' ' || reply[3] == '-'))
 									throw new FtpException("You are trying to connect to an ordinary FTP or explicitly secured FTP/SSL server using the Implicit FTP/SSL mode. Please use Explicit security mode instead.", e, FtpExceptionStatus.InvalidResponse);
 							}
 							// Any other handshake failure is rethrown wrapped, with the original
@@ -910,7 +910,7 @@ namespace NorraTix.Net
 					// form.
 					if(serverPort != DefaultPort)
 						serverName += ":" + serverPort;
-					string response_rawResponse = response.RawResponse;
+					string rawResponse = response.RawResponse;
 					switch (actualProxyType)
 					{
 						// SITE proxy: the target host is named with a SITE command. Its reply
@@ -942,7 +942,7 @@ namespace NorraTix.Net
 								// space, for example "@host user". Other proxies get "@user@host",
 								// with "@proxyPassword" as a separate suffix when a proxy password
 								// is set.
-								if (response_rawResponse.IndexOf("Blue Coat") != -1)
+								if (rawResponse.IndexOf("Blue Coat") != -1)
 									serverType = ServerType.BlueCoat;
 
 								if (serverType == ServerType.BlueCoat)
@@ -980,11 +980,11 @@ namespace NorraTix.Net
 						default:
 							bool detectFeatures = true;
 
-							if (response_rawResponse != null)
+							if (rawResponse != null)
 							{
-								if (response_rawResponse.IndexOf("Microsoft FTP Service (Version 5.0)") >= 0)
+								if (rawResponse.IndexOf("Microsoft FTP Service (Version 5.0)") >= 0)
 									serverType = ServerType.MsFtp5;
-								else if (response_rawResponse.IndexOf("ICC FTP Service") >= 0)
+								else if (rawResponse.IndexOf("ICC FTP Service") >= 0)
 									detectFeatures = false;
 							}
 
@@ -1003,46 +1003,46 @@ namespace NorraTix.Net
 					// The greeting is read again because the SITE and OPEN branches replaced the
 					// response. Server detection below uses the last reply received, which may be
 					// the proxy's.
-					response_rawResponse = response.RawResponse;
+					rawResponse = response.RawResponse;
 
 					// Checks run in order and the first match wins. The order matters when a
 					// greeting contains more than one product name.
-					if(response_rawResponse != null)
+					if(rawResponse != null)
 					{
-						if(response_rawResponse.IndexOf("Microsoft FTP Service (Version 5.0)") >= 0)
+						if(rawResponse.IndexOf("Microsoft FTP Service (Version 5.0)") >= 0)
 							serverType = ServerType.MsFtp5;
-						else if(response_rawResponse.IndexOf("GlobalSCAPE") >= 0)
+						else if(rawResponse.IndexOf("GlobalSCAPE") >= 0)
 							serverType = ServerType.GlobalScape;
-						else if(response_rawResponse.IndexOf("WS_FTP") >= 0)
+						else if(rawResponse.IndexOf("WS_FTP") >= 0)
 							serverType = ServerType.WsFtp;
-						else if(response_rawResponse.IndexOf("XFB Gateway") >= 0)
+						else if(rawResponse.IndexOf("XFB Gateway") >= 0)
 							serverType = ServerType.Xfb;
-						else if(response_rawResponse.IndexOf("zFTPServer") >= 0)
+						else if(rawResponse.IndexOf("zFTPServer") >= 0)
 							serverType = ServerType.Zftp;
-						else if(response_rawResponse.IndexOf("Serv-U") >= 0)
+						else if(rawResponse.IndexOf("Serv-U") >= 0)
 							serverType = ServerType.Servu;
-						else if(response_rawResponse.IndexOf("SecureTransport") >= 0)
+						else if(rawResponse.IndexOf("SecureTransport") >= 0)
 							serverType = ServerType.Tumbleweed;
-						else if(response_rawResponse.IndexOf("VShell") >= 0)
+						else if(rawResponse.IndexOf("VShell") >= 0)
 							serverType = ServerType.VShell;
-						else if(response_rawResponse.IndexOf("Cerberus") >= 0)
+						else if(rawResponse.IndexOf("Cerberus") >= 0)
 							serverType = ServerType.Cerberus;
-						else if(response_rawResponse.IndexOf("Gene6") >= 0)
+						else if(rawResponse.IndexOf("Gene6") >= 0)
 						{
 							serverType = ServerType.Gene6;
 							// For Gene6 and vsFTPd, serverVersion records a version band taken from
 							// the greeting. Elsewhere it can select server-specific behaviour. The
 							// vsFTPd checks go from the most specific version text to a catch-all
 							// of 21.
-							if(response_rawResponse.IndexOf("v3.0") >= 0 || response_rawResponse.IndexOf("v3.1") >= 0)
+							if(rawResponse.IndexOf("v3.0") >= 0 || rawResponse.IndexOf("v3.1") >= 0)
 								serverVersion = 30;
 						}
-						else if(response_rawResponse.IndexOf("vsFTPd") >= 0)
+						else if(rawResponse.IndexOf("vsFTPd") >= 0)
 						{
 							serverType = ServerType.VsFtpd;
-							if(response_rawResponse.IndexOf("vsFTPd 1.") >= 0)
+							if(rawResponse.IndexOf("vsFTPd 1.") >= 0)
 								serverVersion = 10;
-							else if(response_rawResponse.IndexOf("vsFTPd 2.0") >= 0)
+							else if(rawResponse.IndexOf("vsFTPd 2.0") >= 0)
 								serverVersion = 20;
 							else
 								serverVersion = 21;
@@ -1072,7 +1072,7 @@ namespace NorraTix.Net
 					// ResetConnection and rethrows, and the lock is not released on those paths.
 					Unlock();
 
-					result = response_rawResponse;
+					result = rawResponse;
 				}
 				catch(System.Net.Sockets.SocketException e)
 				{

@@ -260,14 +260,14 @@ namespace NorraTix.Net
         // Zero is allowed and means unlimited. The new limit is applied to a transfer stream that
         // is already running, so a change takes effect during a transfer.
         if (value < 0) throw new ArgumentOutOfRangeException("value", value, "Argument is out of range of valid values.");
-        ThrottledStream bc;
+        ThrottledStream stream;
         lock (syncRoot)
         {
           downloadSpeedLimit = value;
           // The stream is read and updated under syncRoot, so a transfer that ends at the same
           // time cannot leave a stale stream holding the old limit.
-          bc = transferStream;
-          if (bc != null) bc.SetReadLimit(downloadSpeedLimit);
+          stream = transferStream;
+          if (stream != null) stream.SetReadLimit(downloadSpeedLimit);
         }
       }
     }
@@ -282,12 +282,12 @@ namespace NorraTix.Net
       set
       {
         if (value < 0) throw new ArgumentOutOfRangeException("value", value, "Argument is out of range of valid values.");
-        ThrottledStream bc;
+        ThrottledStream stream;
         lock (syncRoot)
         {
           uploadSpeedLimit = value;
-          bc = transferStream;
-          if (bc != null) bc.SetWriteLimit(uploadSpeedLimit);
+          stream = transferStream;
+          if (stream != null) stream.SetWriteLimit(uploadSpeedLimit);
         }
       }
     }
@@ -496,9 +496,9 @@ namespace NorraTix.Net
         // returned from the probe means the connection is gone.
         if (!connected) return false;
 
-        System.Net.Sockets.SocketException se;
-        se = CheckConnection();
-        if (se == null) return true;
+        System.Net.Sockets.SocketException error;
+        error = CheckConnection();
+        if (error == null) return true;
         else return false;
       }
     }
@@ -615,7 +615,7 @@ namespace NorraTix.Net
         fileExists = false;
       }
 
-      long l = sourceStream.Length;
+      long sourceLength = sourceStream.Length;
 
       // The length checks apply only when the remote file exists. For a missing file the whole
       // stream is appended from offset zero. Example: a 1000-byte stream against a 400-byte remote
@@ -623,10 +623,10 @@ namespace NorraTix.Net
       // file returns -1, without any transfer.
       if (fileExists)
       {
-        if (l == resumeOffset)
+        if (sourceLength == resumeOffset)
           return 0;
 
-        if (l < resumeOffset)
+        if (sourceLength < resumeOffset)
           return -1;
       }
 

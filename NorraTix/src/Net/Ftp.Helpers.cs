@@ -21,8 +21,8 @@ namespace NorraTix.Net
 			FtpResponse response;
 			// Wrapping in semicolons lets ";ABOUT;" match a whole token at either end of the list;
 			// with no SITE feature this becomes ";;".
-			string FEATUS = (";" + GetFeature("SITE") + ";").ToUpper();
-			if (FEATUS.IndexOf(";ABOUT;") >= 0)
+			string siteFeatures = (";" + GetFeature("SITE") + ";").ToUpper();
+			if (siteFeatures.IndexOf(";ABOUT;") >= 0)
 			{
 				WriteCommand("SITE ABOUT");
 				response = ReceiveResponse(0);
@@ -53,7 +53,7 @@ namespace NorraTix.Net
 					if (response.codeGroup == 2 && response.RawResponse.IndexOf("DIRSTYLE") >= 0)
 						serverType = ServerType.MsFtp7;
 				}
-				else if (authenticationSecurityMechanisms == "" && FEATUS == ";;" && GetFeature("SYST") == "" && GetFeature("QUIT") == "")
+				else if (authenticationSecurityMechanisms == "" && siteFeatures == ";;" && GetFeature("SYST") == "" && GetFeature("QUIT") == "")
 				{
 					WriteCommand("SITE FEAT");
 					response = ReceiveResponse(0);
@@ -146,7 +146,7 @@ namespace NorraTix.Net
 			}
 			ClearState();
 		}
-		internal long ReceiveData(string receiveCommand, string serverFileValue, long fileLength, FileSystem destinationFileSystem, string destinationPath, Stream rDataChannel, long beginOffset, bool throwOnFileIsNewerOrSameDateSizeException, bool ignoreFloatingNotifications)
+		internal long ReceiveData(string receiveCommand, string serverFileValue, long fileLength, FileSystem destinationFileSystem, string destinationPath, Stream destinationStream, long beginOffset, bool raiseEvents, bool ignoreFloatingNotifications)
 		{
 			// A length of -1 means unknown and is only looked up when progress is wanted.
 			if (NeedProgression && fileLength == -1)
@@ -156,13 +156,13 @@ namespace NorraTix.Net
 			if (fileLength > beginOffset)
 				fileLength -= beginOffset;
 			long result;
-			LineCollectingStream lineStream = rDataChannel as LineCollectingStream;
+			LineCollectingStream lineStream = destinationStream as LineCollectingStream;
 			bool fileReception = receiveCommand.StartsWith("RETR ");
 			string remotePath = fileReception ? receiveCommand.Substring(5) : null;
 			FileSystemProgressEventArgs args;
-			if (fileReception && throwOnFileIsNewerOrSameDateSizeException)
+			if (fileReception && raiseEvents)
 			{
-				args = new FileSystemProgressEventArgs(null, TransferState.FileIsNewerOrSameDateSize, 0, 0, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, rDataChannel);
+				args = new FileSystemProgressEventArgs(null, TransferState.FileIsNewerOrSameDateSize, 0, 0, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, destinationStream);
 				OnProgress(args);
 				// A progress handler can set Skip to decline the download; -1 then tells the
 				// caller nothing was received.
@@ -177,7 +177,7 @@ namespace NorraTix.Net
 				transferStream = new ThrottledStream(currentDataStream);
 				transferStream.SetReadLimit(downloadSpeedLimit);
 				transferStream.SetWriteLimit(uploadSpeedLimit);
-				TransferData(true, receiveCommand, currentDataStream, destinationFileSystem, destinationPath, beginOffset, 0, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, remotePath, null, fileLength, rDataChannel);
+				TransferData(true, receiveCommand, currentDataStream, destinationFileSystem, destinationPath, beginOffset, 0, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, remotePath, null, fileLength, destinationStream);
 			}
 			catch (Exception exception)
 			{
@@ -203,12 +203,12 @@ namespace NorraTix.Net
 						int bytesRead = stream.Read(downloadBuffer, 0, downloadBlockSize);
 						if (bytesRead == 0)
 							break;
-						rDataChannel.Write(downloadBuffer, 0, bytesRead);
+						destinationStream.Write(downloadBuffer, 0, bytesRead);
 						bytesReceived += bytesRead;
 						ResetLastTickCount();
 						if (fileReception)
 						{
-							args = new FileSystemProgressEventArgs(null, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, bytesReceived, bytesRead, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, rDataChannel);
+							args = new FileSystemProgressEventArgs(null, ignoreFloatingNotifications ? TransferState.ReceivingAbortRequested : TransferState.ReceivingFile, bytesReceived, bytesRead, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, destinationStream);
 							OnProgress(args);
 						}
 						if (lineStream != null && lineStream.IsCancelled)
@@ -248,9 +248,9 @@ namespace NorraTix.Net
 			}
 			if (fileReception)
 			{
-				if (throwOnFileIsNewerOrSameDateSizeException)
+				if (raiseEvents)
 				{
-					args = new FileSystemProgressEventArgs(null, TransferState.ReceivedFile, result, 0, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, rDataChannel);
+					args = new FileSystemProgressEventArgs(null, TransferState.ReceivedFile, result, 0, this, remotePath, null, destinationFileSystem, destinationPath, null, null, beginOffset, 0, fileLength, destinationStream);
 					OnProgress(args);
 				}
 			}
@@ -516,11 +516,11 @@ namespace NorraTix.Net
 			// rather than "".
 			if (featureLines == null)
 				return null;
-			string rawWithImage = "^{0}(?:\\x20(.*))?$";
+			string pattern = "^{0}(?:\\x20(.*))?$";
 			// Feature lines are matched per line, case-insensitively; "SITE ABOUT;FEAT" under
 			// "SITE" yields "ABOUT;FEAT", a name with no argument yields "", and a missing name
 			// yields null.
-			Match match = new Regex(string.Format(CultureInfo.InvariantCulture, rawWithImage, featureName), RegexOptions.IgnoreCase | RegexOptions.Multiline).Match(featureLines);
+			Match match = new Regex(string.Format(CultureInfo.InvariantCulture, pattern, featureName), RegexOptions.IgnoreCase | RegexOptions.Multiline).Match(featureLines);
 			if (!match.Success)
 				return null;
 			return match.Result("$1");
@@ -552,7 +552,7 @@ namespace NorraTix.Net
 			string previousDirectory = null;
 			string name, directory;
 			FtpFileInfoCollection listing;
-			long resultat;
+			long length;
 			try
 			{
 				if (separatorIndex == -1)
@@ -584,7 +584,7 @@ namespace NorraTix.Net
 				if (listing.Count == 0)
 					throw new FtpException(string.Format("'{0}' not found", path));
 				// Only the first entry matching the name is used.
-				resultat = listing[0].Length;
+				length = listing[0].Length;
 			}
 			finally
 			{
@@ -595,7 +595,7 @@ namespace NorraTix.Net
 				}
 				fileTransferActive = false;
 			}
-			return resultat;
+			return length;
 		}
 		public override IFileInfo GetFileInfo(string remotePath)
 		{
@@ -696,37 +696,37 @@ namespace NorraTix.Net
 					{
 						// use directory listing because SIZE is not supported
 						int lastDirectorySeparatorCharacterIndex = remotePath.LastIndexOfAny(FileSystemPath.WindowsDirectorySeparators);
-						string searchPathPrefix = null;
+						string previousDirectory = null;
 						try
 						{
-							string searchPath;
-							string callerPath;
+							string directory;
+							string name;
 							if (lastDirectorySeparatorCharacterIndex == -1)
 							{
-								callerPath = remotePath;
+								name = remotePath;
 							}
 							else
 							{
-								searchPath = lastDirectorySeparatorCharacterIndex == 0 ? remotePath[0].ToString() : remotePath.Substring(0, lastDirectorySeparatorCharacterIndex);
-								callerPath = remotePath.Substring(lastDirectorySeparatorCharacterIndex + 1);
+								directory = lastDirectorySeparatorCharacterIndex == 0 ? remotePath[0].ToString() : remotePath.Substring(0, lastDirectorySeparatorCharacterIndex);
+								name = remotePath.Substring(lastDirectorySeparatorCharacterIndex + 1);
 								if (workingDirectory == null)
 								{
 									WriteCommand("PWD");
-									searchPathPrefix = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
-									workingDirectory = searchPathPrefix;
+									previousDirectory = FtpResponseParser.ParseQuotedPath(ReceiveResponse(2).RawResponse);
+									workingDirectory = previousDirectory;
 								}
 								else
-									searchPathPrefix = workingDirectory;
-								if (searchPath != searchPathPrefix)
+									previousDirectory = workingDirectory;
+								if (directory != previousDirectory)
 								{
-									WriteCommand("CWD " + searchPath);
+									WriteCommand("CWD " + directory);
 									ReceiveResponse(2);
 								}
 								else
-									searchPathPrefix = null;
+									previousDirectory = null;
 							}
 							fileTransferActive = true;
-							FtpFileInfoCollection listing = (FtpFileInfoCollection) ListDirectory(new NameSearchCondition(callerPath));
+							FtpFileInfoCollection listing = (FtpFileInfoCollection) ListDirectory(new NameSearchCondition(name));
 							if (listing.Count == 0)
 								exists = ConnectionPhase.Closed;
 							else
@@ -739,9 +739,9 @@ namespace NorraTix.Net
 						}
 						finally
 						{
-							if (searchPathPrefix != null)
+							if (previousDirectory != null)
 							{
-								WriteCommand("CWD " + searchPathPrefix);
+								WriteCommand("CWD " + previousDirectory);
 								ReceiveResponse(2);
 							}
 							fileTransferActive = false;
@@ -1027,10 +1027,10 @@ namespace NorraTix.Net
 			this.TraceEvent(TraceEventType.Information, FtpTraceCategory.Command, command);
 			OnCommandResponse(new CommandResponseEventArgs(command, null));
 		}
-		internal void TraceResponse(string receivingCommand)
+		internal void TraceResponse(string response)
 		{
-			this.TraceEvent(TraceEventType.Information, FtpTraceCategory.Response, receivingCommand);
-			OnCommandResponse(new CommandResponseEventArgs(null, receivingCommand));
+			this.TraceEvent(TraceEventType.Information, FtpTraceCategory.Response, response);
+			OnCommandResponse(new CommandResponseEventArgs(null, response));
 		}
 		internal int ResetLastTickCount()
 		{
