@@ -69,7 +69,7 @@ namespace NorraTix.Net
 		{
 			// Bit 1024 must be set both in what the server advertises and in what this client
 			// enables; otherwise UTF-8 stays off and GetEncoding uses the configured encoding.
-			if (((long) serverFeatures & (long) features & 1024L) == 0L)
+			if ((serverFeatures & features & ProtocolFeatures.Mode1024) == 0)
 			{
 				utf8Enabled = false;
 				return;
@@ -90,7 +90,7 @@ namespace NorraTix.Net
 			// bit 1 is enabled on both sides.
 			if (serverType != ServerType.Gene6 || serverType == ServerType.Gene6 && serverVersion >= 32)
 			{
-				if (((long) serverFeatures & (long) features & 1L) != 0L)
+				if ((serverFeatures & features & ProtocolFeatures.Mode1) != 0)
 				{
 					WriteCommand("MLST " + QuotePath(path));
 					response = ReceiveResponse(0);
@@ -359,7 +359,7 @@ namespace NorraTix.Net
 		private bool IsFile(string path)
 		{
 			FtpResponse response;
-			if (((long) serverFeatures & (long) features & 1L) != 0L)
+			if ((serverFeatures & features & ProtocolFeatures.Mode1) != 0)
 			{
 				WriteCommand("MLST " + QuotePath(path));
 				response = ReceiveResponse(0);
@@ -604,7 +604,7 @@ namespace NorraTix.Net
 			// not exist.
 			if (serverType != ServerType.Gene6 || serverType == ServerType.Gene6 && serverVersion >= 32)
 			{
-				if (((long) serverFeatures & (long) features & 1L) != 0L)
+				if ((serverFeatures & features & ProtocolFeatures.Mode1) != 0)
 				{
 					WriteCommand("MLST " + QuotePath(remotePath));
 					response = ReceiveResponse(0);

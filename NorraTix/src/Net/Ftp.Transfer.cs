@@ -661,7 +661,7 @@ namespace NorraTix.Net
 							// Without compression the read is limited to the remaining length, so
 							// reading stops exactly at length even if the stream is longer.
 							if (length >= 0L)
-								count = (int)Math.Min(length - transferred, (long)count);
+								count = (int)Math.Min(length - transferred, count);
 							if (count != 0)
 								count = source.Read(uploadBuffer, 0, count);
 							if (count == 0)
