@@ -781,14 +781,14 @@ namespace NorraTix.Net
                 {
                     // Communicate with the server directly in order not to mix the flow.
                     Lock();
-                    // Compute the timezone on our side.
-                    DateTime clientTimezone = DateTime.Now;
+                    // Take the time on our side.
+                    DateTime clientTime = DateTime.Now;
                     // Retrieves the "last write time" of that file from the server.
                     // RawResponse = "213" WHITESPACE date WHITESPACE time SEPARATOR remote_path NEWLINE
                     WriteCommand("MDTM " + remotePath);
                     FtpResponse response = ReadResponse(2);
-                    DateTime serverTimezone = FtpResponseParser.ParseModifiedTime(response.RawResponse);
-                    return clientTimezone - serverTimezone;
+                    DateTime serverTime = FtpResponseParser.ParseModifiedTime(response.RawResponse);
+                    return clientTime - serverTime;
                 }
                 finally
                 {
@@ -877,8 +877,7 @@ namespace NorraTix.Net
         /// <param name="searchCondition">A candidate <see cref="SearchCondition" />, or <b>null</b> if none is needed.</param>
         public void SetMultipleFilesPermissions(string remotePath, FtpFilePermissions permissions, bool recursive, SearchCondition searchCondition)
         {
-            int perm = (int)permissions;
-            SetMultipleFilesPermissions(remotePath, perm, recursive, searchCondition);
+            SetMultipleFilesPermissions(remotePath, (int)permissions, recursive, searchCondition);
         }
 
         /// <summary>
