@@ -11,8 +11,8 @@ internal class FileTransferStream : FtpDataStream
 	bool completed;
         int lastCheckTick;
 
-	public FileTransferStream(NorraTix.Net.Ftp ftp, FtpDataStream source, string name, long offset, long length, string path)
-            : base(ftp, source, name, offset, length, path)
+	public FileTransferStream(NorraTix.Net.Ftp ftp, FtpDataStream previous, string command, long offset, long length, string path)
+            : base(ftp, previous, command, offset, length, path)
         {
             
         }
@@ -66,7 +66,7 @@ internal class FileTransferStream : FtpDataStream
                         // The transfer is reported completed even if closing failed, using the
                         // total of sent bytes plus the restart offset.
                         completed = true;
-                        ftp.FinishTransfer(this, response, remoteName, pendingBytes + restartOffset, remotePath, false);
+                        ftp.FinishTransfer(this, response, command, transferredBytes + restartOffset, remotePath, false);
                     }
                     ftp.TraceEvent(System.Diagnostics.TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed.");
                 } catch (Exception e) {
@@ -114,7 +114,7 @@ internal class FileTransferStream : FtpDataStream
                     WaitWithPolling(asyncResult, 0);
                     socket.EndSend(asyncResult);
                 }
-                pendingBytes += count;
+                transferredBytes += count;
                 ftp.ResetLastTickCount();
             } catch (SocketException ex) {
                 // 10054 and 10053 mean the peer reset or aborted the connection. Here that ends
@@ -129,7 +129,7 @@ internal class FileTransferStream : FtpDataStream
                 socket.Close();
                 socket = null;
                 completed = true;
-                ftp.FinishTransfer(this, response, remoteName, pendingBytes + restartOffset, remotePath, true);
+                ftp.FinishTransfer(this, response, command, transferredBytes + restartOffset, remotePath, true);
             }
         }
 

@@ -23,9 +23,9 @@ internal class FtpDataStream : Stream
     protected FtpTransferMode transferMode = FtpTransferMode.Stream;
     protected FtpResponse response;
     // The transfer command, such as "RETR /pub/a.txt".
-    protected readonly string remoteName;
+    protected readonly string command;
     protected readonly string remotePath;
-    protected long pendingBytes;
+    protected long transferredBytes;
     protected readonly long restartOffset;
     protected bool resumeSupported;
     protected int lastUsedTick;
@@ -33,11 +33,11 @@ internal class FtpDataStream : Stream
     private FtpDataStream previous;
     private INetworkSocket listener;
 
-    public FtpDataStream(Ftp ftp, FtpDataStream previous, string name, long offset, long length, string path)
+    public FtpDataStream(Ftp ftp, FtpDataStream previous, string command, long offset, long length, string path)
     {
         this.ftp = ftp;
         this.previous = previous;
-        remoteName = name;
+        this.command = command;
         restartOffset = offset;
         remotePath = path;
     }

@@ -28,8 +28,8 @@ internal class FtpDownloadStream : FtpDataStream {
     ///      </summary>
     ///      <param name="client">The FTP client object.</param>
     ///      <param name="dataStream">The related data stream.</param>
-    public FtpDownloadStream(Ftp client, FtpDataStream dataStream, string name, long rest, long size) : 
-            base(client, dataStream, name, rest, size, null) {
+    public FtpDownloadStream(Ftp client, FtpDataStream dataStream, string command, long rest, long size) : 
+            base(client, dataStream, command, rest, size, null) {
     }
 
     /// <summary>
@@ -46,9 +46,9 @@ internal class FtpDownloadStream : FtpDataStream {
                 if (((this.m_eof == false) 
                             && ((this.response != null) 
                             && (this.response.codeGroup == 1)))) {
-                    // pendingBytes is handed over so the abort can account for the bytes already
-                    // received on this stream.
-                    this.ftp.AbortTransfer(this, this.pendingBytes);
+                    // transferredBytes is handed over so the abort can account for the bytes
+                    // already received on this stream.
+                    this.ftp.AbortTransfer(this, this.transferredBytes);
                     // Once aborted, the rest of the close must not treat the connection as
                     // carrying block-mode framing.
                     this.transferMode = FtpTransferMode.Stream;
@@ -117,7 +117,7 @@ internal class FtpDownloadStream : FtpDataStream {
                         // This is in finally so the stream counts as disposed and the transfer is
                         // ended on the control connection even when closing the socket throws.
                         this.m_disposed = true;
-                        this.ftp.FinishTransfer(this, this.response, this.remoteName, 0L, this.remotePath, false);
+                        this.ftp.FinishTransfer(this, this.response, this.command, 0L, this.remotePath, false);
                     }
                     this.ftp.TraceEvent(TraceEventType.Verbose, FtpTraceCategory.Info, "Data connection closed.");
                 }
@@ -211,7 +211,7 @@ internal class FtpDownloadStream : FtpDataStream {
     /// connection. Any failure closes the data socket before the exception is rethrown.
     /// </summary>
     internal int ReadBlocks(byte[] buffer, int offset, int count) {
-        int num;
+        int received;
         try {
             if ((this.socket == null)) {
                 throw new System.ObjectDisposedException("FileTransferStream");
@@ -220,9 +220,9 @@ internal class FtpDownloadStream : FtpDataStream {
                 return 0;
             }
             // Pick the secured data channel, if any
-            INetworkSocket socket1 = this.socket;
+            INetworkSocket dataSocket = this.socket;
             if ((this.secureStream != null)) {
-                socket1 = this.secureStream;
+                dataSocket = this.secureStream;
             }
             int tick = this.ftp.ResetLastTickCount();
             // Tick counts wrap around, so a negative difference also forces a check. The control
@@ -236,7 +236,7 @@ internal class FtpDownloadStream : FtpDataStream {
             // Waits in steps of 1,000,000 microseconds (one second) for data. Between steps it
             // reads control replies and checks timeouts, so a server error or a stall ends the
             // wait instead of blocking forever.
-            while (!(socket1.Poll(1000000, SelectMode.SelectRead))) {
+            while (!(dataSocket.Poll(1000000, SelectMode.SelectRead))) {
                 this.ReadDataResponse();
                 this.ftp.CheckTimeouts();
             }
@@ -296,16 +296,16 @@ internal class FtpDownloadStream : FtpDataStream {
                 this.m_blockremaining = (this.m_blockremaining - count);
             }
             
-            // pendingBytes holds the total number of bytes received and is passed to AbortTransfer
-            // when the stream is closed early.
-            this.pendingBytes = (this.pendingBytes + count);
+            // transferredBytes holds the total number of bytes received and is passed to
+            // AbortTransfer when the stream is closed early.
+            this.transferredBytes = (this.transferredBytes + count);
             // In stream mode end of file is signalled only by the server closing the data
             // connection, so a zero-byte receive marks EOF.
             if ((count == 0)) {
                 this.m_eof = true;
             }
             
-            num = count;
+            received = count;
         }
         catch {
             if ((this.socket != null)) {
@@ -313,6 +313,6 @@ internal class FtpDownloadStream : FtpDataStream {
             }
             throw;
         }
-        return num;
+        return received;
     }
 }
