@@ -83,12 +83,12 @@ internal class DeflateReadStream : System.IO.Stream {
 	private readonly System.IO.Compression.DeflateStream _compStream;
 	private bool _endOfStream;
 	private readonly long _count;
-	private readonly System.IO.Stream _decompStream;
+	private readonly System.IO.Stream _input;
 	private long _position;
 	private readonly byte[] _buf = new byte[4096];
 	
 	public DeflateReadStream(System.IO.Stream fileStream, long bytes) {
-		_decompStream = fileStream;
+		_input = fileStream;
 		_count = bytes;
 		_tempStream = new System.IO.MemoryStream();
 		// These two fixed bytes are emitted before any deflate output, so the first Read returns
@@ -105,7 +105,7 @@ internal class DeflateReadStream : System.IO.Stream {
 	/// so repeated Close calls do not finish it twice.
 	/// </summary>
 	public override void Close() {
-		_decompStream.Close();
+		_input.Close();
 		
 		if (_endOfStream)
 			return;
@@ -136,7 +136,7 @@ internal class DeflateReadStream : System.IO.Stream {
 			// When the byte limit is already reached, count is 0 and the source is not read again.
 			// This is treated as end of input.
 			if (count != 0)
-				count = _decompStream.Read(_buf, 0, count);
+				count = _input.Read(_buf, 0, count);
 			if (count == 0) {
 				_endOfStream = true;
 				// Closing the deflater flushes its final block into _tempStream. It is left open
@@ -196,14 +196,14 @@ internal class DeflateReadStream : System.IO.Stream {
 
 // set of switches
 internal class FeatureFlags {
-	private bool _flag1;
-	private bool _flag2;
-	private bool _flag3;
-	private bool _flag4;
-	private bool _flag5;
-	private bool _flag6;
-	private bool _flag7;
-	private bool _flag8;
+	private bool _keepAlive;
+	private bool _trustCccReply;
+	private bool _skipAbortSignal;
+	private bool _useControlAddressForPassive;
+	private bool _ignorePassiveAddressFix;
+	private bool _noTelnetInterrupt;
+	private bool _noAbortCommand;
+	private bool _isAsync;
 	private bool _flag9;
 	private bool _flag10;
 	private bool _flag11;
@@ -215,21 +215,21 @@ internal class FeatureFlags {
 	private bool _flag14 = true;
 	private bool _flag15;
 	
-	public bool Flag1 { get { return _flag1; } set { _flag1 = value; } }
+	public bool Flag1 { get { return _keepAlive; } set { _keepAlive = value; } }
 	
-	public bool Flag2 { get { return _flag2; } set { _flag2 = value; } }
+	public bool Flag2 { get { return _trustCccReply; } set { _trustCccReply = value; } }
 	
-	public bool Flag3 { get { return _flag3; } set { _flag3 = value; } }
+	public bool Flag3 { get { return _skipAbortSignal; } set { _skipAbortSignal = value; } }
 	
-	public bool Flag4 { get { return _flag4; } set { _flag4 = value; } }
+	public bool Flag4 { get { return _useControlAddressForPassive; } set { _useControlAddressForPassive = value; } }
 	
-	public bool Flag5 { get { return _flag5; } set { _flag5 = value; } }
+	public bool Flag5 { get { return _ignorePassiveAddressFix; } set { _ignorePassiveAddressFix = value; } }
 	
-	public bool Flag6 { get { return _flag6; } set { _flag6 = value; } }
+	public bool Flag6 { get { return _noTelnetInterrupt; } set { _noTelnetInterrupt = value; } }
 	
-	public bool Flag7 { get { return _flag7; } set { _flag7 = value; } }
+	public bool Flag7 { get { return _noAbortCommand; } set { _noAbortCommand = value; } }
 	
-	public bool Flag8 { get { return _flag8; } set { _flag8 = value; } }
+	public bool Flag8 { get { return _isAsync; } set { _isAsync = value; } }
 	
 	public bool Flag9 { get { return _flag9; } set { _flag9 = value; } }
 	
@@ -248,31 +248,31 @@ internal class FeatureFlags {
 	// The switches under the names that Ftp and its data streams read them by. NOOPs are sent
 	// during a transfer only while the keep-alive switch is on, so it also says whether their
 	// replies are still to be read once the data has gone through.
-	public bool KeepAliveDuringTransfer() { return _flag1; }
+	public bool KeepAliveDuringTransfer() { return _keepAlive; }
 
-	public bool GetKeepAlive() { return _flag1; }
+	public bool GetKeepAlive() { return _keepAlive; }
 
-	public void SetKeepAlive(bool value) { _flag1 = value; }
+	public void SetKeepAlive(bool value) { _keepAlive = value; }
 
-	public bool AllDataTransferred() { return _flag1; }
+	public bool AllDataTransferred() { return _keepAlive; }
 
-	public bool TrustCccReply() { return _flag2; }
+	public bool TrustCccReply() { return _trustCccReply; }
 
-	public bool SkipAbortSignal() { return _flag3; }
+	public bool SkipAbortSignal() { return _skipAbortSignal; }
 
-	public bool UseControlAddressForPassive() { return _flag4; }
+	public bool UseControlAddressForPassive() { return _useControlAddressForPassive; }
 
-	public bool IgnorePassiveAddressFix() { return _flag5; }
+	public bool IgnorePassiveAddressFix() { return _ignorePassiveAddressFix; }
 
-	public bool GetNoTelnetInterrupt() { return _flag6; }
+	public bool GetNoTelnetInterrupt() { return _noTelnetInterrupt; }
 
-	public void SetNoTelnetInterrupt(bool value) { _flag6 = value; }
+	public void SetNoTelnetInterrupt(bool value) { _noTelnetInterrupt = value; }
 
-	public bool GetNoAbortCommand() { return _flag7; }
+	public bool GetNoAbortCommand() { return _noAbortCommand; }
 
-	public void SetNoAbortCommand(bool value) { _flag7 = value; }
+	public void SetNoAbortCommand(bool value) { _noAbortCommand = value; }
 
-	public bool IsAsync() { return _flag8; }
+	public bool IsAsync() { return _isAsync; }
 }
 
 // status error tagged with its data channel mode
@@ -298,20 +298,20 @@ internal class FtpStatusException : ReceiveResult {
 
 // internal stream used by files/directing listings methods
 internal class LineCollectingStream : System.IO.MemoryStream {
-	private bool _eof;
+	private bool _cancelled;
 	private readonly System.Text.Encoding _encoding;
 	internal readonly NorraTix.Net.Ftp ftp;
 	private readonly FtpListingEventHandler _eventHandler;
 	private readonly System.Collections.ArrayList _listing;
 	private readonly NorraTix.Net.FtpListingCommand _command;
 	private readonly SearchCondition _condition;
-	private readonly bool _crlf;
+	private readonly bool _alwaysIncludeDirectories;
 	protected readonly string basePath;
 	
-	public LineCollectingStream(Ftp ftp, SearchCondition condition, bool crlf, string path, FtpListingEventHandler eventHandler, FtpListingCommand command, System.Collections.ArrayList listing) {
+	public LineCollectingStream(Ftp ftp, SearchCondition condition, bool alwaysIncludeDirectories, string path, FtpListingEventHandler eventHandler, FtpListingCommand command, System.Collections.ArrayList listing) {
 		this.ftp = ftp;
 		_condition = condition;
-		_crlf = crlf;
+		_alwaysIncludeDirectories = alwaysIncludeDirectories;
 		basePath = path;
 		if (this.ftp != null)
 			_encoding = this.ftp.Encoding;
@@ -325,7 +325,7 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 	/// as a final line. This only happens if the listing was not cancelled.
 	/// </summary>
 	public override void Close() {
-		if (!_eof) {
+		if (!_cancelled) {
 			ProcessBuffer(GetBuffer(), 0, (int) Length);
 			base.Close();
 		}
@@ -345,25 +345,25 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 	
 	/// <summary>
 	/// Returns false when the entry is to be dropped. A directory that fails the condition is still
-	/// kept when _crlf is set. Once cancelled, every further entry is dropped.
+	/// kept when _alwaysIncludeDirectories is set. Once cancelled, every further entry is dropped.
 	/// </summary>
-	protected bool ApplyListingFilter(ref string sPath, ref NorraTix.Net.FtpFileInfo oFileInfo) {
-		if (oFileInfo != null && _condition != null && !oFileInfo.Matches(_condition)) {
-			if (!oFileInfo.IsDirectory || !_crlf)
+	protected bool ApplyListingFilter(ref string line, ref NorraTix.Net.FtpFileInfo fileInfo) {
+		if (fileInfo != null && _condition != null && !fileInfo.Matches(_condition)) {
+			if (!fileInfo.IsDirectory || !_alwaysIncludeDirectories)
 				return false;
 		}
-		if (_eof)
+		if (_cancelled)
 			return false;
 		if (_eventHandler != null) {
-			FtpListingEventArgs args = new FtpListingEventArgs(_command, sPath, oFileInfo);
+			FtpListingEventArgs args = new FtpListingEventArgs(_command, line, fileInfo);
 			_eventHandler(ftp, args);
 			// Setting Cancel stops all later lines, but the current entry is still accepted.
-			_eof = args.Cancel;
-			// Skip keeps the entry from being stored: callers see true with sPath, and here also
-			// oFileInfo, set to null.
+			_cancelled = args.Cancel;
+			// Skip keeps the entry from being stored: callers see true with line, and here also
+			// fileInfo, set to null.
 			if (args.Skip) {
-				sPath = null;
-				oFileInfo = null;
+				line = null;
+				fileInfo = null;
 			}
 		}
 		return true;
@@ -373,11 +373,11 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 	/// Base behaviour stores the raw line text in the supplied list. Empty lines are never reported
 	/// to the handler.
 	/// </summary>
-	public virtual void ProcessLine(string sPath) {
-		if (sPath.Length != 0) {
-			NorraTix.Net.FtpFileInfo oFileInfo = null;
-			if (ApplyListingFilter(ref sPath, ref oFileInfo) && sPath != null)
-				_listing.Add(sPath);
+	public virtual void ProcessLine(string line) {
+		if (line.Length != 0) {
+			NorraTix.Net.FtpFileInfo fileInfo = null;
+			if (ApplyListingFilter(ref line, ref fileInfo) && line != null)
+				_listing.Add(line);
 		}
 	}
 	
@@ -386,7 +386,7 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 	/// A line made only of them becomes empty and is ignored by ProcessLine.
 	/// </summary>
 	private void ProcessBuffer(byte[] buffer, int offset, int count) {
-		if (!_eof) {
+		if (!_cancelled) {
 			bool done = false;
 			while (count > 0 && !done) {
 				byte b = buffer[offset + count - 1];
@@ -395,8 +395,8 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 				else
 					done = true;
 			}
-			string sPath = _encoding.GetString(buffer, offset, count);
-			ProcessLine(sPath);
+			string line = _encoding.GetString(buffer, offset, count);
+			ProcessLine(line);
 		}
 	}
 	
@@ -406,7 +406,7 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 	/// Nothing is buffered once the listing is cancelled.
 	/// </summary>
 	public override void Write(byte[] buffer, int offset, int count) {
-		if (!_eof) {
+		if (!_cancelled) {
 			// A partial line from an earlier write is pending. The first '\n' in this write
 			// completes it, and the buffer is then emptied before the rest is scanned.
 			if (Length > 0) {
@@ -440,14 +440,14 @@ internal class LineCollectingStream : System.IO.MemoryStream {
 	}
 	
 	public bool IsCancelled {
-		get { return _eof; }
+		get { return _cancelled; }
 	}
 }
 
 // internal stream used by fileList method of Ftp class
 internal class FtpListingCollector : LineCollectingStream {
-	private NorraTix.Net.FtpFileInfo _fileInfo;
-	private string _sPath;
+	private NorraTix.Net.FtpFileInfo _heldFileInfo;
+	private string _heldLine;
 	private readonly NorraTix.Net.FtpFileInfoCollection _fileList;
 	private readonly NorraTix.Net.FtpListingCommand _command;
 	private int _count;
@@ -457,16 +457,16 @@ internal class FtpListingCollector : LineCollectingStream {
 		_command = command;
 	}
 	
-	public FtpListingCollector(NorraTix.Net.Ftp ftp, Quatezo.IO.SearchCondition condition, bool crlf, string path, NorraTix.Net.FtpListingEventHandler eventHandler, NorraTix.Net.FtpListingCommand command): base(ftp, condition, crlf, path, eventHandler, command, null) {
+	public FtpListingCollector(NorraTix.Net.Ftp ftp, Quatezo.IO.SearchCondition condition, bool alwaysIncludeDirectories, string path, NorraTix.Net.FtpListingEventHandler eventHandler, NorraTix.Net.FtpListingCommand command): base(ftp, condition, alwaysIncludeDirectories, path, eventHandler, command, null) {
 		_fileList = new NorraTix.Net.FtpFileInfoCollection();
 		_command= command;
 	}
 	
-	private void AddEntry(string sPath, NorraTix.Net.FtpFileInfo fileInfo) {
+	private void AddEntry(string line, NorraTix.Net.FtpFileInfo fileInfo) {
 		// Every parsed entry is counted, including ones the filter or a Skip then drops. This
 		// gives the unfiltered count reported by GetFileList.
 		_count++;
-		if (ApplyListingFilter(ref sPath, ref fileInfo)) {
+		if (ApplyListingFilter(ref line, ref fileInfo)) {
 			if (fileInfo != null) {
 				// FullName is built from basePath only when one was given. The collector built
 				// from a file list passes a null path, so names stay relative.
@@ -474,8 +474,8 @@ internal class FtpListingCollector : LineCollectingStream {
 				// Entries already present in the collection are not added again.
 				_fileList.AddIfAbsent(fileInfo);
 			}
-			_sPath = null;
-			_fileInfo = null;
+			_heldLine = null;
+			_heldFileInfo = null;
 		}
 	}
 	
@@ -484,40 +484,40 @@ internal class FtpListingCollector : LineCollectingStream {
 	/// a following line that starts with a space. The held entry is joined with that line if the
 	/// result parses as VMS. Otherwise it is added on its own before the current line is handled.
 	/// </summary>
-	public override void ProcessLine(string sPath) {
-		if (sPath.Length != 0) {
+	public override void ProcessLine(string line) {
+		if (line.Length != 0) {
 			NorraTix.Net.FtpFileInfo fileInfo;
-			if (_sPath != null) {
-				if (sPath.Length > 0 && sPath[0] == ' ') {
+			if (_heldLine != null) {
+				if (line.Length > 0 && line[0] == ' ') {
 					// workaround servers not showing 2 lines of data for a vms file name
-					string temp = _sPath + sPath;
-					fileInfo = NorraTix.Net.FtpFileInfo.FromListing(ftp, temp);
+					string joined = _heldLine + line;
+					fileInfo = NorraTix.Net.FtpFileInfo.FromListing(ftp, joined);
 					if (fileInfo != null && fileInfo.System == NorraTix.Net.FtpFileOs.Vms) {
-						AddEntry(temp, fileInfo);
-						_fileInfo = null;
-						_sPath = null;
+						AddEntry(joined, fileInfo);
+						_heldFileInfo = null;
+						_heldLine = null;
 						return;
 					}
 				}
 				// The next line was not a continuation, so the held entry is added as it was
 				// parsed alone.
-				AddEntry(_sPath, _fileInfo);
-				_fileInfo = null;
-				_sPath = null;
+				AddEntry(_heldLine, _heldFileInfo);
+				_heldFileInfo = null;
+				_heldLine = null;
 			}
-			fileInfo = NorraTix.Net.FtpFileInfo.FromListing(ftp, sPath, _command);
+			fileInfo = NorraTix.Net.FtpFileInfo.FromListing(ftp, line, _command);
 			if (fileInfo != null) {
 				// IndexOf > 0 requires ';' after the first character. A name starting with ';' is
 				// not held back.
-				if (_command == NorraTix.Net.FtpListingCommand.List && fileInfo.System == NorraTix.Net.FtpFileOs.Vms && sPath.IndexOf(';') > 0) {
+				if (_command == NorraTix.Net.FtpListingCommand.List && fileInfo.System == NorraTix.Net.FtpFileOs.Vms && line.IndexOf(';') > 0) {
 					// workaround servers not showing 2 lines of data for a vms file name
-					_sPath = sPath;
-					_fileInfo = fileInfo;
+					_heldLine = line;
+					_heldFileInfo = fileInfo;
 					return;
 				}
-				AddEntry(sPath, fileInfo);
-				_sPath = null;
-				_fileInfo = null;
+				AddEntry(line, fileInfo);
+				_heldLine = null;
+				_heldFileInfo = null;
 			}
 		}
 	}
