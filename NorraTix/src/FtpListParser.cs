@@ -199,10 +199,10 @@ internal sealed class FtpListParser {
     /// <summary>
     ///      Conversion helper for Y2K
     ///      </summary>
-    ///      <param name="m">The month</param>
-    ///      <param name="d">The day</param>
+    ///      <param name="month">The month</param>
+    ///      <param name="day">The day</param>
     ///      <returns>The correct year for the specified month and day</returns>
-    private static int ConvertYear(int m, int d) {
+    private static int ConvertYear(int month, int day) {
         // A listing date with no year is taken to fall in the last 350 days. A date more than 350
         // days back is moved to the current year. For example, on 10 March a date of "Dec 5" falls
         // in last year, while "Mar 1" is only 9 days back and also stays in last year.
@@ -210,7 +210,7 @@ internal sealed class FtpListParser {
         try {
             DateTime now = DateTime.Now;
             year = (now.Year - 1);
-            TimeSpan diff = (DateTime.Now - new DateTime(year, m, d));
+            TimeSpan diff = (DateTime.Now - new DateTime(year, month, day));
             if ((diff.TotalDays < 350)) {
                 return year;
             }
@@ -399,34 +399,34 @@ internal sealed class FtpListParser {
         int index = 0;
         
         // The line starts with the size
-        string toke = GetToken(input, ref index);
-        if ((toke == null)) {
+        string token = GetToken(input, ref index);
+        if ((token == null)) {
             return null;
         }
 
-        long size = ParseLong(toke);
+        long size = ParseLong(token);
         if ((size < 0)) {
             return null;
         }
 
         // A DIR marker before the date makes it a directory
         FtpFileType type = FtpFileType.File;
-        toke = GetToken(input, ref index);
+        token = GetToken(input, ref index);
         string[] dateParts;
         // Tokens are skipped until one of 10 characters splits into 3 parts on '-' (mm-dd-yyyy). A
         // "DIR" token seen on the way marks the entry as a directory.
         for (;;) {
-            if ((toke == "DIR")) {
+            if ((token == "DIR")) {
                 type = FtpFileType.Directory;
             }
 
-            toke = GetToken(input, ref index);
-            if ((toke == null)) {
+            token = GetToken(input, ref index);
+            if ((token == null)) {
                 return null;
             }
 
-            if ((toke.Length == 10)) {
-                dateParts = toke.Split('-');
+            if ((token.Length == 10)) {
+                dateParts = token.Split('-');
                 if ((dateParts.Length == 3)) {
                     break;
                 }
@@ -446,12 +446,12 @@ internal sealed class FtpListParser {
         }
         
         // Read out time parts
-        toke = GetToken(input, ref index);
-        if ((toke == null)) {
+        token = GetToken(input, ref index);
+        if ((token == null)) {
             return null;
         }
         
-        string[] tokenParts = (toke + ":00").Split(':');
+        string[] tokenParts = (token + ":00").Split(':');
         if (((tokenParts.Length < 3) 
                     || (tokenParts.Length > 4))) {
             return null;
@@ -864,13 +864,13 @@ internal sealed class FtpListParser {
             return null;
         }
 
-        int index2 = token.IndexOf(";");
-        if ((index2 < 0)) {
+        int separatorIndex = token.IndexOf(";");
+        if ((separatorIndex < 0)) {
             return null;
         }
 
         FtpFileType type = FtpFileType.File;
-        string name = token.Substring(0, index2);
+        string name = token.Substring(0, separatorIndex);
         // A ".DIR" suffix marks a directory and is removed from the name.
         if (name.EndsWith(".DIR")) {
             type = FtpFileType.Directory;
@@ -883,19 +883,19 @@ internal sealed class FtpListParser {
         }
 
         long size = 0;
-        long size2 = ParseLong(token);
-        if ((size2 >= 0)) {
+        long parsedSize = ParseLong(token);
+        if ((parsedSize >= 0)) {
             // Size in blocks of 512 bytes
-            size = ((size2 * 512));
+            size = ((parsedSize * 512));
         }
         else {
             // In the "used/allocated" form only the figure after the slash is used, as a byte
             // count.
-            index2 = token.LastIndexOf('/');
-            if ((index2 > 0)) {
-                size2 = ParseLong(token.Substring((index2 + 1)));
-                if ((size2 > 0)) {
-                    size = size2;
+            separatorIndex = token.LastIndexOf('/');
+            if ((separatorIndex > 0)) {
+                parsedSize = ParseLong(token.Substring((separatorIndex + 1)));
+                if ((parsedSize > 0)) {
+                    size = parsedSize;
                 }
             }
         }
@@ -964,35 +964,35 @@ internal sealed class FtpListParser {
             return null;
         }
 
-        string t1 = token;
+        string volume = token;
         token = GetToken(input, ref index);
         if ((token == null)) {
             return null;
         }
 
-        string t2 = token;
+        string unit = token;
         token = GetToken(input, ref index);
         if ((token == null)) {
             return null;
         }
 
-        string t3 = token;
+        string referred = token;
         // The column header line is skipped.
-        if (((t1 == "Volume") 
-                    && (t2 == "Unit") 
-                    && (t3 == "Referred"))) {
+        if (((volume == "Volume") 
+                    && (unit == "Unit") 
+                    && (referred == "Referred"))) {
             return null;
         }
 
-        if ((t3.Length != 10)) {
+        if ((referred.Length != 10)) {
             return null;
         }
 
         string last = null;
         string previous = null;
         for (;;) {
-            string t4 = GetToken(input, ref index);
-            if ((t4 == null)) {
+            string next = GetToken(input, ref index);
+            if ((next == null)) {
                 string organization = previous;
                 if (((organization == null) 
                             || ((organization != "PS") 
@@ -1001,8 +1001,8 @@ internal sealed class FtpListParser {
                     return null;
                 }
 
-                if ((!t3.StartsWith("20") 
-                            && !t3.StartsWith("19"))) {
+                if ((!referred.StartsWith("20") 
+                            && !referred.StartsWith("19"))) {
                     return null;
                 }
 
@@ -1010,7 +1010,7 @@ internal sealed class FtpListParser {
             }
 
             previous = last;
-            last = t4;
+            last = next;
         }
     }
 }
