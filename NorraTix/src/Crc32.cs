@@ -68,13 +68,13 @@ internal class Crc32
             byte[] buffer = new byte[1024];
             // Consumes at most length bytes and stops early if the stream ends first.
             while (length > 0L) {
-                int read = (int)Math.Min(length, (long)buffer.Length);
+                int read = (int)Math.Min(length, buffer.Length);
                 read = stream.Read(buffer, 0, read);
                 if (read == 0) {
                     return;
                 }
                 Update(buffer, 0, read);
-                length -= (long)read;
+                length -= read;
             }
         }
 

@@ -201,7 +201,7 @@ internal static class FtpResponseParser
                                 port = (byte.Parse(parts[4]) << 8) + byte.Parse(parts[5]);
                                 // A non-byte part leaves result null, and that null is returned
                                 // rather than raising an exception.
-                                result = new IPEndPoint((long)address, port);
+                                result = new IPEndPoint(address, port);
                             } catch {
                             }
                             return result;

@@ -17,8 +17,8 @@ internal class HeaderedDeflateStream : DeflateStream
         public HeaderedDeflateStream(Stream stream, CompressionMode mode, bool leaveOpen) : base(stream, mode, leaveOpen)
         {
             if (mode == CompressionMode.Compress) {
-                stream.WriteByte((byte)0x58);
-                stream.WriteByte((byte)0x85);
+                stream.WriteByte(0x58);
+                stream.WriteByte(0x85);
             }
             else {
                 stream.ReadByte();
