@@ -146,7 +146,7 @@ namespace NorraTix.Net
 		/// </summary>
 		internal INetworkSocket CreateSocket()
 		{
-			return proxyServer != null ? proxyServer.CreateSocket() : sessionProxy.BuildProxy(localPortRange);
+			return proxyServer != null ? proxyServer.CreateSocket() : sessionProxy.CreateSocket(localPortRange);
 		}
 
 		private void CreateDirectoryPath(string remotePath)

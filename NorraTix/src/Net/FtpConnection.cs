@@ -28,7 +28,7 @@ namespace NorraTix.Net
 		{
 			this.ftp = ftp;
 			FtpProxy proxy = ftp.sessionProxy;
-			socket = proxyServer != null ? proxyServer.CreateSocket() : proxy.BuildProxy(ftp.localPortRange);
+			socket = proxyServer != null ? proxyServer.CreateSocket() : proxy.CreateSocket(ftp.localPortRange);
 			bool ftpProxy = proxyServer == null && (proxy.ProxyType == FtpProxyType.Site || proxy.ProxyType == FtpProxyType.User || proxy.ProxyType == FtpProxyType.Open);
 			socket.Timeout = ftp.Timeout;
 			socket.Connect(ftpProxy ? proxy.Server : hostName, ftpProxy ? proxy.Port : port);

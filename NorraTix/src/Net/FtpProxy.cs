@@ -185,7 +185,7 @@ namespace NorraTix.Net
     /// Builds a control socket tunnelled through this proxy. Site, User, Open and None all map to
     /// ProxyType.None here.
     /// </summary>
-    internal INetworkSocket BuildProxy(DefaultSettings settings)
+    internal INetworkSocket CreateSocket(DefaultSettings settings)
     {
       ProxyType type;
       switch (proxyType)
@@ -219,9 +219,9 @@ namespace NorraTix.Net
       }
       ProxyHttpConnectAuthMethod method = (this.authMethod == FtpProxyHttpConnectAuthMethod.Ntlm) 
         ? ProxyHttpConnectAuthMethod.Ntlm : ProxyHttpConnectAuthMethod.Basic;
-      WebProxyEx p = new WebProxyEx(type, method, host, port, username, password, domain);
-      p.ApplySettings(settings);
-      INetworkSocketFactory source = p;
+      WebProxyEx webProxy = new WebProxyEx(type, method, host, port, username, password, domain);
+      webProxy.ApplySettings(settings);
+      INetworkSocketFactory source = webProxy;
       return source.CreateSocket();
     }
 
@@ -305,8 +305,8 @@ namespace NorraTix.Net
     public bool IsBypassed(string hostName, int port)
     {
       Uri host;
-      IPEndPoint addr = HostNameValidator.CreateEndPoint(hostName, port);
-      if(addr == null || addr.AddressFamily == AddressFamily.InterNetwork)
+      IPEndPoint endPoint = HostNameValidator.CreateEndPoint(hostName, port);
+      if(endPoint == null || endPoint.AddressFamily == AddressFamily.InterNetwork)
         host = new Uri("ftp://" + hostName + ":" + port);
       else
         host = new Uri("ftp://[" + hostName + "]:" + port);
@@ -349,8 +349,8 @@ namespace NorraTix.Net
           break;
       }
 
-      IPEndPoint addr = HostNameValidator.CreateEndPoint(host, port);
-      if(addr == null || addr.AddressFamily == AddressFamily.InterNetwork)
+      IPEndPoint endPoint = HostNameValidator.CreateEndPoint(host, port);
+      if(endPoint == null || endPoint.AddressFamily == AddressFamily.InterNetwork)
         proxy.Address = new Uri(scheme + "://" + host + ":" + port);
       else
         proxy.Address = new Uri(scheme + "://[" + host + "]:" + port);
