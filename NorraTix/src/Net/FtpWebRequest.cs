@@ -57,7 +57,7 @@ namespace NorraTix.Net
       proxy = new FtpProxy();
       sslOptions = new SslOptions();
 
-      if(uri == (Uri)null)
+      if(uri == null)
         throw new ArgumentNullException("uri");
 
       headers = new WebHeaderCollection();
@@ -120,8 +120,8 @@ namespace NorraTix.Net
     }
 
     /// <summary>
-    /// Properties must not change while an asynchronous operation is pending, because RealPrepare
-    /// reads them on the worker.
+    /// Properties must not change while an asynchronous operation is pending, because
+    /// ConnectAndLogIn reads them on the worker.
     /// </summary>
     private void EnsureNoPendingOperation()
     {
@@ -132,7 +132,7 @@ namespace NorraTix.Net
       }
     }
 
-    private void RealPrepare()
+    private void ConnectAndLogIn()
     {
       // Timeout is applied only to synchronous calls. During an asynchronous operation the Ftp
       // default timeout stays in effect.
@@ -166,12 +166,12 @@ namespace NorraTix.Net
     /// <summary>Ends an asynchronous request for a Stream object to use to write data.</summary>
     public override Stream EndGetRequestStream(IAsyncResult asyncResult)
     {
-      AsyncResultEx res = asyncResult as AsyncResultEx;
-      if(res == null || this.asyncResult != res)
+      AsyncResultEx operation = asyncResult as AsyncResultEx;
+      if(operation == null || this.asyncResult != operation)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
       // EndInvoke can return an Exception instead of throwing one, so the result is checked below.
-      object result = res.Finish(this, FtpMethodCache.GetRequestStreamMethod);
+      object result = operation.Finish(this, FtpMethodCache.GetRequestStreamMethod);
 
       // Both fields are cleared before any error is rethrown, so the request can start another
       // operation afterwards.
@@ -186,7 +186,7 @@ namespace NorraTix.Net
       {
         if(e is FtpException)
           throw ((FtpException)e).ToWebException();
-        throw new WebException("Asynchronous call exception.", e, WebExceptionStatus.RequestCanceled, (WebResponse) null);
+        throw new WebException("Asynchronous call exception.", e, WebExceptionStatus.RequestCanceled, null);
       }
 
       return (FtpBoundStream)result;
@@ -195,11 +195,11 @@ namespace NorraTix.Net
     /// <summary>Returns a response from an Internet FTP resource.</summary>
     public override WebResponse EndGetResponse(IAsyncResult asyncResult)
     {
-      AsyncResultEx res = asyncResult as AsyncResultEx;
-      if(res == null || this.asyncResult != res)
+      AsyncResultEx operation = asyncResult as AsyncResultEx;
+      if(operation == null || this.asyncResult != operation)
         throw new ArgumentException(string.Format("The IAsyncResult object supplied to End{0} was not returned from the corresponding Begin{0} method on this class.", "GetRequestStream"));
 
-      object result = res.Finish(this, FtpMethodCache.GetResponseMethod);
+      object result = operation.Finish(this, FtpMethodCache.GetResponseMethod);
 
       lock(this)
       {
@@ -212,7 +212,7 @@ namespace NorraTix.Net
       {
         if(e is FtpException)
           throw ((FtpException)e).ToWebException();
-        throw new WebException("Asynchronous call exception.", e, WebExceptionStatus.RequestCanceled, (WebResponse) null);
+        throw new WebException("Asynchronous call exception.", e, WebExceptionStatus.RequestCanceled, null);
       }
 
       return (FtpWebResponse)result;
@@ -238,12 +238,12 @@ namespace NorraTix.Net
         ftp.StateChanged += OnStateChanged;
       }
   
-      Stream ret;
+      Stream stream;
       try
       {
-        RealPrepare();        
+        ConnectAndLogIn();        
         uploadStream = ftp.GetUploadStream(requestUri.PathAndQuery);
-        ret = new FtpBoundStream(uploadStream, ftp);
+        stream = new FtpBoundStream(uploadStream, ftp);
       }
       catch(FtpException ex)
       {
@@ -251,7 +251,7 @@ namespace NorraTix.Net
       }
       catch(Exception e)
       {
-        throw new WebException(e.Message, e, WebExceptionStatus.ConnectFailure, (WebResponse) null);
+        throw new WebException(e.Message, e, WebExceptionStatus.ConnectFailure, null);
       }
       finally
       {
@@ -270,7 +270,7 @@ namespace NorraTix.Net
         }
       }
 
-      return ret;
+      return stream;
     }
 
     /// <summary>Returns a response from an Internet FTP resource.</summary>
@@ -298,12 +298,12 @@ namespace NorraTix.Net
         ftp.StateChanged += OnStateChanged;
       }
 
-      FtpWebResponse ret;
+      FtpWebResponse response;
       try
       {
-        RealPrepare();
+        ConnectAndLogIn();
         downloadStream = ftp.GetDownloadStream(requestUri.PathAndQuery);
-        ret = new FtpWebResponse(new FtpBoundStream(downloadStream, ftp), requestUri);
+        response = new FtpWebResponse(new FtpBoundStream(downloadStream, ftp), requestUri);
       }
       catch(FtpException ex)
       {
@@ -311,7 +311,7 @@ namespace NorraTix.Net
       }
       catch(Exception e)
       {
-        throw new WebException(e.Message, e, WebExceptionStatus.ConnectFailure, (WebResponse) null);
+        throw new WebException(e.Message, e, WebExceptionStatus.ConnectFailure, null);
       }
       finally
       {
@@ -327,7 +327,7 @@ namespace NorraTix.Net
           }
         }
       }
-      return ret;
+      return response;
     }
 
     /// <summary>Raises the CommandResponse event.</summary>
