@@ -250,8 +250,7 @@ namespace NorraTix.Net
 		/// </returns>
 		internal static FtpFileInfo FromListing(Ftp fileSystem, string data, FtpListingCommand listingCommand)
 		{
-			FtpFileInfo fileInfo = FtpListParser.ParseListing(fileSystem, data, listingCommand);
-			return fileInfo;
+			return FtpListParser.ParseListing(fileSystem, data, listingCommand);
 		}
 		#region IFileInfo Members
 

@@ -284,15 +284,15 @@ namespace NorraTix.Net
 		/// </returns>
 		public FtpFileInfo[] Filter(SearchCondition searchConditions)
 		{
-			var newArray = new List<FtpFileInfo>();
+			var matches = new List<FtpFileInfo>();
 			foreach (FtpFileInfo item in itemList)
 			{
 				if (searchConditions == null || searchConditions.Matches(item))
 				{
-					newArray.Add(item);
+					matches.Add(item);
 				}
 			}
-			return newArray.ToArray();
+			return matches.ToArray();
 		}
 
 

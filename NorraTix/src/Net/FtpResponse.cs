@@ -36,10 +36,10 @@ namespace NorraTix.Net
     {
       // The value 200 only satisfies the constructor's range check. The real code is copied in on
       // the next line, so even a Reset instance (code 0) can be copied.
-      FtpResponse res = new FtpResponse(200, infoText, rawResponse);
-      res.code = code;
-      res.codeGroup = (this.code/100);
-      return res;
+      FtpResponse copy = new FtpResponse(200, infoText, rawResponse);
+      copy.code = code;
+      copy.codeGroup = (this.code/100);
+      return copy;
     }
 
     internal void Reset()
