@@ -1146,7 +1146,7 @@ namespace NorraTix.Net
         /// <returns>The connection parameters object.</returns>
         public object[] GetConnectionParameters()
         {
-            return asyncArgs;
+            return connectionParameters;
         }
 
         /// <summary>

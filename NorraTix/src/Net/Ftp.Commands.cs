@@ -804,7 +804,7 @@ namespace NorraTix.Net
 			#endregion
 
 			Lock();
-			asyncArgs = new object[] { serverName, serverPort, security };
+			connectionParameters = new object[] { serverName, serverPort, security };
 			string result;
 			try
 			{

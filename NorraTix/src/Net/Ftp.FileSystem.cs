@@ -121,7 +121,8 @@ namespace NorraTix.Net
     public override IFileSystem Clone()
     {
       // The clone starts unconnected and copies only settings. Reference members such as
-      // asyncArgs, encoding and commandResponseHandler are shared with the source, not duplicated.
+      // connectionParameters, encoding and commandResponseHandler are shared with the source, not
+      // duplicated.
       Ftp result = new Ftp();
       
       CopyMembersToOtherSystem(result);
@@ -130,7 +131,7 @@ namespace NorraTix.Net
       result.userName = userName;
       result.hostName = hostName;
       result.port = port;
-      result.asyncArgs = asyncArgs;
+      result.connectionParameters = connectionParameters;
       result.downloadBlockSize = downloadBlockSize;
       result.encoding = encoding;
       result.serverType = serverType;

@@ -111,7 +111,7 @@ namespace NorraTix.Net
 		private RemoteFileSystemStateChangedEventHandler stateChangedHandler;
 		private CertificateReceivedEventHandler certificateReceivedHandler;
 		private CertificateRequiredEventHandler certificateRequiredHandler;
-		private Object[] asyncArgs;
+		private Object[] connectionParameters;
 		private Object[] authParameters;
 		private Boolean changeDirBeforeListing;
 		private Boolean changeDirBeforeFileOperation;
