@@ -43,7 +43,7 @@ namespace PririTo
         private bool                                    _backupSuccessful       = false;
         private bool                                    _exit                   = false;
 
-        private Rectangle                               _formSize;
+        private Rectangle                               _formBounds;
         private FormWindowState                         _formState;
 
         #endregion Class Variables
@@ -86,13 +86,13 @@ namespace PririTo
 
             if (showInStatusBar)
             {
-                string s = "Simple Safe Storage - " + msg;
+                string text = "Simple Safe Storage - " + msg;
                 // The notify icon's tooltip text is limited to 63 characters. Longer text is cut
                 // to 60 characters plus "..." to give exactly 63.
-                if (s.Length > 63)
-                    s = s.Substring(0, 60) + "...";
+                if (text.Length > 63)
+                    text = text.Substring(0, 60) + "...";
 
-                notifyIcon1.Text = s;
+                notifyIcon1.Text = text;
 
                 statusSpacerLeftLabel.Text = msg;
                 statusSpacerLeftLabel.Refresh();
@@ -142,10 +142,10 @@ namespace PririTo
 
         private void SaveFormLocation()
         {
-            Properties.Settings.Default.FormWidth = _formSize.Width;
-            Properties.Settings.Default.FormHeight = _formSize.Height;
-            Properties.Settings.Default.FormLeft = _formSize.Left;
-            Properties.Settings.Default.FormTop = _formSize.Top;
+            Properties.Settings.Default.FormWidth = _formBounds.Width;
+            Properties.Settings.Default.FormHeight = _formBounds.Height;
+            Properties.Settings.Default.FormLeft = _formBounds.Left;
+            Properties.Settings.Default.FormTop = _formBounds.Top;
             Properties.Settings.Default.FormWindowState = _formState.ToString();
             Properties.Settings.Default.Save();
         }
@@ -299,22 +299,22 @@ namespace PririTo
         /// <summary>
         /// Creates a new PathEntry from a path and adds it to the list.
         /// </summary>
-        /// <param name="p"></param>
-        private void AddPath(string p)
+        /// <param name="path"></param>
+        private void AddPath(string path)
         {
             //only allow file to be added once.
             bool found = false;
             // The comparison ignores case to match Windows paths. A duplicate is skipped silently.
-            foreach (PathEntry pe in _db)
+            foreach (PathEntry existing in _db)
             {
-                if (pe.FilePath.Equals(p, StringComparison.OrdinalIgnoreCase))
+                if (existing.FilePath.Equals(path, StringComparison.OrdinalIgnoreCase))
                 {
                     found = true;
                     break;
                 }
             }
 
-            var entry = new PathEntry(p);
+            var entry = new PathEntry(path);
 
             if (!found)
                 AddPath(entry);
@@ -323,7 +323,7 @@ namespace PririTo
         /// <summary>
         /// Adds a new PathEntry to the list.
         /// </summary>
-        /// <param name="p"></param>
+        /// <param name="entry"></param>
         private void AddPath(PathEntry entry)
         {
             _db.Add(entry);
@@ -372,23 +372,23 @@ namespace PririTo
         /// </summary>
         private void LoadDatabase()
         {
-            XmlSerializer x = new XmlSerializer(_db.GetType());
+            XmlSerializer serializer = new XmlSerializer(_db.GetType());
             // A missing file leaves an empty list, which happens on the first run. A corrupt file
             // throws, and the error surfaces in Main_Load.
             if (File.Exists(GetDBPath()))
             {
-                TextReader r = new StreamReader(GetDBPath());
-                _db = (List<PathEntry>)x.Deserialize(r);
-                r.Close();
+                TextReader reader = new StreamReader(GetDBPath());
+                _db = (List<PathEntry>)serializer.Deserialize(reader);
+                reader.Close();
             }
 
 
-            x = new XmlSerializer(_removePile.GetType());
+            serializer = new XmlSerializer(_removePile.GetType());
             if (File.Exists(GetRemovePilePath()))
             {
-                TextReader r = new StreamReader(GetRemovePilePath());
-                _removePile = (List<PathEntry>)x.Deserialize(r);
-                r.Close();
+                TextReader reader = new StreamReader(GetRemovePilePath());
+                _removePile = (List<PathEntry>)serializer.Deserialize(reader);
+                reader.Close();
             }
         }
 
@@ -397,11 +397,11 @@ namespace PririTo
         /// </summary>
         private void SaveDatabase()
         {
-            XmlSerializer x = new XmlSerializer(_db.GetType());
+            XmlSerializer serializer = new XmlSerializer(_db.GetType());
 
-            TextWriter w = new StreamWriter(GetDBPath());
-            x.Serialize(w, _db);
-            w.Close();
+            TextWriter writer = new StreamWriter(GetDBPath());
+            serializer.Serialize(writer, _db);
+            writer.Close();
         }
 
         /// <summary>
@@ -409,10 +409,10 @@ namespace PririTo
         /// </summary>
         private void SaveRemovePile()
         {
-            XmlSerializer x = new XmlSerializer(_removePile.GetType());
-            TextWriter w = new StreamWriter(GetRemovePilePath());
-            x.Serialize(w, _removePile);
-            w.Close();
+            XmlSerializer serializer = new XmlSerializer(_removePile.GetType());
+            TextWriter writer = new StreamWriter(GetRemovePilePath());
+            serializer.Serialize(writer, _removePile);
+            writer.Close();
         }
 
         /// <summary>
@@ -498,7 +498,7 @@ namespace PririTo
 
                 button.SubItemsExpandWidth = 24;
 
-                button.Text = SetPathButtonText(path);
+                button.Text = GetPathButtonText(path);
 
                 button.TextAlignment = eButtonTextAlignment.Left;
                 if (path.FileType == FileAttributes.Directory)
@@ -516,7 +516,7 @@ namespace PririTo
             flowLayoutPanel1.Invalidate();
         }
 
-        private string SetPathButtonText(PathEntry path)
+        private string GetPathButtonText(PathEntry path)
         {
             return "<b><font size=\"+1\">" + ParsePathName(path.FilePath, 38) + "</font></b><br/>\r\n" + ParseProgress(path);
         }
@@ -584,33 +584,33 @@ namespace PririTo
             return progress;
         }
 
-        private string ParseFileName(string p, int MAX_CHARS)
+        private string ParseFileName(string path, int maxChars)
         {
-            if (p.Length <= MAX_CHARS)
-                return p;
+            if (path.Length <= maxChars)
+                return path;
 
-            return p.Substring(0, MAX_CHARS - 3) + "...";
+            return path.Substring(0, maxChars - 3) + "...";
         }
 
-        private string ParsePathName(string p, int MAX_CHARS)
+        private string ParsePathName(string path, int maxChars)
         {
-            if (p.Length <= MAX_CHARS)
-                return p;
+            if (path.Length <= maxChars)
+                return path;
 
             // The kept name includes its leading separator, '\' or '/'. For example, with a limit of
             // 38 and the name "\report.docx" (12 characters), the first 23 characters of the folder
             // are kept, followed by "..." and the name. A path without a separator is all name.
-            string name = p.Substring(Math.Max(0, p.LastIndexOfAny(new[] { '\\', '/' })));
+            string name = path.Substring(Math.Max(0, path.LastIndexOfAny(new[] { '\\', '/' })));
             // If the file name alone is over the limit, the folder part is dropped and only the
             // cut name is shown.
-            if (name.Length > MAX_CHARS)
+            if (name.Length > maxChars)
             {
-                name = name.Substring(0, MAX_CHARS - 3) + "...";
+                name = name.Substring(0, maxChars - 3) + "...";
                 return name;
             }
 
-            int path = MAX_CHARS - name.Length - 3;
-            return p.Substring(0, path) + "..." + name;
+            int folderLength = maxChars - name.Length - 3;
+            return path.Substring(0, folderLength) + "..." + name;
         }
 
         /// <summary>
@@ -961,7 +961,7 @@ namespace PririTo
                 sftp1.StateObject = _restorePath;
 
                 var button = (ButtonX)flowLayoutPanel1.Controls[_db.IndexOf(_restorePath)];
-                button.Text = SetPathButtonText(_restorePath);
+                button.Text = GetPathButtonText(_restorePath);
                 Log("Restoring  '" + _restorePath.FileName + "'...");
                 var options = new SyncOptions();
                 options.Comparer = Quatezo.IO.FileSystem.FileSizeComparerWithResumabilityCheck;
@@ -984,7 +984,7 @@ namespace PririTo
                 {
                     if (_refreshButtons)
                     {
-                        button.Text = SetPathButtonText(_restorePath);
+                        button.Text = GetPathButtonText(_restorePath);
                         button.Pulse();
 
                         _refreshButtons = false;
@@ -992,7 +992,7 @@ namespace PririTo
                     Application.DoEvents();
                 }
                 button.StopPulse();
-                button.Text = SetPathButtonText(_restorePath);
+                button.Text = GetPathButtonText(_restorePath);
                 button.Refresh();
                 _isRestoring = false;
 
@@ -1080,7 +1080,7 @@ namespace PririTo
                                 sftp1.StateObject = path;
 
                                 var button = (ButtonX)flowLayoutPanel1.Controls[i];
-                                button.Text = SetPathButtonText(path);
+                                button.Text = GetPathButtonText(path);
 
                                 sftp1.CheckDirectoryPathOnCreation = true;
                                 if (path.FileType == FileAttributes.Directory)
@@ -1135,8 +1135,8 @@ namespace PririTo
                                     if (_refreshButtons)
                                     {
                                         button = (ButtonX)flowLayoutPanel1.Controls[i];
-                                        button.Text = SetPathButtonText(path);
-                                        button.Text = SetPathButtonText(path);
+                                        button.Text = GetPathButtonText(path);
+                                        button.Text = GetPathButtonText(path);
                                         button.Pulse();
 
                                         _refreshButtons = false;
@@ -1145,7 +1145,7 @@ namespace PririTo
                                 };
                                 button.StopPulse();
 
-                                button.Text = SetPathButtonText(path);
+                                button.Text = GetPathButtonText(path);
                                 button.Refresh();
 
                                 sftp1.StateObject = null;
@@ -1599,14 +1599,14 @@ namespace PririTo
 
             // Bounds are recorded only while the form is not minimized, so that a minimized
             // position is never saved as the form's location.
-            _formSize = Bounds;
+            _formBounds = Bounds;
             _formState = WindowState;
         }
 
         private void MainForm_LocationChanged(object sender, EventArgs e)
         {
             if (WindowState != FormWindowState.Minimized)
-                _formSize = Bounds;
+                _formBounds = Bounds;
         }
 
         private void notifyIcon1_MouseUp(object sender, MouseEventArgs e)
@@ -1642,12 +1642,12 @@ namespace PririTo
         {
             if (_db.Count == 0)
             {
-                var f = new Font("Arial", 14f);
-                var b = new SolidBrush(Color.LightGray);
-                var p = new PointF(flowLayoutPanel1.Width / 2 - 120, flowLayoutPanel1.Height / 2 - 15);
-                e.Graphics.DrawString("Drop files and folders here.", f, b, p);
-                b.Dispose();
-                f.Dispose();
+                var font = new Font("Arial", 14f);
+                var brush = new SolidBrush(Color.LightGray);
+                var point = new PointF(flowLayoutPanel1.Width / 2 - 120, flowLayoutPanel1.Height / 2 - 15);
+                e.Graphics.DrawString("Drop files and folders here.", font, brush, point);
+                brush.Dispose();
+                font.Dispose();
             }
         }
 
