@@ -815,13 +815,13 @@ namespace PririTo
                 Disconnect();
 
                 // Failed connects are retried every 10 seconds while the counter is under 5.
-                if (_connectionAttempts < 5)
+                if (_connectionAttempts < MAX_CONNECTION_ATTEMPTS)
                 {
                     _connectionAttempts += 1;
                     Log("Attempting Connection #" + _connectionAttempts + "...");
 
-                    var diff = DateTime.Now.AddSeconds(10);
-                    while (DateTime.Now < diff)
+                    var future = DateTime.Now.AddSeconds(10);
+                    while (DateTime.Now < future)
                     {
                         Application.DoEvents();
                         System.Threading.Thread.Sleep(1);
