@@ -2,8 +2,8 @@ namespace Quatezo.IO
 {
     public class SizeSearchCondition : SearchCondition
     {
-        private readonly long _min;
-        private readonly long _max;
+        private readonly long _maxSize;
+        private readonly long _minSize;
 
         /// <summary>
         /// Both bounds are inclusive, so a file of exactly minSize or maxSize bytes matches. If
@@ -11,8 +11,8 @@ namespace Quatezo.IO
         /// </summary>
         public SizeSearchCondition(long minSize, long maxSize) : base(SearchConditionFileTypes.File)
         {
-            _max = minSize;
-            _min = maxSize;
+            _minSize = minSize;
+            _maxSize = maxSize;
         }
 
         public override bool Matches(IFileInfo file)
@@ -31,12 +31,12 @@ namespace Quatezo.IO
 
         public long MaxSize
         {
-            get { return _min; }
+            get { return _maxSize; }
         }
 
         public long MinSize
         {
-            get { return _max; }
+            get { return _minSize; }
         }
 
         #endregion
