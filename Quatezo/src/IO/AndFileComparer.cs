@@ -5,7 +5,7 @@ namespace Quatezo.IO
     /// </summary>
     public class AndFileComparer : FileComparer
     {
-        readonly FileComparer[] _fs;
+        readonly FileComparer[] _comparers;
 
         /// <summary>
         /// Create new instance of class <see cref="AndFileComparer"/>.
@@ -14,7 +14,7 @@ namespace Quatezo.IO
         public AndFileComparer(params FileComparer[] comparers)
         {
             // The array is kept as passed. With no comparers, Compare returns Equal for any pair.
-            _fs = comparers;
+            _comparers = comparers;
         }
         /// <summary>
         /// Compares two files with or files metadata.
@@ -26,7 +26,7 @@ namespace Quatezo.IO
         {
             // Stops at the first comparer that does not report Equal, so later comparers are not
             // called. Any such result becomes NotEqual.
-            foreach (var comparer in _fs)
+            foreach (var comparer in _comparers)
                 if (comparer.Compare(x, y) != FileComparisonResult.Equal)
                     return FileComparisonResult.NotEqual;
             return FileComparisonResult.Equal;

@@ -7,7 +7,7 @@ namespace Quatezo.IO
     /// </summary>
     public class AndSearchCondition : SearchCondition
     {
-        readonly SearchCondition[] _cs;
+        readonly SearchCondition[] _conditions;
 
         /// <summary>
         /// Create new instance of class <see cref="AndSearchCondition"/>.
@@ -17,10 +17,10 @@ namespace Quatezo.IO
             : base(SearchConditionFileTypes.Any)
         {
             // At least two conditions must remain after extraction, or the constructor throws.
-            _cs = ExtractConditions(conditions);
-            if (_cs.Length < 2)
+            _conditions = ExtractConditions(conditions);
+            if (_conditions.Length < 2)
             {
-                throw new System.ArgumentOutOfRangeException("conditions", _cs.Length, "An AndSearchCondition requires at least two conditions.");
+                throw new System.ArgumentOutOfRangeException("conditions", _conditions.Length, "An AndSearchCondition requires at least two conditions.");
             }
         }
 
@@ -32,7 +32,7 @@ namespace Quatezo.IO
         public override bool Matches(IFileInfo item)
         {
             // Only an explicit No fails the item; any other result counts as a match.
-            return MatchesAllConditions(item, _cs, FileTypes) != SearchConditionResult.No;
+            return MatchesAllConditions(item, _conditions, FileTypes) != SearchConditionResult.No;
         }
 
         /// <summary>
@@ -40,7 +40,7 @@ namespace Quatezo.IO
         /// </summary>
         public IEnumerable Conditions
         {
-            get { return _cs; }
+            get { return _conditions; }
         }
 
         /// <summary>
@@ -53,9 +53,9 @@ namespace Quatezo.IO
                 // Union of the children's file types, so the combination accepts a type if any
                 // child does.
                 SearchConditionFileTypes types = SearchConditionFileTypes.None;
-                foreach (var condtion in _cs)
+                foreach (var condition in _conditions)
                 {
-                    types |= condtion.FileTypes;
+                    types |= condition.FileTypes;
                 }
                 return types;
             }
@@ -63,9 +63,9 @@ namespace Quatezo.IO
             {
                 // Writes one value to every child, so reading FileTypes afterwards returns that
                 // value.
-                foreach (var condtion in _cs)
+                foreach (var condition in _conditions)
                 {
-                    condtion.FileTypes = value;
+                    condition.FileTypes = value;
                 }
             }
         }

@@ -25,9 +25,9 @@ namespace Quatezo.IO
             var sb = new StringBuilder("");
             if (_masks != null)
             {
-                foreach (var fM in _masks)
+                foreach (var mask in _masks)
                 {
-                    sb.Append(fM + "|");
+                    sb.Append(mask + "|");
                 }
             }
             if (sb.Length > 0)

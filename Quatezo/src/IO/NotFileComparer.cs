@@ -2,12 +2,12 @@ namespace Quatezo.IO
 {
 	public class NotFileComparer : FileComparer
 	{
-		private readonly FileComparer _a;
+		private readonly FileComparer _comparer;
 
 		/// <summary>
 		/// The comparer is stored as given and is not checked for null.
 		/// </summary>
-		public NotFileComparer(FileComparer comparer) { _a = comparer; }
+		public NotFileComparer(FileComparer comparer) { _comparer = comparer; }
 
 		/// <summary>
 		/// This is not a full inversion. Only a NotEqual from the inner comparer becomes Equal,
@@ -15,7 +15,7 @@ namespace Quatezo.IO
 		/// </summary>
 		public override FileComparisonResult Compare(IFileInfo x, IFileInfo y)
 		{
-			if(_a.Compare(x, y) == FileComparisonResult.NotEqual)
+			if(_comparer.Compare(x, y) == FileComparisonResult.NotEqual)
 				return FileComparisonResult.Equal;
 			return FileComparisonResult.NotEqual;
 		}

@@ -7,12 +7,12 @@ namespace Quatezo.IO
 	/// </summary>
 	public class OrFileComparer : FileComparer
 	{
-		private readonly FileComparer[] _fs;
-		public OrFileComparer(params FileComparer[] comparers) { _fs = comparers; }
+		private readonly FileComparer[] _comparers;
+		public OrFileComparer(params FileComparer[] comparers) { _comparers = comparers; }
 		public override FileComparisonResult Compare(IFileInfo x, IFileInfo y)
 		{
-			foreach(FileComparer c in _fs)
-				if(c.Compare(x, y) == FileComparisonResult.Equal)
+			foreach(FileComparer comparer in _comparers)
+				if(comparer.Compare(x, y) == FileComparisonResult.Equal)
 					return FileComparisonResult.Equal;
 			return FileComparisonResult.NotEqual;
 		}

@@ -10,15 +10,15 @@ namespace Quatezo.IO
 	/// </summary>
 	public class OrSearchCondition : SearchCondition
 	{
-		private readonly SearchCondition[] _cs;
+		private readonly SearchCondition[] _conditions;
 
 		public OrSearchCondition(params object[] conditions) : base(SearchConditionFileTypes.Any)
 		{
-			_cs = ExtractConditions(conditions);
+			_conditions = ExtractConditions(conditions);
 			// The count is taken after ExtractConditions, so fewer than two extracted conditions
 			// throws even if more objects were passed.
-			if(_cs.Length < 2)
-				throw new ArgumentOutOfRangeException("conditions", _cs.Length, "An OrSearchCondition requires at least two conditions.");
+			if(_conditions.Length < 2)
+				throw new ArgumentOutOfRangeException("conditions", _conditions.Length, "An OrSearchCondition requires at least two conditions.");
 		}
 
 		public override bool Matches(IFileInfo file)
@@ -27,10 +27,10 @@ namespace Quatezo.IO
 				throw new ArgumentNullException("file");
 
 			// Any result other than No counts as a match.
-			return !(MatchesOneCondition(file, _cs, FileTypes) == SearchConditionResult.No);
+			return !(MatchesOneCondition(file, _conditions, FileTypes) == SearchConditionResult.No);
 		}
 
-		public IEnumerable Conditions { get { return _cs; } }
+		public IEnumerable Conditions { get { return _conditions; } }
 
 		/// <summary>
 		/// Reading returns the union of the children's file types. Writing pushes the same value
@@ -41,14 +41,14 @@ namespace Quatezo.IO
 			get
 			{
 				SearchConditionFileTypes ret = SearchConditionFileTypes.None;
-				foreach(SearchCondition s in _cs)
-					ret |= s.FileTypes;
+				foreach(SearchCondition condition in _conditions)
+					ret |= condition.FileTypes;
 				return ret;
 			}
 			set
 			{
-				foreach(SearchCondition s in _cs)
-					s.FileTypes = value;
+				foreach(SearchCondition condition in _conditions)
+					condition.FileTypes = value;
 			}
 		}
 	}
