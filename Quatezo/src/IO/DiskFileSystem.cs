@@ -77,14 +77,12 @@ namespace Quatezo.IO
 
 		public override long GetFileLength(string filePath)
 		{
-			var fi = new FileInfo(filePath);
-			return fi.Length;
+			return new FileInfo(filePath).Length;
 		}
 
 		public override IFileInfo CreateFileInfo(string path, FileAttributes attrs, long size, DateTime lastWriteTime)
 		{
-			var dfi = new DiskFileInfo(path, attrs, size, lastWriteTime);
-			return dfi;
+			return new DiskFileInfo(path, attrs, size, lastWriteTime);
 		}
 
 		public override void DeleteDirectory(string path)
@@ -499,9 +497,9 @@ namespace Quatezo.IO
 
 		public override IFileSystem Clone()
 		{
-			var ls = new DiskFileSystem();
-			CopyMembersToOtherSystem(ls);
-			return ls;
+			var clone = new DiskFileSystem();
+			CopyMembersToOtherSystem(clone);
+			return clone;
 		}
 		public override string GetDirectoryName(string path)
 		{
