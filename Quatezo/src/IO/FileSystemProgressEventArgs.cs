@@ -200,7 +200,7 @@ namespace Quatezo.IO
                             long bytesDelta = this._bytesTransferred - lastBytesTransferred;
                             // Example: 500,000 bytes in 250 ms gives 500,000 * 1000 / 250 =
                             // 2,000,000 B/s.
-                            long currentRate = (bytesDelta * 1000L) / ((long)elapsed);
+                            long currentRate = (bytesDelta * 1000L) / elapsed;
                             // The first sample for an id has no earlier rate to blend with, so it
                             // is taken as is.
                             if (lastBytesPerSecond == 0L)
