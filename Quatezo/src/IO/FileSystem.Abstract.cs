@@ -2205,11 +2205,11 @@ namespace Quatezo.IO
 
 		private static bool SyncRaiseApplying(SyncChangeType changeType, FileSystem source, FileSystem destination, IFileInfo sourceFile, IFileInfo destinationFile)
 		{
-			SyncApplyingChangeEventArgs ee = new SyncApplyingChangeEventArgs(changeType, sourceFile, destinationFile);
+			SyncApplyingChangeEventArgs e = new SyncApplyingChangeEventArgs(changeType, sourceFile, destinationFile);
 			if (source != null)
 			{
-				source.OnSyncApplyingChange(ee);
-				if (ee.SkipChange)
+				source.OnSyncApplyingChange(e);
+				if (e.SkipChange)
 				{
 					SyncSkipChange(changeType, source, destination, sourceFile, destinationFile);
 					return true;
@@ -2218,8 +2218,8 @@ namespace Quatezo.IO
 
 			if (destination != null)
 			{
-				destination.OnSyncApplyingChange(ee);
-				if (ee.SkipChange)
+				destination.OnSyncApplyingChange(e);
+				if (e.SkipChange)
 				{
 					SyncSkipChange(changeType, source, destination, sourceFile, destinationFile);
 					return true;
@@ -2231,27 +2231,27 @@ namespace Quatezo.IO
 		
 		private static void SyncRaiseApplied(SyncChangeType changeType, FileSystem source, FileSystem destination, IFileInfo sourceFile, IFileInfo destinationFile)
 		{
-			SyncAppliedChangeEventArgs ee = new SyncAppliedChangeEventArgs(changeType, sourceFile, destinationFile);
+			SyncAppliedChangeEventArgs e = new SyncAppliedChangeEventArgs(changeType, sourceFile, destinationFile);
 			if (source != null)
 			{
-				source.OnSyncAppliedChange(ee);
+				source.OnSyncAppliedChange(e);
 			}
 
 			if (destination != null)
 			{
-				destination.OnSyncAppliedChange(ee);
+				destination.OnSyncAppliedChange(e);
 			}
 		}
 
 		private static void SyncSkipChange(SyncChangeType changeType, FileSystem source, FileSystem destination, IFileInfo sourceFile, IFileInfo destinationFile)
 		{
-			SyncSkippedChangeEventArgs ee = new SyncSkippedChangeEventArgs(changeType, sourceFile, destinationFile);
+			SyncSkippedChangeEventArgs e = new SyncSkippedChangeEventArgs(changeType, sourceFile, destinationFile);
 			// A deletion inside a deleted directory has no source file system.
 			if (source != null)
 			{
-				source.OnSyncSkippedChange(ee);
+				source.OnSyncSkippedChange(e);
 			}
-			destination.OnSyncSkippedChange(ee);
+			destination.OnSyncSkippedChange(e);
 		}
 
 		private static void SyncFolder(FileSystem source, FileSystem destination, string sourcePreviousDir, string sourceDirectory, string destPreviousDir, string destDirectory, SyncOptions syncOptions)
