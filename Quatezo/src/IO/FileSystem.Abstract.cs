@@ -3836,21 +3836,21 @@ namespace Quatezo.IO
 
 			public bool Finish;
 
-			public FileListItemInfo AddFile(IFileInfo f, FileListItemInfo parent, bool createParentDirectory)
+			public FileListItemInfo AddFile(IFileInfo file, FileListItemInfo parent, bool createParentDirectory)
 			{
-				if (_addedFiles.ContainsKey(f.FullName))
+				if (_addedFiles.ContainsKey(file.FullName))
 				{
-					string message = string.Format("Recursive link or duplicate item '{0}' detected. This might be caused my an incorrect setting in the TransferOptions object, please make sure there is no duplicate item in the list of files to transfer and the buildTree parameter does cause any confliction.", f.FullName);
+					string message = string.Format("Recursive link or duplicate item '{0}' detected. This might be caused my an incorrect setting in the TransferOptions object, please make sure there is no duplicate item in the list of files to transfer and the buildTree parameter does cause any confliction.", file.FullName);
 					throw new FileOperationException(message, FileOperationExceptionStatus.RecursiveLinkDetected);
 				}
 
-				FileListItemInfo fi = new FileListItemInfo(f, parent, createParentDirectory);
-				FileList.Add(fi);
-				_addedFiles.Add(f.FullName, true);
+				FileListItemInfo item = new FileListItemInfo(file, parent, createParentDirectory);
+				FileList.Add(item);
+				_addedFiles.Add(file.FullName, true);
 
-				if (f.IsFile)
+				if (file.IsFile)
 				{
-					TotalSize += f.Length;
+					TotalSize += file.Length;
 					TotalFiles++;
 				}
 
@@ -3859,21 +3859,21 @@ namespace Quatezo.IO
 					parent.ChildrenCount++;
 				}
 				
-				return fi;
+				return item;
 			}
-			public void AddFile(FileListItemInfo f)
+			public void AddFile(FileListItemInfo item)
 			{
-				if (_addedFiles.ContainsKey(f.Info.FullName))
+				if (_addedFiles.ContainsKey(item.Info.FullName))
 				{
 					return;
 				}
 
-				FileList.Add(f);
-				_addedFiles.Add(f.Info.FullName, true);
+				FileList.Add(item);
+				_addedFiles.Add(item.Info.FullName, true);
 				
-				if (f.Info.IsFile)
+				if (item.Info.IsFile)
 				{
-					TotalSize += f.Info.Length;
+					TotalSize += item.Info.Length;
 				}
 			}
 
@@ -4211,15 +4211,15 @@ namespace Quatezo.IO
 								{
 									while (!file.Parent.TargetFolderCreated)
 									{
-										FileListItemInfo p = file.Parent;
+										FileListItemInfo ancestor = file.Parent;
 										do
 										{
-											if (p.Errored)
+											if (ancestor.Errored)
 											{
 												return false;
 											}
-											p = p.Parent;
-										} while (p != null);
+											ancestor = ancestor.Parent;
+										} while (ancestor != null);
 										Thread.Sleep(20);
 									}
 								}
@@ -4318,15 +4318,15 @@ namespace Quatezo.IO
 						{
 							while (!file.Parent.TargetFolderCreated)
 							{
-								FileListItemInfo p = file.Parent;
+								FileListItemInfo ancestor = file.Parent;
 								do
 								{
-									if (p.Errored)
+									if (ancestor.Errored)
 									{
 										return false;
 									}
-									p = p.Parent;
-								} while (p != null);
+									ancestor = ancestor.Parent;
+								} while (ancestor != null);
 								
 								Thread.Sleep(20);
 							}
@@ -4382,10 +4382,10 @@ namespace Quatezo.IO
                                                         nextAction = TransferConfirmNextActions.ResumeFileTransfer;
 										            break;
 										        case FileExistsResolveAction.CustomCompare:
-										            var c = Info.Options.Comparer;
-										            if (c == null)
+										            var comparer = Info.Options.Comparer;
+										            if (comparer == null)
 										                throw new ArgumentException("CustomCompare mode selected but the custom Comparer is null reference.");
-                                                    if (c.Compare(file.Info, fileExistInfo) == FileComparisonResult.Equal)
+                                                    if (comparer.Compare(file.Info, fileExistInfo) == FileComparisonResult.Equal)
 										                skip = true;
 										            break;
 										        case FileExistsResolveAction.Confirm:
@@ -4799,18 +4799,18 @@ namespace Quatezo.IO
 			}
 
 			// List files.
-			IFileInfoCollection i;
+			IFileInfoCollection items;
 			if (source.ChangeDirectoryBeforeListing)
 			{
 				source.SetCurrentDirectory(sourceDirectory);
-				i = source.ListDirectory(info.Options.SearchCondition, info.Options.Recursive && info.Options.ScanSubDirectoriesMatchedSearchCondition);
+				items = source.ListDirectory(info.Options.SearchCondition, info.Options.Recursive && info.Options.ScanSubDirectoriesMatchedSearchCondition);
 			}
 			else
 			{
-				i = source.ListDirectory(sourceDirectory, info.Options.SearchCondition, info.Options.Recursive && info.Options.ScanSubDirectoriesMatchedSearchCondition);
+				items = source.ListDirectory(sourceDirectory, info.Options.SearchCondition, info.Options.Recursive && info.Options.ScanSubDirectoriesMatchedSearchCondition);
 			}
 			
-			foreach (IFileInfo fileInfo in i)
+			foreach (IFileInfo fileInfo in items)
 			{
 				if (destination.IsLoopCancelling() || source.IsLoopCancelling())
 				{
@@ -4826,7 +4826,7 @@ namespace Quatezo.IO
 			if (info.Options.Recursive)
 			{
 				// Add directories into global file transfer object.
-				foreach (IFileInfo fileInfo in i)
+				foreach (IFileInfo fileInfo in items)
 				{
 					if (destination.IsLoopCancelling() || source.IsLoopCancelling())
 					{
