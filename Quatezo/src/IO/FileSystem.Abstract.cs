@@ -5067,19 +5067,19 @@ namespace Quatezo.IO
 					sourceFilesToTransferFileInfo = new IFileInfo[sourceFilesToTransferString.Length];
 					for (int i = 0; i < sourceFilesToTransferString.Length; i++)
 					{
-						string s = sourceFilesToTransferString[i];
-						if (!string.IsNullOrEmpty(s))
+						string path = sourceFilesToTransferString[i];
+						if (!string.IsNullOrEmpty(path))
 						{
-							if (!sourceFileSystem.IsPathRooted(s))
+							if (!sourceFileSystem.IsPathRooted(path))
 							{
-								s = sourceFileSystem.CombinePath(sourceDirectoryPath, s);
+								path = sourceFileSystem.CombinePath(sourceDirectoryPath, path);
 							}
-							IFileInfo fi = sourceFileSystem.GetFileInfo(s);
-							if (fi == null)
+							IFileInfo fileInfo = sourceFileSystem.GetFileInfo(path);
+							if (fileInfo == null)
 							{
-								throw new FileOperationException(string.Format("File or directory '{0}' not found", s), FileOperationExceptionStatus.FileOrDirectoryNotFound);
+								throw new FileOperationException(string.Format("File or directory '{0}' not found", path), FileOperationExceptionStatus.FileOrDirectoryNotFound);
 							}
-							sourceFilesToTransferFileInfo[i] = fi;
+							sourceFilesToTransferFileInfo[i] = fileInfo;
 						}
 					}
 				}
@@ -5088,29 +5088,29 @@ namespace Quatezo.IO
 				if (isFileCollectionProvided)
 				{
 					// Calculate source remote path prefix for security check.
-					int p = sourceDirectoryPath.Length;
+					int length = sourceDirectoryPath.Length;
 					string prefixDir = sourceDirectoryPath;
-					if (p > 0 && (sourceDirectoryPath[p - 1] == '/' || sourceDirectoryPath[p - 1] == '\\'))
+					if (length > 0 && (sourceDirectoryPath[length - 1] == '/' || sourceDirectoryPath[length - 1] == '\\'))
 					{
-						prefixDir = sourceDirectoryPath.Substring(0, p - 1);
+						prefixDir = sourceDirectoryPath.Substring(0, length - 1);
 					}
 
 					// Add specified files into global file transfer system.
-					foreach (IFileInfo f in sourceFilesToTransferFileInfo)
+					foreach (IFileInfo sourceFile in sourceFilesToTransferFileInfo)
 					{
-						if (f != null)
+						if (sourceFile != null)
 						{
 							if (destinationFileSystem.IsLoopCancelling() || sourceFileSystem.IsLoopCancelling())
 							{
 								throw new FileOperationException("The operation was cancelled.", FileOperationExceptionStatus.OperationCancelled);
 							}
 
-							if (sourceFileSystem.IsPathRooted(f.FullName))
+							if (sourceFileSystem.IsPathRooted(sourceFile.FullName))
 							{
 								bool underSourceDirectory = false;
-								foreach (char t in sourceFileSystem.DirectorySeparators)
+								foreach (char separator in sourceFileSystem.DirectorySeparators)
 								{
-									if (f.FullName.IndexOf(prefixDir + t, 0, StringComparison.InvariantCultureIgnoreCase) != -1)
+									if (sourceFile.FullName.IndexOf(prefixDir + separator, 0, StringComparison.InvariantCultureIgnoreCase) != -1)
 									{
 										underSourceDirectory = true;
 										break;
@@ -5119,14 +5119,14 @@ namespace Quatezo.IO
 
 								if (!underSourceDirectory)
 								{
-									throw new ArgumentException(string.Format("File or directory '{0}' is invalid, it must be under '{1}'", f.FullName, sourceDirectoryPath), "sourceFilesToTransferFileInfo");
+									throw new ArgumentException(string.Format("File or directory '{0}' is invalid, it must be under '{1}'", sourceFile.FullName, sourceDirectoryPath), "sourceFilesToTransferFileInfo");
 								}
 							}
 
-							FileListItemInfo item = transferInfo.AddFile(f, null, true);
-							if (f.IsDirectory && options.BuildDirectoryTreeBeforeTransfer && !options._internalMoveAll)
+							FileListItemInfo item = transferInfo.AddFile(sourceFile, null, true);
+							if (sourceFile.IsDirectory && options.BuildDirectoryTreeBeforeTransfer && !options._internalMoveAll)
 							{
-								AddDirectoryInfo(sourceFileSystem, destinationFileSystem, item, f.FullName, transferInfo);
+								AddDirectoryInfo(sourceFileSystem, destinationFileSystem, item, sourceFile.FullName, transferInfo);
 							}
 						}
 					}
@@ -5220,8 +5220,7 @@ namespace Quatezo.IO
 							throw new FileOperationException("The operation was cancelled.", FileOperationExceptionStatus.OperationCancelled);
 						}
 						
-						FileListItemInfo fi = transferInfo.FileList[i];
-						threadInfo.TransferFile(fi);
+						threadInfo.TransferFile(transferInfo.FileList[i]);
 					}
 					return null;
 				}
