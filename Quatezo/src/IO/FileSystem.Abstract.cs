@@ -123,7 +123,7 @@ namespace Quatezo.IO
 		/// <param name="path">Path to normalize.</param>
 		/// <returns>Normalized path.</returns>
 		/// <remarks>
-		/// This method will convert all directory separators to the dstFileSize system's native
+		/// This method will convert all directory separators to the file system's native
 		/// directory separators (a character).
 		/// </remarks>
 		public abstract string NormalizePath(string path);
@@ -357,7 +357,7 @@ namespace Quatezo.IO
 		/// <param name="sourceFile">A <see cref="IFileInfo"/> object representing the source file to copy data from.</param>
 		/// <param name="source"><b>Source</b> <see cref="System.IO.Stream"/> to copy data from.</param>
 		/// <param name="sourceOffset">Position at which to beign copying data (the <b>destFile</b> position).</param>
-		/// <param name="destinationFile">A <see cref="IFileInfo"/> object representing the dstFileSize file to copy data to.</param>
+		/// <param name="destinationFile">A <see cref="IFileInfo"/> object representing the destination file to copy data to.</param>
 		/// <param name="destinationOffset">Position at which to beign copying data (the <b>destFile</b> position).</param>
 		/// <param name="length">A 64-bit signed integer greater than or equal to 0 indicating how many bytes to copy from the <b>source</b> to the <b>File</b>.</param>
 		public abstract long TransferDataFromStreamToFile(IFileSystem sourceFileSystem, IFileInfo sourceFile, Stream source, long sourceOffset, IFileInfo destinationFile, long destinationOffset, long length);
@@ -369,7 +369,7 @@ namespace Quatezo.IO
 		/// <param name="sourceFileSystem">A <see cref="FileSystem"/> object representing the source file system containing the specified source file to copy from.</param>
 		/// <param name="sourceFile">A <see cref="IFileInfo"/> object representing the source file to copy data from.</param>
 		/// <param name="source"><b>Source</b> <see cref="System.IO.Stream"/> to copy data from.</param>
-		/// <param name="destinationFile">A <see cref="IFileInfo"/> object representing the dstFileSize file to copy data to.</param>
+		/// <param name="destinationFile">A <see cref="IFileInfo"/> object representing the destination file to copy data to.</param>
 		/// <returns>The number of bytes transferred.</returns>
 		public abstract long TransferDataFromStreamToFile(IFileSystem sourceFileSystem, IFileInfo sourceFile, Stream source, IFileInfo destinationFile);
 
@@ -379,10 +379,10 @@ namespace Quatezo.IO
 		/// </summary>
 		/// <param name="sourceFile">The source file to copy data from.</param>
 		/// <param name="sourceOffset">Position at which to beign copying data.</param>
-		/// <param name="destinationFileSystem">A <see cref="FileSystem"/> object representing the dstFileSize file system containing the specified dstFileSize file to copy to.</param>
+		/// <param name="destinationFileSystem">A <see cref="FileSystem"/> object representing the destination file system containing the specified destination file to copy to.</param>
 		/// <param name="destinationFile">A <see cref="IFileInfo"/> object representing the file to copy data to.</param>
-		/// <param name="destinationStream"><b>dstFileSize</b> <see cref="System.IO.Stream"/> to copy data to.</param>
-		/// <param name="length">A 64-bit signed integer greater than or equal to 0 indicating how many bytes to copy from the <b>dstFileSize</b> to the <b>dest</b>.</param>
+		/// <param name="destinationStream"><b>Destination</b> <see cref="System.IO.Stream"/> to copy data to.</param>
+		/// <param name="length">A 64-bit signed integer greater than or equal to 0 indicating how many bytes to copy from the <b>source</b> to the <b>dest</b>.</param>
 		public abstract long TransferDataFromFileToStream(IFileInfo sourceFile, long sourceOffset, IFileSystem destinationFileSystem, IFileInfo destinationFile, Stream destinationStream, long length);
 
 		/// <summary>
@@ -390,9 +390,9 @@ namespace Quatezo.IO
 		/// When a file system requires to download a file to other types of storage mediums, a target stream must be provided.
 		/// </summary>
 		/// <param name="sourceFile">The source file to copy data from.</param>
-		/// <param name="destinationFileSystem">A <see cref="FileSystem"/> object representing the dstFileSize file system containing the specified dstFileSize file to copy to.</param>
+		/// <param name="destinationFileSystem">A <see cref="FileSystem"/> object representing the destination file system containing the specified destination file to copy to.</param>
 		/// <param name="destFile">A <see cref="IFileInfo"/> object representing the file to copy data to.</param>
-		/// <param name="destinationStream"><b>dstFileSize</b> <see cref="System.IO.Stream"/> to copy data to.</param>
+		/// <param name="destinationStream"><b>Destination</b> <see cref="System.IO.Stream"/> to copy data to.</param>
 		/// <param name="forComparison">Indicating whether we are transfering data for comparing files or downloading files.</param>
 		/// <param name="offset">For resuming file transfer, specify the offset in source file to begin transfering.</param>
 		/// <returns>Number of bytes transfered.</returns>
