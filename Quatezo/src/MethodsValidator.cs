@@ -9,20 +9,20 @@ class MethodsValidator
     public static string Validate(System.Type type)
     {
         string result = string.Empty;
-        System.Reflection.FieldInfo[] f = type.GetFields();
-        int i = 0;
+        System.Reflection.FieldInfo[] fields = type.GetFields();
+        int index = 0;
         // The index counts only fields of type MethodInfo, so other fields leave it unchanged.
-        foreach (System.Reflection.FieldInfo fi in f)
+        foreach (System.Reflection.FieldInfo field in fields)
         {
-            if (fi.FieldType.Equals(typeof(MethodInfo)))
+            if (field.FieldType.Equals(typeof(MethodInfo)))
             {
                 // Passing null as the instance reads the field as static.
-                System.Reflection.MethodInfo mi = fi.GetValue(null) as System.Reflection.MethodInfo;
-                if (mi == null)
+                System.Reflection.MethodInfo method = field.GetValue(null) as System.Reflection.MethodInfo;
+                if (method == null)
                 {
-                    result += string.Format("Index: {0}, Name: {1} failed; \r\n", i, fi.Name);
+                    result += string.Format("Index: {0}, Name: {1} failed; \r\n", index, field.Name);
                 }
-                i++;
+                index++;
             }
         }
 
