@@ -54,19 +54,19 @@ namespace Quatezo.Helpers
                         _randomBufferAvailableBytes = _randomBuffer.Length;
                     }
 
-                    int tmp = count;
-                    if (tmp > _randomBufferAvailableBytes)
+                    int chunk = count;
+                    if (chunk > _randomBufferAvailableBytes)
                     {
-                        tmp = _randomBufferAvailableBytes;
+                        chunk = _randomBufferAvailableBytes;
                     }
                     // Unused bytes sit at the end of the pool; for example, with 1000 left,
                     // copying starts at index 24.
                     System.Array.Copy(_randomBuffer, _randomBuffer.Length - _randomBufferAvailableBytes,
-                                      buffer, offset, tmp);
+                                      buffer, offset, chunk);
 
-                    count -= tmp;
-                    offset += tmp;
-                    _randomBufferAvailableBytes -= tmp;
+                    count -= chunk;
+                    offset += chunk;
+                    _randomBufferAvailableBytes -= chunk;
                 }
             }
         }

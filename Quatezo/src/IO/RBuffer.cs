@@ -57,10 +57,10 @@ namespace Quatezo.IO
 					return 0;
 
 				// number of bytes from start of buffer (i.e. _start index) to end of buffer
-				int tmp = this._buffer.Length - this._start;
+				int end = this._buffer.Length - this._start;
 
 				// number of bytes don't run past end of internal buffer
-				if (count <= tmp)
+				if (count <= end)
 				{
 					// copy data
 					Array.Copy(this._buffer, this._start, buffer, offset, count);
@@ -71,12 +71,12 @@ namespace Quatezo.IO
 				else
 				{
 					// copy the data that are from start of buffer (i.e. _start index) to end of buffer
-					Array.Copy(this._buffer, this._start, buffer, offset, tmp);
+					Array.Copy(this._buffer, this._start, buffer, offset, end);
 					// copy the data that are at the end of internal buffer
-					this._start = count - tmp;
-					// Wrapped read: with capacity 8, start 6 and count 5, tmp is 2, so two bytes
+					this._start = count - end;
+					// Wrapped read: with capacity 8, start 6 and count 5, end is 2, so two bytes
 					// come from the tail, then three from index 0, and _start ends at 3.
-					Array.Copy(this._buffer, 0, buffer, offset + tmp, this._start);
+					Array.Copy(this._buffer, 0, buffer, offset + end, this._start);
 				}
 
 				// decrease counter
