@@ -302,6 +302,10 @@ internal class FtpDownloadStream : FtpDataStream {
             // In stream mode end of file is signalled only by the server closing the data
             // connection, so a zero-byte receive marks EOF.
             if ((count == 0)) {
+                if (((this.transferMode == FtpTransferMode.Block) 
+                            && (this.m_blockremaining > 0))) {
+                    throw new FtpException("Data connection closed before the block was complete.", FtpExceptionStatus.InvalidResponse);
+                }
                 this.m_eof = true;
             }
             
