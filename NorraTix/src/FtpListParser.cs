@@ -263,7 +263,9 @@ internal sealed class FtpListParser {
         }
 
         bool pm = false;
+        bool twelveHour = false;
         if (datePart.EndsWith("M")) {
+            twelveHour = true;
             pm = datePart.EndsWith("PM");
             datePart = datePart.Substring(0, (datePart.Length - 2));
         }
@@ -282,7 +284,8 @@ internal sealed class FtpListParser {
         int second = ParseInt(timeParts[2]);
 
         // Convert 12-hour time to 24-hour time
-        if ((hour == 12)) {
+        if (((hour == 12) 
+                    && twelveHour)) {
             hour = 0;
         }
 
