@@ -941,7 +941,7 @@ namespace NorraTix.Net
 			WriteCommand("PRET " + command);
 			FtpResponse response = ReceiveResponse(0);
 			// After one success, any later PRET failure throws; 5xx disables PRET for the session.
-			if (response.codeGroup != 2 || pretSupport == ConnectionPhase.Connecting)
+			if (response.codeGroup != 2)
 			{
 				if (response.codeGroup == 5)
 					pretSupport = ConnectionPhase.Closed;
