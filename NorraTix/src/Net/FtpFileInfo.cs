@@ -173,15 +173,15 @@ namespace NorraTix.Net
 					{
 						if (permissions[i * 3 + 1] == 'r')
 						{
-							perm |= 4 << (i * 4);
+							perm |= 4 << ((2 - i) * 4);
 						}
 						if (permissions[i * 3 + 2] == 'w')
 						{
-							perm |= 2 << (i * 4);
+							perm |= 2 << ((2 - i) * 4);
 						}
 						if (permissions[i * 3 + 3] == 'x')
 						{
-							perm |= 1 << (i * 4);
+							perm |= 1 << ((2 - i) * 4);
 						}
 					}
 					this.permissions = (FtpFilePermissions)perm;
