@@ -541,10 +541,10 @@ namespace Quatezo.Net
                                 Array.Clear(pre_master_secret, 0, pre_master_secret.Length);
                                 pre_master_secret = null;
                             }
-                            else if ((Parameters.ConnectionSettings & TlsSslConnectionSettings.IgnoreClientVersion) != 0)
+                            else if ((Parameters.ConnectionSettings & TlsSslConnectionSettings.IgnoreClientVersion) == 0)
                             {
                                 int p = (pre_master_secret[0] << 8) + pre_master_secret[1];
-                                if (p != _serverHello.ProtocolVersion)
+                                if (p != _clientHello.ProtocolVersion)
                                 {
                                     Array.Clear(pre_master_secret, 0, pre_master_secret.Length);
                                     pre_master_secret = null;
@@ -569,10 +569,10 @@ namespace Quatezo.Net
                         throw new SecureSocketException(FrgAltDescription.UnexpectedMessage, "Received Finished, but the preceeding ChangeCipherSpec was missing.");
                     byte[] verifyData = _securityParameters.CalculateVerifyData(_remoteHash, TlsSslConnectionEnd.Client);
                     _remoteHash.Clear(); _remoteHash = null;
+                    if (!RndHelper.Compare(verifyData, clientFinished.VerifyData))
+                        throw new SecureSocketException(FrgAltDescription.DecryptError, "Invalid Finished verify data.");
                     if (!_abbreviated)
                     {
-                        if (!RndHelper.Compare(verifyData, clientFinished.VerifyData))
-                            throw new SecureSocketException(FrgAltDescription.DecryptError, "Invalid Finished verify data.");
                         FragChgCipherSpec changeCipherSpec = new FragChgCipherSpec();
                         Enqueue(changeCipherSpec);
                         SendQueue();
