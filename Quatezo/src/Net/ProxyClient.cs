@@ -333,13 +333,13 @@ namespace Quatezo.Net
         public void Disconnect()
         {
             // Only one of the two is closed: when a data stream exists it owns the socket and
-            // closing it releases the socket too. The socket reference is still cleared later,
-            // when EnsuresClientProxySocket is not reached, so callers check Connected rather than
-            // null.
+            // closing it releases the socket too. The socket reference is cleared in both cases,
+            // so EnsuresClientProxySocket creates a new socket on the next connect.
             if (_dataStream != null)
             {
                 _dataStream.Close();
                 _dataStream = null;
+                _clientProxySocket = null;
             }
             else if (_clientProxySocket != null)
             {
