@@ -326,15 +326,18 @@ namespace Quatezo.Net
 			while (_receivedBytes < needed)
 			{
 				// Compacts when a full 32768-byte block would not fit after the write position,
-				// moving the pending bytes to the start so the next Receive always has BlockSize
-				// bytes of room.
+				// moving the pending bytes to the start; the next Receive asks for at most
+				// BlockSize bytes and never more than the room left.
 				if (_receivedBufferOffset + BlockSize > _receivedBuffer.Length)
 				{
 					Array.Copy(_receivedBuffer, _receivedBufferOffset - _receivedBytes, _receivedBuffer, 0, _receivedBytes);
 					_receivedBufferOffset = _receivedBytes;
 				}
 
-				var received = _channel != null ? _channel.Receive(_receivedBuffer, _receivedBufferOffset, BlockSize) : _socket.Receive(_receivedBuffer, _receivedBufferOffset, BlockSize, SocketFlags.None);
+				var count = Math.Min(BlockSize, _receivedBuffer.Length - _receivedBufferOffset);
+				var received = _channel != null ? _channel.Receive(_receivedBuffer, _receivedBufferOffset, count) : _socket.Receive(_receivedBuffer, _receivedBufferOffset, count, SocketFlags.None);
+				if (received == 0)
+					throw new SftpException("Connection was closed by the server.", SftpExceptionStatus.InvalidResponse);
 				_receivedBytes += received;
 				_receivedBufferOffset += received;
 			}
@@ -411,12 +414,21 @@ namespace Quatezo.Net
 					}
 					if (packet != null)
 					{
-						_receivedPackets.Remove(requestId);
+						lock (_receivedPackets.SyncRoot)
+						{
+							_receivedPackets.Remove(requestId);
+						}
 						return packet;
 					}
 					uint receiveIdentifier = ReceivePacket(out packet, path);
 					if (receiveIdentifier == requestId)
+					{
+						lock (_receivedPackets.SyncRoot)
+						{
+							_receivedPackets.Remove(requestId);
+						}
 						return packet;
+					}
 					lock (_receivedPackets.SyncRoot)
 					{
 						// A uint entry marks a request that was sent and is still waiting; a reply
