@@ -63,12 +63,11 @@ namespace Quatezo.Net
         }
 
         /// <summary>
-        /// Always the shared default, never the lastWriteTime given to the constructor, which is
-        /// stored but not read here; sorting or comparing by date sees all entries as equal.
+        /// The lastWriteTime given to the constructor.
         /// </summary>
         public DateTime LastWriteTime
         {
-            get { return FileSystem.DefaultFileDateTime; }
+            get { return _lastWriteTime; }
         }
 
         public FileAttributes Attributes
