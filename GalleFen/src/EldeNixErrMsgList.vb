@@ -9,6 +9,7 @@ Public Class EldeNixErrMsgList
         If Me.Count > 0 Then
             FExceptObject = New EldeNixException(Me.Text)
             MessageBox.Show(Me.Text, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw FExceptObject
         End If
     End Sub
 

@@ -16,12 +16,13 @@ Public Class EldeNixErrMsgList
 
     ''' <summary>
     ''' Shows every message in a modal error box and keeps a EldeNixException with the same text in
-    ''' ExceptObject. Nothing is thrown here.
+    ''' ExceptObject, then throws it.
     ''' </summary>
     Public Sub ThrowIfHasError()
         If Count > 0 Then
             FExceptObject = New EldeNixException(Text)
             MessageBox.Show(Text, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw FExceptObject
         End If
     End Sub
 
