@@ -19,7 +19,7 @@ Public Class EldeNixStringCollection
         End Get
         Set(ByVal value As String)
             MyBase.Clear()
-            MyBase.AddRange(value.Split(Nothing))
+            MyBase.AddRange(value.Split(ControlChars.Lf))
         End Set
     End Property
 
