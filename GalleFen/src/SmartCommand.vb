@@ -197,6 +197,7 @@ ReplaceExit:
         Dim drParamValue As DataRow()
         Dim sParamValue As String
         Dim dNumber As Double
+        Dim bIsNull As Boolean = ParamValue Is Nothing
         Try
             If ParamValue Is Nothing Then
                 ParamValue = "NULL"
@@ -210,7 +211,11 @@ ReplaceExit:
                 Dim sParameterType As String = drParamValue(0)("Type").ToString
                 Select Case sParameterType
                     Case "s", "S"
-                        drParamValue(0)("value") = String.Format("'{0}'", sParamValue)
+                        If bIsNull Then
+                            drParamValue(0)("value") = "NULL"
+                        Else
+                            drParamValue(0)("value") = String.Format("'{0}'", sParamValue)
+                        End If
                     Case "n", "N"
                         If sParamValue = String.Empty Then
                             drParamValue(0)("value") = "NULL"
@@ -221,20 +226,22 @@ ReplaceExit:
                         End If
 
                     Case "d", "D"
-                        If sParamValue = String.Empty Then
+                        If sParamValue = String.Empty OrElse bIsNull Then
                             drParamValue(0)("value") = "NULL"
                         Else
                             Dim dtDate As DateTime = New DateTime()
 
+                            drParamValue(0)("value") = DBNull.Value
                             dtDate = DateTime.Parse(sParamValue)
                             drParamValue(0)("value") = String.Format("'{0}'", dtDate.ToString("yyyy-MM-dd"))
                         End If
                     Case "t", "T"
-                        If sParamValue = String.Empty Then
+                        If sParamValue = String.Empty OrElse bIsNull Then
                             drParamValue(0)("value") = "NULL"
                         Else
                             Dim dtDate As DateTime = New DateTime()
 
+                            drParamValue(0)("value") = DBNull.Value
                             dtDate = DateTime.Parse(sParamValue)
                             drParamValue(0)("value") = String.Format("'{0}'", dtDate.ToString("yyyy-MM-dd HH:mm:ss"))
                         End If
@@ -268,7 +275,8 @@ ReplaceExit:
                     Case "s", "S"
                         drParamValue(0)("value") = String.Format("'{0}'", ParamValue)
                     Case "n", "N"
-                        drParamValue(0)("value") = ParamValue
+                        drParamValue(0)("value") = DBNull.Value
+                        Throw New InvalidCastException(String.Format("Parameter {0} expects a numeric value", ParamName))
 
                     Case "d", "D"
                         drParamValue(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
@@ -307,9 +315,11 @@ ReplaceExit:
                         drParamValue(0)("value") = ParamValue
 
                     Case "d", "D"
-                        drParamValue(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        drParamValue(0)("value") = DBNull.Value
+                        Throw New InvalidCastException(String.Format("Parameter {0} expects a date value", ParamName))
                     Case "t", "T"
-                        drParamValue(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        drParamValue(0)("value") = DBNull.Value
+                        Throw New InvalidCastException(String.Format("Parameter {0} expects a date value", ParamName))
                     Case Else
                         drParamValue(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -339,7 +349,7 @@ ReplaceExit:
                     Case "s", "S"
                         drParamValue(0)("value") = String.Format("'{0}'", ParamValue)
                     Case "n", "N"
-                        drParamValue(0)("value") = ParamValue
+                        drParamValue(0)("value") = ParamValue.ToString(Globalization.CultureInfo.InvariantCulture)
 
                     Case "d", "D"
                         drParamValue(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
