@@ -31,7 +31,7 @@ Public Class SmartIMSSocket
     End Function
 
     Public Function LoginWithEncryptPassword(ByVal UserID As String, ByVal EncryptedPassword As String, ByVal DatabaseName As String) As Boolean
-        Return SmartConnectionLib.Instance.SmartLoginService.Login(UserID, EncryptedPassword.ToLower, DatabaseName, SmartConnectionLib.Instance.SmartUserInfo)
+        Return SmartConnectionLib.Instance.SmartLoginService.Login(UserID, EncryptedPassword, DatabaseName, SmartConnectionLib.Instance.SmartUserInfo)
     End Function
 
     Public Sub Logout()

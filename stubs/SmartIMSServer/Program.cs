@@ -92,8 +92,8 @@ static class Program
         else throw new NotSupportedException($"{service}.{method} is not served by the SmartIMS replacement server.");
     }
 
-    // The client lowercases a password before encrypting it, and LoginWithEncryptPassword lowercases
-    // the encrypted text, so the stored password is compared without regard to case.
+    // The client lowercases a password before encrypting it, so the stored password is the encrypted
+    // text of the lowercased password, compared as it is.
     static void Login(BinMessage request, BinMessage reply)
     {
         string user = request.ReadUtf8String("aUserID"), password = request.ReadUtf8String("aPassword");
@@ -106,7 +106,7 @@ static class Program
             using (var command = Command(session, "SELECT Password FROM AcUser WHERE UserID = @user COLLATE NOCASE"))
             {
                 command.Parameters.AddWithValue("@user", user);
-                if (command.ExecuteScalar() is string stored && string.Equals(stored, password, StringComparison.OrdinalIgnoreCase))
+                if (command.ExecuteScalar() is string stored && stored == password)
                 {
                     sessions[request.ClientID] = session;
                     info = new UserInfo { UserID = user, SessionID = request.ClientID.ToString() };
