@@ -98,8 +98,8 @@ Public Class SmartLib
                 ' Checks run per column, so a table with no columns never reports a change, even
                 ' for Added rows.
                 For c = 0 To dataSet.Tables(t).Columns.Count - 1
-                    ' first check if row state is in added state
-                    If dataSet.Tables(t).Rows(r).RowState = System.Data.DataRowState.Added Then
+                    ' first check if row state is in added or deleted state
+                    If dataSet.Tables(t).Rows(r).RowState = System.Data.DataRowState.Added OrElse dataSet.Tables(t).Rows(r).RowState = System.Data.DataRowState.Deleted Then
                         Return True
                     End If
 

@@ -85,7 +85,7 @@ Public Class SmartLib
 
   ''' <summary>
   ''' Compares stored values instead of relying on RowState, so a modified row whose values were
-  ''' set back counts as unchanged. Added rows always count, but only in tables with at least one
+  ''' set back counts as unchanged. Added and deleted rows always count, but only in tables with at least one
   ''' column, because that check sits inside the column loop. Returns False for Nothing or a set
   ''' with no rows.
   ''' </summary>
