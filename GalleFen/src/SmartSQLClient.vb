@@ -47,10 +47,12 @@ Public Class SmartSQLClient
     End Function
 
     Public Shared Sub ReInitInstance(ByVal strConnectionString As String)
+        If FInstance IsNot Nothing AndAlso FInstance.FSmartSQLClientConnection IsNot Nothing Then FInstance.FSmartSQLClientConnection.Dispose()
         FInstance = New SmartSQLClient(strConnectionString)
     End Sub
 
     Public Shared Sub ReInitInstance()
+        If FInstance IsNot Nothing AndAlso FInstance.FSmartSQLClientConnection IsNot Nothing Then FInstance.FSmartSQLClientConnection.Dispose()
         FInstance = New SmartSQLClient(SmartClientEmbeddedDB.Instance.retrievePOSConnectionString)
     End Sub
 
@@ -145,8 +147,11 @@ Public Class SmartSQLClient
         cmd.SetParameter("AcLocationID", GetPOSCounterUpload)
         dt = cmd.ExecuteDataTable(strError)
 
-        ' Rows(0) throws when no AcLocation row matches.
-        Return cmd.ExecuteDataTable(strError).Rows(0)(0).ToString
+        ' A clear exception, with the query's errors, is raised when it fails or no AcLocation row matches.
+        If dt Is Nothing OrElse dt.Rows.Count = 0 Then
+            Throw New InvalidOperationException("No company could be read for the upload location. " & strError.Text)
+        End If
+        Return dt.Rows(0)(0).ToString
     End Function
 
 End Class
