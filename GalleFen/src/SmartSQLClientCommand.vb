@@ -201,6 +201,7 @@ Public Class SmartSQLClientCommand
         Catch ex As Exception
             MessageBox.Show("Exception with message: " & ex.Message, _
             "Command Error ", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         End Try
 
     End Sub
@@ -247,6 +248,7 @@ Public Class SmartSQLClientCommand
         Catch ex As Exception
             MessageBox.Show("Exception with message: " & ex.Message, _
             "Command Error ", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         End Try
     End Sub
 
@@ -263,7 +265,7 @@ Public Class SmartSQLClientCommand
                         DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue)
                         'number
                     Case "n", "N"
-                        DtParameterRows(0)("value") = ParamValue
+                        Throw New ArgumentException(String.Format("Parameter {0} does not take a date value", ParamName))
                         'date
                     Case "d", "D"
                         DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
@@ -284,6 +286,7 @@ Public Class SmartSQLClientCommand
         Catch ex As Exception
             MessageBox.Show("Exception with message: " & ex.Message, _
             "Command Error ", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         End Try
     End Sub
 
@@ -303,10 +306,10 @@ Public Class SmartSQLClientCommand
                         DtParameterRows(0)("value") = ParamValue
                         'date
                     Case "d", "D"
-                        DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
+                        Throw New ArgumentException(String.Format("Parameter {0} does not take a numeric value", ParamName))
                         'datetime
                     Case "t", "T"
-                        DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd HH:mm:ss"))
+                        Throw New ArgumentException(String.Format("Parameter {0} does not take a numeric value", ParamName))
                     Case Else
                         DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue)
                 End Select
@@ -321,6 +324,7 @@ Public Class SmartSQLClientCommand
         Catch ex As Exception
             MessageBox.Show("Exception with message: " & ex.Message, _
             "Command Error ", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         End Try
     End Sub
 
@@ -337,7 +341,7 @@ Public Class SmartSQLClientCommand
                         DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue)
                         'number
                     Case "n", "N"
-                        DtParameterRows(0)("value") = ParamValue
+                        DtParameterRows(0)("value") = ParamValue.ToString(CultureInfo.InvariantCulture)
                         'date
                     Case "d", "D"
                         DtParameterRows(0)("value") = String.Format("'{0}'", ParamValue.ToString("yyyy-MM-dd"))
@@ -371,6 +375,7 @@ Public Class SmartSQLClientCommand
         Catch ex As Exception
             MessageBox.Show("Exception with message: " & ex.Message, _
             "Command Error ", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         End Try
 
         Return GeneratedScript
