@@ -51,10 +51,16 @@ Public Class SmartSQLClientStock
     End Function
 
     Public Shared Sub ReInitInstance(ByVal strConnectionString As String)
+        If FInstance IsNot Nothing AndAlso FInstance.FSmartSQLClientConnection IsNot Nothing Then
+            FInstance.FSmartSQLClientConnection.Dispose()
+        End If
         FInstance = New SmartSQLClientStock(strConnectionString)
     End Sub
 
     Public Shared Sub ReInitInstance()
+        If FInstance IsNot Nothing AndAlso FInstance.FSmartSQLClientConnection IsNot Nothing Then
+            FInstance.FSmartSQLClientConnection.Dispose()
+        End If
         FInstance = New SmartSQLClientStock(SmartClientEmbeddedDB.Instance.retrievePOSConnectionString)
     End Sub
 
