@@ -144,6 +144,9 @@ Public Class SmartUpdaterInfo
             lSQL.AppendLine("END")
             Dim lCmd As New SmartCommand(lSQL.ToString())
             lCmd.ExecuteNonQueryCommand(lErrMsgList)
+            If lErrMsgList.Count > 0 Then
+                MessageBox.Show(lErrMsgList.Text(), "Error on CreateSmartUpdaterTableToDB", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
         Catch ex As Exception
             MessageBox.Show(String.Format("Failed to execute CreateSmartUpdaterTableToDB.{0}{0}{1}", vbCrLf, ex.ToString()), "Error on CreateSmartUpdaterTableToDB", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -166,10 +169,10 @@ Public Class SmartUpdaterInfo
             For Each lDR As DataRow In lDT.Rows
                 Dim lFilePath As String = IO.Path.GetDirectoryName(SmartUpdaterInfo.Instance.ProgramPath) & "\" & lDR("ScriptFileName").ToString()
                 If IO.File.Exists(lFilePath) Then
-                    ' Splits the file at every line that starts with GO, in any case, so each
+                    ' Splits the file at every line that holds only GO, in any case, so each
                     ' batch is sent on its own. "a" & vbLf & "GO" & vbLf & "b" becomes "a" &
                     ' vbLf and vbLf & "b".
-                    Dim lSQLRegex As New System.Text.RegularExpressions.Regex("^GO", Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    Dim lSQLRegex As New System.Text.RegularExpressions.Regex("^GO(?=[ \t]*\r?$)", Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                     Dim lBatches As String() = lSQLRegex.Split(IO.File.ReadAllText(lFilePath))
 
                     ' This script's batch errors collect here, and the count after the loop
@@ -181,25 +184,28 @@ Public Class SmartUpdaterInfo
                             lCmd.ExecuteNonQueryCommand(lErrMsg)
                         Catch ex As Exception
                             ' Command Error
+                            lErrMsg.Add(ex.ToString())
                             lHasError = True
                             Exit For
                         End Try
                     Next
                     If lErrMsg.Count = 0 Then
                         ' Run Script 成功
-                        lCmd.SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                        lCmd.SQL = "UPDATE AcSmartUpdater SET IsScriptRun = @IsScriptRun#s, ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                         lCmd.SetParameter("IsScriptRun", "Y")
                         lCmd.SetParameter("IsScriptRunHasError", "N")
                         lCmd.SetParameter("ProductName", lDR("ProductName").ToString())
+                        lCmd.SetParameter("ProductVersion", lDR("ProductVersion").ToString())
                         lCmd.SetParameter("ProductBuild", lDR("ProductBuild").ToString())
                         lCmd.SetParameter("ScriptSeq", lDR("ScriptSeq").ToString())
                         lCmd.ExecuteNonQueryCommand(lErrMsg)
                     Else
                         ' 更新 Script Run Count
-                        lCmd.SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
+                        lCmd.SQL = "UPDATE AcSmartUpdater SET ScriptRunCount = ScriptRunCount + 1, IsScriptRunHasError = @IsScriptRunHasError#s, ErrorLog = @ErrorLog#s, ScriptRunDate=GetDate() WHERE ProductName = @ProductName#s AND ProductVersion = @ProductVersion#s AND ProductBuild = @ProductBuild#s AND ScriptSeq = @ScriptSeq#s "
                         lCmd.SetParameter("IsScriptRunHasError", "Y")
                         lCmd.SetParameter("ErrorLog", lErrMsg.Text)
                         lCmd.SetParameter("ProductName", lDR("ProductName").ToString())
+                        lCmd.SetParameter("ProductVersion", lDR("ProductVersion").ToString())
                         lCmd.SetParameter("ProductBuild", lDR("ProductBuild").ToString())
                         lCmd.SetParameter("ScriptSeq", lDR("ScriptSeq").ToString())
                         lCmd.ExecuteNonQueryCommand(lErrMsg)
