@@ -195,6 +195,9 @@ Public Class SmartConnectionLib
         If FInstance Is Nothing Then
             FInstance = New SmartConnectionLib(sTargetURL, sServiceName)
         Else
+            FInstance.ServerURL = sTargetURL
+            FInstance.ServiceName = sServiceName
+            FInstance.SmartRemoteService.ServiceName = sServiceName
             With FSmartClientChannel
 
                 .TargetUrl = sTargetURL
