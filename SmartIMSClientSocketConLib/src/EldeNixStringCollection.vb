@@ -21,9 +21,9 @@ Public Class EldeNixStringCollection
         End Get
         Set(ByVal Value As String)
             Me.Clear()
-            ' Split() with no separators breaks on any whitespace, so an entry that holds spaces
-            ' comes back as several entries.
-            Me.AddRange(Value.Split())
+            ' Split on the bare line feed only, the same separator that Get uses, so an entry
+            ' that holds spaces stays whole.
+            Me.AddRange(Value.Split(ControlChars.Lf))
 
         End Set
 
