@@ -231,15 +231,18 @@ Public Class SmartClientSocketConLib
   End Function
 
   ''' <summary>
-  ''' On the first call the arguments build the instance. Later calls only retarget the shared
-  ''' channel and leave ServerURL and ServiceName of the existing instance unchanged.
+  ''' On the first call the arguments build the instance. Later calls retarget the existing
+  ''' instance: its channel, ServerURL and ServiceName.
   ''' </summary>
   Public Shared Function ResetInstance(ByVal sTargetURL As String, ByVal sServiceName As String) As SmartClientSocketConLib
       ' Uses the instance or creates a new instance when no instance exists.
       If FInstance Is Nothing Then
         FInstance = New SmartClientSocketConLib(sTargetURL, sServiceName)
       Else
-        With SmartClientChannel
+        FInstance.ServerURL = sTargetURL
+        FInstance.ServiceName = sServiceName
+        FInstance.FSmartRemoteService.ServiceName = sServiceName
+        With CType(FInstance.FSmartRemoteService.Channel, IpHttpClientChannel)
           .TargetUrl = sTargetURL
         End With
       End If
