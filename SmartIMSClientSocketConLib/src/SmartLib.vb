@@ -95,7 +95,8 @@ Public Class SmartLib
     For tableIndex As Integer = 0 To dataSet.Tables.Count - 1
       For rowIndex As Integer = 0 To dataSet.Tables(tableIndex).Rows.Count - 1
         For columnIndex As Integer = 0 To dataSet.Tables(tableIndex).Columns.Count - 1
-          If dataSet.Tables(tableIndex).Rows(rowIndex).RowState = DataRowState.Added Then
+          If dataSet.Tables(tableIndex).Rows(rowIndex).RowState = DataRowState.Added OrElse _
+              dataSet.Tables(tableIndex).Rows(rowIndex).RowState = DataRowState.Deleted Then
             Return True
           End If
           If _
