@@ -35,6 +35,18 @@ namespace NorraTix.Tests
         }
 
         [Fact]
+        public void RawListingLinesGiveTimesAndPermissions()
+        {
+            var files = new FtpFileInfoCollection(new[] {
+                "12-31-24  12:05          10 noon.txt",
+                "12-31-24  12:05AM        10 night.txt",
+                "-rwxr-x---   1 owner group   10 Jan  1  2024 unix.txt" });
+            Assert.Equal(new System.DateTime(2024, 12, 31, 12, 5, 0), files["noon.txt"].LastWriteTime);
+            Assert.Equal(new System.DateTime(2024, 12, 31, 0, 5, 0), files["night.txt"].LastWriteTime);
+            Assert.Equal((FtpFilePermissions)0x750, files["unix.txt"].FilePermissionsEnum);
+        }
+
+        [Fact]
         public void FiltersTheCurrentDirectoryByASearchCondition()
         {
             using (var s = new FtpServer())
