@@ -115,9 +115,10 @@ Public Class SqlServerTests
         Next
         Assert.Equal(0, add.ExecuteNonQueryCommand(errors))
         Assert.Contains("UNIQUE constraint failed", errors.Text)
+        Query("POS", "INSERT INTO AcSmartUpdater (ProductName, ProductVersion, ProductBuild, ScriptSeq, ScriptFileName) VALUES ('SmartIMS Socket', '2013.1', '0001', 1, 'later.sql')")
 
         Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
-        File.WriteAllText(Path.Combine(folder, "ok.sql"), "CREATE TABLE Step (N INTEGER)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Step VALUES (1)" & vbCrLf & "GO" & vbCrLf)
+        File.WriteAllText(Path.Combine(folder, "ok.sql"), "CREATE TABLE Step (N INTEGER," & vbCrLf & "Goods TEXT)" & vbCrLf & "GO" & vbCrLf & "INSERT INTO Step (N) VALUES (1)" & vbCrLf & "GO" & vbCrLf)
         File.WriteAllText(Path.Combine(folder, "bad.sql"), "INSERT INTO NoSuchTable VALUES (1)")
         SmartUpdaterInfo.Instance.ProgramPath = Path.Combine(folder, "SmartIMSSocket.exe")
         SmartUpdaterInfo.RunUpdateScript()
@@ -126,6 +127,7 @@ Public Class SqlServerTests
         Assert.Equal("Y 1 N 1", Query("POS", "SELECT IsScriptRun || ' ' || ScriptRunCount || ' ' || IsScriptRunHasError || ' ' || (ScriptRunDate IS NOT NULL) FROM AcSmartUpdater WHERE ScriptSeq = 1"))
         Assert.Equal("N 1 Y 1", Query("POS", "SELECT IsScriptRun || ' ' || ScriptRunCount || ' ' || IsScriptRunHasError || ' ' || (ScriptRunDate IS NOT NULL) FROM AcSmartUpdater WHERE ScriptSeq = 2"))
         Assert.Contains("no such table: NoSuchTable", CStr(Query("POS", "SELECT ErrorLog FROM AcSmartUpdater WHERE ScriptSeq = 2")))
+        Assert.Equal("N 0", Query("POS", "SELECT IsScriptRun || ' ' || ScriptRunCount FROM AcSmartUpdater WHERE ProductVersion = '2013.1'"))
         Directory.Delete(folder, True)
     End Sub
 End Class
