@@ -25,6 +25,9 @@ Public Class HelperTests
             "Count must be whole number.",
             "Expiry Date cannot equals to or earlier than the News Date.",
             "Closing not enf of the month"), errors.Text)
+        Dim text = errors.Text
+        errors.Text = text
+        Assert.Equal(text, errors.Text)
     End Sub
 
     <Fact>
@@ -71,6 +74,9 @@ Public Class HelperTests
         data.AcceptChanges()
         Assert.False(SmartLib.HasChanges(data))
         destination.Rows(0)("Own") = 6
+        Assert.True(SmartLib.HasChanges(data))
+        data.AcceptChanges()
+        destination.Rows(0).Delete()
         Assert.True(SmartLib.HasChanges(data))
         Assert.False(SmartLib.HasChanges(Nothing))
 

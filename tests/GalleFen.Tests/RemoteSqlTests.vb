@@ -82,6 +82,8 @@ Public Class RemoteSqlTests
         command.SetParameter("At", "2024-03-05 14:07:09")
         command.SetParameter("Note", 7)
         Assert.Equal("INSERT INTO Item VALUES ('O''Neil', 12.5, '2024-03-05', '2024-03-05 14:07:09', '7')", command.GenerateScript(command.SQL))
+        command.SetParameter("Note", CStr(Nothing))
+        Assert.EndsWith("'2024-03-05 14:07:09', NULL)", command.GenerateScript(command.SQL))
 
         Dim errors As New EldeNixErrMsgList
         Assert.Equal(1, command.ExecuteNonQueryCommand(errors))
