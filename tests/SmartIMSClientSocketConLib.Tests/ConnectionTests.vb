@@ -10,6 +10,7 @@ Public Class ConnectionTests
     <Fact>
     Public Sub DoUploadSalesLogsInAndReachesUploadDataToServer()
         CreateDatabase("TouchPOS", "SMART", "<password>")
+        SmartClientSocketConLib.ResetInstance("http://127.0.0.1:9/bin", "SmartIMSClientSocketService")
         Dim connection = SmartClientSocketConLib.ResetInstance(Url, "SmartIMSClientSocketService")
         connection.DoUploadSales()
         Assert.Equal(1L, Query("TouchPOS", "SELECT COUNT(*) FROM AcUploadLog WHERE UserID = @user", "SMART"))
