@@ -52,8 +52,7 @@ Public Class SmartSQLClient
     End Sub
 
     Public Shared Sub ReInitInstance()
-        If FInstance IsNot Nothing AndAlso FInstance.FSmartSQLClientConnection IsNot Nothing Then FInstance.FSmartSQLClientConnection.Dispose()
-        FInstance = New SmartSQLClient(SmartClientEmbeddedDB.Instance.retrievePOSConnectionString)
+        ReInitInstance(SmartClientEmbeddedDB.Instance.retrievePOSConnectionString)
     End Sub
 
     ' Test the connection to make sure you are connected to the DB

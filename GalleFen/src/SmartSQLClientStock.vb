@@ -58,10 +58,7 @@ Public Class SmartSQLClientStock
     End Sub
 
     Public Shared Sub ReInitInstance()
-        If FInstance IsNot Nothing AndAlso FInstance.FSmartSQLClientConnection IsNot Nothing Then
-            FInstance.FSmartSQLClientConnection.Dispose()
-        End If
-        FInstance = New SmartSQLClientStock(SmartClientEmbeddedDB.Instance.retrievePOSConnectionString)
+        ReInitInstance(SmartClientEmbeddedDB.Instance.retrievePOSConnectionString)
     End Sub
 
     Public Function TestConnection() As Boolean
