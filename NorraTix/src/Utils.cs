@@ -523,10 +523,11 @@ internal class FtpListingCollector : LineCollectingStream {
 	}
 	
 	/// <summary>
-	/// An entry still held back waiting for a continuation line is not included unless a later line
-	/// has flushed it.
+	/// An entry still held back waiting for a continuation line is added now, as no line follows.
 	/// </summary>
 	public NorraTix.Net.FtpFileInfoCollection GetFileList() {
+		if (_heldLine != null)
+			AddEntry(_heldLine, _heldFileInfo);
 		_fileList.unfilteredCount = _count;
 		return _fileList;
 	}

@@ -43,6 +43,10 @@ namespace NorraTix.Tests
                 Assert.Equal(s.Dir, s.Ftp.GetCurrentDirectory());
                 Assert.True(s.Ftp.DirectoryExists("in"));
                 Assert.Equal(s.Dir, s.Ftp.GetCurrentDirectory());
+                // A refused change is refused again, and the directory stays where it was.
+                Assert.Throws<FtpException>(() => s.Ftp.SetCurrentDirectory(s.Dir + "/missing"));
+                Assert.Throws<FtpException>(() => s.Ftp.SetCurrentDirectory(s.Dir + "/missing"));
+                Assert.Equal(s.Dir, s.Ftp.GetCurrentDirectory());
             }
         }
 
@@ -69,6 +73,7 @@ namespace NorraTix.Tests
                 s.Ftp.SetFilePermissions(s.Dir + "/p.txt", "640");
                 var file = (FtpFileInfo)s.Ftp.ListDirectory(s.Dir).Cast<FtpFileInfo>().Single();
                 Assert.Equal("-rw-r-----", file.FilePermissions);
+                Assert.Throws<FtpException>(() => s.Ftp.SetMultipleFilesPermissions(s.Dir + "/missing", "640", false));
             }
         }
 

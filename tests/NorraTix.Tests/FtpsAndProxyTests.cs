@@ -25,6 +25,12 @@ namespace NorraTix.Tests
             return commands;
         }
 
+        // The test servers' certificates are self-signed: a user of such a server trusts it in the handler.
+        static void TrustTheTestServer(object sender, CertificateReceivedEventArgs e)
+        {
+            e.Accept = true;
+        }
+
         // Uploads, lists and downloads a file over the session's data connections.
         static void Transfer(FtpServer s)
         {
@@ -78,6 +84,7 @@ namespace NorraTix.Tests
             using (var s = new FtpServer(ftp =>
             {
                 ftp.CertificateRequired += (sender, e) => { asked++; e.Certificate = certificate; };
+                ftp.CertificateReceived += TrustTheTestServer;
                 ftp.Connect("127.0.0.1", ImplicitPort, SecurityMode.Implicit);
             }))
             {
@@ -103,6 +110,8 @@ namespace NorraTix.Tests
             Assert.Throws<SecureSocketException>(() => ftp.Connect("127.0.0.1", FtpServer.Port, SecurityMode.Explicit));
             Assert.False(ftp.IsConnected);
             Assert.Equal(Quatezo.IO.RemoteFileSystemState.Disconnected, ftp.State);
+            // Without a handler the framework's check decides, and the test server's certificate is self-signed.
+            Assert.Throws<SecureSocketException>(() => FtpServer.Create().Connect("127.0.0.1", FtpServer.Port, SecurityMode.Explicit));
         }
 
         [Fact]
@@ -119,7 +128,11 @@ namespace NorraTix.Tests
         [Fact]
         public void ClearCommandChannelRefusedByTheServerKeepsTheSessionSecured()
         {
-            using (var s = new FtpServer(ftp => ftp.Connect("127.0.0.1", FtpServer.Port, SecurityMode.Explicit)))
+            using (var s = new FtpServer(ftp =>
+            {
+                ftp.CertificateReceived += TrustTheTestServer;
+                ftp.Connect("127.0.0.1", FtpServer.Port, SecurityMode.Explicit);
+            }))
             {
                 var e = Assert.Throws<FtpException>(() => s.Ftp.ClearCommandChannel());
                 Assert.Equal(500, e.Response.Code);
@@ -139,6 +152,7 @@ namespace NorraTix.Tests
             using (var s = new FtpServer(ftp =>
             {
                 commands = Commands(ftp);
+                ftp.CertificateReceived += TrustTheTestServer;
                 ftp.Connect("127.0.0.1", FtpServer.ProftpdPort, SecurityMode.Explicit);
             }))
             {
@@ -165,6 +179,7 @@ namespace NorraTix.Tests
             {
                 ftp.Passive = passive;
                 ftp.Proxy = new FtpProxy(type, "127.0.0.1", proxyPort);
+                ftp.CertificateReceived += TrustTheTestServer;
                 ftp.Connect("127.0.0.1", FtpServer.Port, SecurityMode.Explicit);
             }))
             {

@@ -40,7 +40,9 @@ namespace NorraTix.Tests
             var files = new FtpFileInfoCollection(new[] {
                 "12-31-24  12:05          10 noon.txt",
                 "12-31-24  12:05AM        10 night.txt",
-                "-rwxr-x---   1 owner group   10 Jan  1  2024 unix.txt" });
+                "-rwxr-x---   1 owner group   10 Jan  1  2024 unix.txt",
+                "LAST.TXT;1  1/3  31-DEC-2024 12:05:00  [GROUP,OWNER]  (RWED,RWED,RE,)" });
+            Assert.Equal(4, files.Count);
             Assert.Equal(new System.DateTime(2024, 12, 31, 12, 5, 0), files["noon.txt"].LastWriteTime);
             Assert.Equal(new System.DateTime(2024, 12, 31, 0, 5, 0), files["night.txt"].LastWriteTime);
             Assert.Equal((FtpFilePermissions)0x750, files["unix.txt"].FilePermissionsEnum);

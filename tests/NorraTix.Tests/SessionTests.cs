@@ -14,7 +14,8 @@ namespace NorraTix.Tests
             Ftp ftp = FtpServer.Create();
             var states = new List<RemoteFileSystemState>();
             ftp.StateChanged += (sender, e) => states.Add(e.NewState);
-            ftp.Connect("127.0.0.1", FtpServer.Port);
+            // The security mode is the optional third item.
+            ftp.Connect(new object[] { "127.0.0.1", FtpServer.Port });
             Assert.Equal(ServerType.VsFtpd, ftp.ServerType);
             ftp.Authenticate(FtpServer.User, FtpServer.Password);
             Assert.Equal(FtpServer.User, ftp.UserName);

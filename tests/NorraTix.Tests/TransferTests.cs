@@ -59,6 +59,9 @@ namespace NorraTix.Tests
                 var part = new MemoryStream();
                 Assert.Equal(40000, s.Ftp.DownloadFile(s.Dir + "/s.bin", part, 60000));
                 Assert.Equal(data.Skip(60000), part.ToArray());
+                part.SetLength(0);
+                s.Ftp.TransferDataFromFileToStream(s.Ftp.GetFileInfo(s.Dir + "/s.bin"), 90000, null, null, part, -1);
+                Assert.Equal(data.Skip(90000), part.ToArray());
                 using (Stream upload = s.Ftp.GetUploadStream(s.Dir + "/w.txt"))
                     upload.Write(Encoding.ASCII.GetBytes("written"), 0, 7);
                 using (var reader = new StreamReader(s.Ftp.GetDownloadStream(s.Dir + "/w.txt")))

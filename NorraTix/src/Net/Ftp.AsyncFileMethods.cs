@@ -851,7 +851,7 @@ namespace NorraTix.Net
         /// Set a file's permissions.
         /// </summary>
         /// <param name="remotePath">The path of the file or directory on the FTP server.</param>
-        /// <param name="permissions">The permissions to set, such as 755.</param>
+        /// <param name="permissions">The permissions to set, such as 0x755: an octal digit in each hexadecimal digit, as in <see cref="FtpFilePermissions"/>.</param>
         public void SetFilePermissions(string remotePath, int permissions)
         {
             SetFilePermissions(remotePath, Convert.ToString(permissions, 16));
@@ -952,6 +952,7 @@ namespace NorraTix.Net
                     try { SetCurrentDirectory(currentDir); }
                     catch { }
                 }
+                throw;
             }
             finally { EndLoop(); }
         }
@@ -1118,10 +1119,9 @@ namespace NorraTix.Net
         /// <param name="e">Event argument.</param>
         protected virtual void OnCertificateReceived(object sender, CertificateReceivedEventArgs e)
         {
+            // Without a handler, Accept stays as the framework's check left it.
             if (certificateReceivedHandler != null)
                 certificateReceivedHandler(this, e);
-            else
-                e.Accept = true;
         }
         #endregion
 

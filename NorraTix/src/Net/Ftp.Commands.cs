@@ -591,15 +591,12 @@ namespace NorraTix.Net
 
 		public override void SetCurrentDirectory(string remotePath)
 		{
-			// The cached directory is updated before validation. It is kept only for rooted paths
-			// without "..", because a relative or ".."-containing path cannot be resolved without
-			// asking the server. Null clears it.
+			// The cached directory is cleared before validation and set only once the server has
+			// accepted a CWD. It is kept only for rooted paths without "..", because a relative or
+			// ".."-containing path cannot be resolved without asking the server.
 			if(remotePath == workingDirectory)
 				return;
-			if(this.IsPathRooted(remotePath) && remotePath.IndexOf("..") == -1)
-				workingDirectory = remotePath;
-			else
-				workingDirectory = null;
+			workingDirectory = null;
 
 			#region Validate parameters
 			if(remotePath == null)
@@ -628,6 +625,8 @@ namespace NorraTix.Net
 			}
 
 			SendCommand("CWD " + remotePath);
+			if(this.IsPathRooted(remotePath) && remotePath.IndexOf("..") == -1)
+				workingDirectory = remotePath;
 		}
 
 
@@ -740,8 +739,6 @@ namespace NorraTix.Net
 			#region Validate parameters
 			if(parameters == null)
 				throw new ArgumentNullException("parameters");
-			// parameters[2] is read without checking that it exists. A two-item array fails inside
-			// the try and is reported as an ArgumentException.
 			if(parameters.Length < 2 || parameters.Length > 3)
 				throw new ArgumentException("First item must be server address, the second item must be port number and the third parameter can optionally be the security mode.", "parameters");
 			string serverAddress;
@@ -751,7 +748,7 @@ namespace NorraTix.Net
 			{
 				serverAddress = (string)parameters[0];
 				serverPort = (int)parameters[1];
-				securityMode = (SecurityMode)parameters[2];
+				securityMode = parameters.Length > 2 ? (SecurityMode)parameters[2] : SecurityMode.Clear;
 			}
 			catch
 			{

@@ -75,9 +75,8 @@ namespace NorraTix.Net
     }
     public override long TransferDataFromFileToStream(IFileInfo sourceFile, long sourceOffset, IFileSystem destinationFileSystem, IFileInfo destinationFile, Stream destinationStream, long length)
     {
-      // The length argument is not forwarded. The download always starts at offset 0 of the remote
-      // file and runs to its end.
-      return ReceiveData("RETR " + sourceFile.FullName, sourceFile.FullName, sourceFile.Length, (FileSystem)destinationFileSystem, destinationFile != null ? destinationFile.FullName : null, destinationStream, 0, false, false);
+      // The length argument is not forwarded: RETR runs from sourceOffset to the end of the file.
+      return ReceiveData("RETR " + sourceFile.FullName, sourceFile.FullName, sourceFile.Length, (FileSystem)destinationFileSystem, destinationFile != null ? destinationFile.FullName : null, destinationStream, sourceOffset, false, false);
     }
     protected internal override long TransferDataFromFileToStream(IFileInfo sourceFile, IFileSystem destinationFileSystem, IFileInfo destinationFile, Stream destinationStream, bool forComparison, long offset)
     {

@@ -88,6 +88,7 @@ namespace NorraTix.Net
 			{
 				itemParser.ProcessLine(rawList[i]);
 			}
+			itemParser.GetFileList();
 		}
 
 
