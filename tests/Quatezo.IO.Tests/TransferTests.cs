@@ -188,6 +188,20 @@ namespace Quatezo.IO.Tests
         }
 
         [Fact]
+        public void WritesAndReadsAPartOfAFileAtItsOffset()
+        {
+            byte[] data = Enumerable.Range(0, 20000).Select(i => (byte)(i % 251)).ToArray();
+            File.WriteAllBytes(dst["part.bin"], new byte[30000]);
+            IFileInfo part = destination.GetFileInfo(dst["part.bin"]);
+
+            destination.TransferDataFromStreamToFile(null, null, new MemoryStream(data), 0, part, 5000, 10000);
+            Assert.Equal(new byte[5000].Concat(data.Take(10000)).Concat(new byte[15000]), File.ReadAllBytes(dst["part.bin"]));
+            var read = new MemoryStream();
+            destination.TransferDataFromFileToStream(part, 5000, null, part, read, 10000);
+            Assert.Equal(data.Take(10000), read.ToArray());
+        }
+
+        [Fact]
         public void TransfersOnSeveralThreads()
         {
             for (int i = 0; i < 6; i++)

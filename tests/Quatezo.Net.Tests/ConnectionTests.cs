@@ -27,6 +27,8 @@ namespace Quatezo.Net.Tests
             sftp.Connect(TestServer.Host, TestServer.Port);
             sftp.Authenticate(TestServer.User, TestServer.Password);
             Assert.True(sftp.IsConnected);
+            // A second Connect is refused and leaves the session working.
+            Assert.Throws<InvalidOperationException>(() => sftp.Connect(TestServer.Host, TestServer.Port));
             Assert.Equal(TestServer.Home, sftp.GetCurrentDirectory());
             sftp.Disconnect();
 
@@ -56,6 +58,20 @@ namespace Quatezo.Net.Tests
             unused.Stop();
             var x = Assert.Throws<SftpException>(() => sftp.Connect(TestServer.Host, closedPort));
             Assert.Equal(SftpExceptionStatus.SocketError, x.Status);
+
+            // A server that never identifies itself: the connection is closed when the wait ends.
+            var silent = new TcpListener(IPAddress.Loopback, 0);
+            silent.Start();
+            sftp.Timeout = 1000;
+            Assert.Throws<SftpException>(() => sftp.Connect(TestServer.Host, ((IPEndPoint)silent.LocalEndpoint).Port));
+            using (Socket accepted = silent.AcceptSocket())
+            {
+                accepted.ReceiveTimeout = 5000;
+                while (accepted.Receive(new byte[256]) > 0)
+                {
+                }
+            }
+            silent.Stop();
         }
 
         [Fact]

@@ -58,6 +58,15 @@ namespace Quatezo.Net.Tests
 
             var x = Assert.Throws<ScpException>(() => scp.DownloadFile(remote["missing"], new MemoryStream()));
             Assert.Equal(ScpExceptionStatus.ProtocolError, x.Status);
+
+            // Downloads skipped at their start close their channels: more of them than the server's
+            // ten sessions leave room for the next download.
+            bool skip = true;
+            scp.Progress += (s, e) => e.Skip = skip && e.State == TransferState.StartDownloadingFile;
+            for (int i = 0; i < 12; i++)
+                Assert.Equal(-1, scp.DownloadFile(remote["four.bin"], new MemoryStream()));
+            skip = false;
+            Assert.Equal(4, scp.DownloadFile(remote["four.bin"], new MemoryStream()));
             Assert.Contains("No such file", x.Message);
         }
 
@@ -115,10 +124,14 @@ namespace Quatezo.Net.Tests
         }
 
         [Fact]
-        public void WrongPasswordFails()
+        public void WrongPasswordFailsAndLeavesTheSessionForAnotherTry()
         {
             scp.Connect(TestServer.Host, TestServer.Port);
+            Assert.Throws<InvalidOperationException>(() => scp.Connect(TestServer.Host, TestServer.Port));
             Assert.Throws<ScpException>(() => scp.Authenticate(TestServer.User, "wrong password"));
+            scp.Authenticate(TestServer.User, TestServer.Password);
+            Assert.Throws<InvalidOperationException>(() => scp.Authenticate(TestServer.User, TestServer.Password));
+            Assert.Equal(4, scp.UploadFile(new MemoryStream(new byte[] { 1, 2, 3, 4 }), remote["four.bin"]));
         }
     }
 }

@@ -76,6 +76,12 @@ namespace Quatezo.Net.Tests
             Assert.Equal(4, sftp.UploadFile(new MemoryStream(System.Text.Encoding.ASCII.GetBytes("two\n")), remote["log.txt"], 4, -1));
             Assert.Equal("one\ntwo\n", remote.Read("log.txt"));
 
+            // In ASCII mode to a Unix server the length counts source bytes, before CRLF becomes LF.
+            sftp.TransferMode = SftpTransferMode.Ascii;
+            sftp.ServerOs = RemoteServerOs.Unix;
+            Assert.Equal(4, sftp.UploadFile(new MemoryStream(System.Text.Encoding.ASCII.GetBytes("a\r\nb\r\nc\r\n")), remote["ascii.txt"], 0, 6));
+            Assert.Equal("a\nb\n", remote.Read("ascii.txt"));
+
             Assert.Throws<ArgumentOutOfRangeException>(() => sftp.UploadFile(new MemoryStream(), remote["log.txt"], -1, -1));
         }
 

@@ -91,9 +91,9 @@ namespace Quatezo.IO
 		}
 
 		/// <summary>
-		/// Writes at most length bytes from source, in chunks of up to BufferSize. Progress is
-		/// reported after every chunk. The file is opened with OpenOrCreate, so existing bytes past
-		/// what is written are kept.
+		/// Writes at most length bytes from source at destinationOffset, in chunks of up to
+		/// BufferSize. Progress is reported after every chunk. The file is opened with
+		/// OpenOrCreate, so existing bytes past what is written are kept.
 		/// </summary>
 		public override long TransferDataFromStreamToFile(IFileSystem sourceFileSystem, IFileInfo sourceFile, Stream source,
 		                                                  long sourceOffset, IFileInfo destFile, long destinationOffset, long length)
@@ -102,15 +102,16 @@ namespace Quatezo.IO
 
 			try
 			{
+				fs.Seek(destinationOffset, SeekOrigin.Begin);
 				// A length of 0 gives a zero-size buffer, so the first Read returns 0 and nothing
-				// is written. For example, a length of 20000 reads 8192, 8192, then up to 8192
-				// more and stops when length reaches 0 or below.
+				// is written. For example, a length of 20000 reads 8192, 8192, then 3616 and stops
+				// when length reaches 0.
 				int readLen = length > BufferSize ? BufferSize : (int)length;
 
 				var buffer = new byte[readLen];
 				int actual;
 				long totalTransferred = 0;
-				while(!IsCancelling() && (actual = source.Read(buffer, 0, readLen)) > 0)
+				while(!IsCancelling() && (actual = source.Read(buffer, 0, (int)Math.Min(readLen, length))) > 0)
 				{
 					fs.Write(buffer, 0, actual);
 
@@ -211,7 +212,7 @@ namespace Quatezo.IO
 				var buffer = new byte[readLen];
 				int actual;
 				long totalTransferred = 0;
-				while(!IsCancelling() && (actual = fs.Read(buffer, 0, readLen)) > 0)
+				while(!IsCancelling() && (actual = fs.Read(buffer, 0, (int)Math.Min(readLen, length))) > 0)
 				{
 					destinationStream.Write(buffer, 0, actual);
 					length -= actual;

@@ -4298,7 +4298,7 @@ namespace Quatezo.IO
 						{
 							if (subItems != null && subItems.Count > 0)
 							{
-								lock (Info)
+								lock (Info.FileList)
 								{
 									foreach (IFileInfo subItem in subItems)
 									{

@@ -385,10 +385,10 @@ namespace Quatezo.Net
                 {
                     throw new InvalidOperationException("Already connecting to the server.");
                 }
+                if (_session != null)
+                    throw new InvalidOperationException("Already connected to the server.");
                 _connecting = true;
             }
-            if (_session != null)
-                throw new InvalidOperationException("Already connected to the server.");
             _connParams = new object[]{serverName, serverPort};
             try
             {
@@ -585,7 +585,10 @@ namespace Quatezo.Net
                     FileSystemProgressEventArgs args = new FileSystemProgressEventArgs(state, TransferState.StartDownloadingFile, 0, 0, this, remotePath, null, dest, destFilePath, null, null, 0, localOffset, -1, outputStream);
                     OnProgress(args);
                     if (args.Skip)
+                    {
+                        channel.Close();
                         return -1;
+                    }
                     remotePath = args.SourcePath;
                 }
                 try
@@ -933,20 +936,22 @@ namespace Quatezo.Net
             _authParams = new object[] { userName, password, privateKey, pkeyStream, privateKeyPasspharse };
             lock (_sync)
             {
+                // A key that cannot be read, or a call in the wrong state, leaves the connection as
+                // it is, so that the call can be made again with other settings.
+                SshClientPrivateKey pkey;
+                if (privateKey != null)
+                    pkey = new SshClientPrivateKey(privateKey, privateKeyPasspharse);
+                else if (pkeyStream != null)
+                    pkey = new SshClientPrivateKey(pkeyStream, privateKeyPasspharse);
+                else
+                    pkey = null;
+                CheckConnected();
+                if (_connecting)
+                    throw new InvalidOperationException("Not connected to the server.");
+                if (_authenticated)
+                    throw new InvalidOperationException("Already authenticated to the server.");
                 try
                 {
-                    SshClientPrivateKey pkey;
-                    if (privateKey != null)
-                        pkey = new SshClientPrivateKey(privateKey, privateKeyPasspharse);
-                    else if (pkeyStream != null)
-                        pkey = new SshClientPrivateKey(pkeyStream, privateKeyPasspharse);
-                    else
-                        pkey = null;
-                    CheckConnected();
-                    if (_connecting)
-                        throw new InvalidOperationException("Not connected to the server.");
-                    if (_authenticated)
-                        throw new InvalidOperationException("Already authenticated to the server.");
                     _session.Authenticate(userName, password, pkey);
                     _authenticated = true;
                     _userName = userName;
@@ -957,6 +962,12 @@ namespace Quatezo.Net
                 }
                 catch (SshException x)
                 {
+                    // So does a login that the server refused while keeping the session.
+                    if (x.Reason == DisconnectReason.NoMoreAuthenticationMethodsAvailable && !x.Remote)
+                    {
+                        ProcessException(x);
+                        throw new ScpException(x);
+                    }
                     throw ProcessExceptionInt(x);
                 }
                 catch (Exception x)

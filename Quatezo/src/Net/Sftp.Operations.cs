@@ -460,27 +460,28 @@ namespace Quatezo.Net
 				}
 				parameters.AllowedEncryptionAlgorithms	= _cipher;
 			}
-			try
+			// Check existence of connection and then set state to connecting
+			lock(_sync)
 			{
-				// Check existence of connection and then set state to connecting
-				lock(_sync)
+				if(_state == RemoteFileSystemState.Disposed)
 				{
-					if(_state == RemoteFileSystemState.Disposed)
-					{
-						throw new ObjectDisposedException(Source);
-					}
-					// The connecting flag is claimed under the lock so two Connect calls cannot
-					// both proceed; the finally always releases it.
-					if(_connecting)
-					{
-						throw new InvalidOperationException("Already connecting to the server.");
-					}
-					_connecting			= true;
+					throw new ObjectDisposedException(Source);
+				}
+				// The connecting flag is claimed under the lock so two Connect calls cannot
+				// both proceed; the finally always releases it. A refused call is thrown before
+				// the try, so it leaves the other call's connection and flag alone.
+				if(_connecting)
+				{
+					throw new InvalidOperationException("Already connecting to the server.");
 				}
 				if(_connected)
 				{
 					throw new InvalidOperationException("Already connected to the server.");
 				}
+				_connecting			= true;
+			}
+			try
+			{
 				SetState(RemoteFileSystemState.Connecting);
 				// Check whether using proxy and instantiate network object
 				INetworkSocketFactory factory = _factory;
@@ -504,8 +505,9 @@ namespace Quatezo.Net
 				session.PasswordChangeRequest += OnPasswordChangeRequest;
 				session.Timeout				= _timeout;
 				session.SecuritySettings	= parameters;
-				session.Negotiate();
+				// Set before the negotiation, so that a failed one is closed by Shutdown.
 				_session						= session;
+				session.Negotiate();
 				_connected		= true;
 				Trace(TraceEventType.Information, LogCategory.Info, "Server: {0}, Host key: {1} - {2}", session.ServerId, session.Fingerprint, session.Cipher);
 				// Determine server brand

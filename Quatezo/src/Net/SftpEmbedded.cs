@@ -254,13 +254,16 @@ namespace Quatezo.Net
                         if (_transferMode == SftpTransferMode.Ascii && _serverType == RemoteServerOs.
                                                                                          Unix)
                         {
-                            // In ASCII mode, CRLF line endings are converted to LF.
+                            // In ASCII mode, CRLF line endings are converted to LF. The dropped CR
+                            // was read from the source but is not counted in totalRead, so the
+                            // length that caps the reads shrinks with it.
                             for (var i = 1; i < count; i++)
                             {
                                 if (buf[i] == (byte)'\n' && buf[i - 1] == (byte)'\r')
                                 {
                                     Array.Copy(buf, i, buf, i - 1, count - i);
                                     count--;
+                                    length--;
                                 }
                             }
                             // A trailing CR is held back because its LF may be the first byte of
