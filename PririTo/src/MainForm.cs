@@ -250,11 +250,11 @@ namespace PririTo
 
             if (diff != TimeSpan.Zero)
             {
-                // The interval is measured from now, but it is added to the last backup date
-                // rather than to now. For example, with the last backup two hours ago and a
-                // four-hour interval, the next backup is due two hours from now. A past result
-                // makes the schedule timer fire on its next tick.
-                _nextBackupDate = Properties.Settings.Default.LastBackupDate.Add(diff);
+                // The realtime interval runs from the last backup: with the last backup two hours
+                // ago and a four-hour interval, the next backup is due two hours from now, and a
+                // past result makes the schedule timer fire on its next tick. The daily, weekly and
+                // monthly times were measured from now.
+                _nextBackupDate = (Properties.Settings.Default.ScheduleType == "REALTIME" ? Properties.Settings.Default.LastBackupDate : DateTime.Now).Add(diff);
                 Log("Next backup: " + _nextBackupDate.ToString(), false);
 
                 timerSchedule.Start();
@@ -785,6 +785,7 @@ namespace PririTo
                     {
                         MessageBox.Show("Unable to connect to the Internet. Please ensure you are connected to the Internet and try again.");
                         _connectionAttempts = 1;
+                        SetSchedule();
                     }
                 }
             }
@@ -833,6 +834,7 @@ namespace PririTo
                 {
                     MessageBox.Show("Unable to connect to backup server:\n\"" + (ex.InnerException == null ? ex.Message : ex.InnerException.Message) + "\"\n\nPlease try again later.", "Error Connecting", MessageBoxButtons.OK);
                     _connectionAttempts = 1;
+                    SetSchedule();
                 }
                 return;
             }
@@ -887,6 +889,10 @@ namespace PririTo
         /// </summary>
         private void PerformDuties()
         {
+            // A backup or restore already running goes on alone: a second one would share its state.
+            if (_state == ConnectionState.BackingUp || _state == ConnectionState.Restoring)
+                return;
+
             _state = ConnectionState.Ready;
 
             menuStopButton.Enabled = true;

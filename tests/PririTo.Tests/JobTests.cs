@@ -356,6 +356,61 @@ namespace PririTo.Tests
         }
 
         [Fact]
+        public void BackupNowDuringABackupLetsItRunAlone()
+        {
+            using (var app = new App())
+            {
+                string big = Path.Combine(app.Local, "big.bin");
+                File.WriteAllBytes(big, new byte[30000000]);
+                Drop(app, big);
+                bool clicked = false;
+                app.Field<Quatezo.Net.Sftp>("sftp1").Progress += (s, e) =>
+                {
+                    if (e.State == TransferState.Uploading && !clicked)
+                    {
+                        clicked = true;
+                        app.Form.BeginInvoke(new Action(() => app.Click("menuBackupNowButton")));
+                    }
+                };
+                app.BackUp();
+
+                Assert.True(clicked);
+                Assert.Single(app.Log.Split('\n'), line => line.Contains("Backing up file"));
+                Assert.Contains("Backup complete.", app.Log);
+                Assert.Equal(30000000, new FileInfo(App.Remote(big)).Length);
+            }
+        }
+
+        [Fact]
+        public void AScheduledBackupThatCannotConnectIsScheduledAgain()
+        {
+            using (var app = new App())
+            {
+                Drop(app, app.Write("one.txt", "one"));
+                var unused = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+                unused.Start();
+                App.Setting("AccountPort", ((System.Net.IPEndPoint)unused.LocalEndpoint).Port);
+                unused.Stop();
+                App.Setting("ScheduleType", "REALTIME");
+                App.Setting("ScheduleRealtimeInterval", 1);
+                App.Setting("LastBackupDate", DateTime.Now);
+                app.Call("SetSchedule");
+                // Due now, and at the last connection attempt: the message box comes at once.
+                typeof(MainForm).GetField("_nextBackupDate", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(app.Form, DateTime.MinValue);
+                typeof(MainForm).GetField("_connectionAttempts", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(app.Form, 5);
+
+                var timer = app.Field<Timer>("timerSchedule");
+                DateTime end = DateTime.Now.AddSeconds(60);
+                while (!(app.Log.Contains("Connection failed") && timer.Enabled) && DateTime.Now < end)
+                    App.Pump(1);
+
+                Assert.Contains("Scheduled backup initiated...", app.Log);
+                Assert.True(timer.Enabled);
+                Assert.True(app.Field<DateTime>("_nextBackupDate") > DateTime.Now);
+            }
+        }
+
+        [Fact]
         public void IdleConnectionDisconnectsByItself()
         {
             using (var app = new App())

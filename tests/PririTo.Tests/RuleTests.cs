@@ -65,15 +65,16 @@ namespace PririTo.Tests
                 App.Setting("ScheduleTime", at.ToString("h:mm tt", CultureInfo.InvariantCulture));
                 App.Setting("ScheduleDay", (int)now.DayOfWeek);
                 App.Setting("ScheduleDate", now.Day);
-                App.Setting("LastBackupDate", now);
+                App.Setting("LastBackupDate", now.AddHours(-2));
                 app.Call("SetSchedule");
 
-                // The time of day has passed today, so it is due a day, a week or a month on.
+                // The time of day has passed today, so it is due a day, a week or a month on; the
+                // realtime interval runs from the last backup.
                 DateTime? due = null;
                 string shown = null;
                 switch (type)
                 {
-                    case "REALTIME": due = now.AddMinutes(30); shown = "30 mins"; break;
+                    case "REALTIME": due = now.AddHours(-2).AddMinutes(30); shown = "30 mins"; break;
                     case "DAILY": due = at < now ? at.AddDays(1) : at; shown = due.Value.ToString("h:mm tt"); break;
                     case "WEEKLY": due = at < now ? at.AddDays(7) : at; shown = due.Value.ToString("ddd, h:mm tt"); break;
                     case "MONTHLY": due = at < now ? at.AddMonths(1) : at; break;
