@@ -327,24 +327,32 @@ namespace PririTo.Tests
             }
         }
 
+        // Lists a 30 MB file and, once its upload has begun, clicks the item; tells whether it has.
+        static Func<bool> ClickWhileABigFileUploads(App app, string item, out string big)
+        {
+            string file = big = Path.Combine(app.Local, "big.bin");
+            File.WriteAllBytes(file, new byte[30000000]);
+            Drop(app, file);
+            bool clicked = false;
+            app.Field<Quatezo.Net.Sftp>("sftp1").Progress += (s, e) =>
+            {
+                if (e.State == TransferState.Uploading && !clicked)
+                {
+                    clicked = true;
+                    app.Form.BeginInvoke(new Action(() => app.Click(item)));
+                }
+            };
+            return () => clicked;
+        }
+
         [Fact]
         public void StopCancelsARunningBackup()
         {
             using (var app = new App())
             {
-                string big = Path.Combine(app.Local, "big.bin");
-                File.WriteAllBytes(big, new byte[30000000]);
-                Drop(app, big);
+                string big;
+                ClickWhileABigFileUploads(app, "menuStopButton", out big);
                 var sftp = app.Field<Quatezo.Net.Sftp>("sftp1");
-                bool stopped = false;
-                sftp.Progress += (s, e) =>
-                {
-                    if (e.State == TransferState.Uploading && !stopped)
-                    {
-                        stopped = true;
-                        app.Form.BeginInvoke(new Action(() => app.Click("menuStopButton")));
-                    }
-                };
                 app.Click("menuBackupNowButton");
                 App.Until(() => app.Log.Contains("Backup incomplete."));
 
@@ -360,21 +368,11 @@ namespace PririTo.Tests
         {
             using (var app = new App())
             {
-                string big = Path.Combine(app.Local, "big.bin");
-                File.WriteAllBytes(big, new byte[30000000]);
-                Drop(app, big);
-                bool clicked = false;
-                app.Field<Quatezo.Net.Sftp>("sftp1").Progress += (s, e) =>
-                {
-                    if (e.State == TransferState.Uploading && !clicked)
-                    {
-                        clicked = true;
-                        app.Form.BeginInvoke(new Action(() => app.Click("menuBackupNowButton")));
-                    }
-                };
+                string big;
+                Func<bool> clicked = ClickWhileABigFileUploads(app, "menuBackupNowButton", out big);
                 app.BackUp();
 
-                Assert.True(clicked);
+                Assert.True(clicked());
                 Assert.Single(app.Log.Split('\n'), line => line.Contains("Backing up file"));
                 Assert.Contains("Backup complete.", app.Log);
                 Assert.Equal(30000000, new FileInfo(App.Remote(big)).Length);
