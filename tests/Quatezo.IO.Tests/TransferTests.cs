@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
+using System.Threading.Tasks;
 using Xunit;
 
 namespace Quatezo.IO.Tests
@@ -199,6 +200,30 @@ namespace Quatezo.IO.Tests
             var read = new MemoryStream();
             destination.TransferDataFromFileToStream(part, 5000, null, part, read, 10000);
             Assert.Equal(data.Take(10000), read.ToArray());
+
+            using (Stream stream = destination.GetStreamForWriting(dst["part.bin"], 100))
+                stream.Write(data, 0, 3);
+            byte[] written = File.ReadAllBytes(dst["part.bin"]);
+            Assert.Equal(30000, written.Length);
+            Assert.Equal(data.Take(3), written.Skip(100).Take(3));
+        }
+
+        [Fact]
+        public void SkipsAFolderThatCannotBeCreatedWithItsFiles()
+        {
+            src.Write("a.txt", "alpha");
+            src.Write("sub/b.txt", "beta");
+            dst.Write("sub", "a file where the folder goes");
+            var reasons = new List<TransferConfirmReason>();
+            destination.TransferConfirm += (s, e) =>
+            {
+                reasons.Add(e.ConfirmReason);
+                e.NextAction = TransferConfirmNextActions.Skip;
+            };
+
+            Assert.True(Task.Run(() => Transfer(new TransferOptions())).Wait(20000), "the transfer still runs");
+            Assert.Equal(TransferConfirmReason.CannotCreateDirectory, Assert.Single(reasons));
+            Assert.Equal("alpha", dst.Read("a.txt"));
         }
 
         [Fact]

@@ -77,7 +77,7 @@ namespace Quatezo.Net.Tests
             local.Write("sub/b.txt", "beta");
             local.Write("sub/deeper/c.txt", "gamma");
             scp.Connect(TestServer.Host, TestServer.Port);
-            scp.Authenticate(TestServer.User, TestServer.RsaKey, null);
+            scp.Authenticate(new object[] { TestServer.User, null, TestServer.RsaKey, null });
 
             scp.UploadDirectory(local.Root, remote["tree"]);
             scp.UploadFiles(local["sub"], remote["files"], "*.txt");

@@ -316,14 +316,14 @@ namespace Quatezo.IO
 		}
 
 		/// <summary>
-		/// A positive offset opens the file for append and then seeks. Zero or less truncates the
-		/// file, or creates it if absent.
+		/// A positive offset opens the file, or creates it if absent, and then seeks. Zero or less
+		/// truncates the file, or creates it if absent.
 		/// </summary>
 		public override Stream GetStreamForWriting(string filePath, long offset)
 		{
 			if(offset > 0)
 			{
-				var stream = new FileStream(filePath, FileMode.Append, FileAccess.Write);
+				var stream = new FileStream(filePath, FileMode.OpenOrCreate, FileAccess.Write);
 				stream.Seek(offset, SeekOrigin.Begin);
 				return stream;
 			}

@@ -3787,6 +3787,7 @@ namespace Quatezo.IO
 			public IFileInfo Info;
 			public bool TargetFolderCreated;
 			public bool Errored; // An error occured while processing this item or one of it's parent.
+			public bool Skipped; // The user chose to skip this folder when it could not be created, and so its items.
 
 			public readonly FileListItemInfo Parent;
 			public readonly bool CreateParentDirectory;
@@ -3953,7 +3954,10 @@ namespace Quatezo.IO
 								{
 									Source._threadsState = MultiThreadsState.Ready;
 									Destination._threadsState = MultiThreadsState.Ready;
-									Info.ThreadIdle--;
+									lock (Info)
+									{
+										Info.ThreadIdle--;
+									}
 								}
 								try
 								{
@@ -4218,6 +4222,10 @@ namespace Quatezo.IO
 											{
 												return false;
 											}
+											if (ancestor.Skipped)
+											{
+												return true;
+											}
 											ancestor = ancestor.Parent;
 										} while (ancestor != null);
 										Thread.Sleep(20);
@@ -4286,6 +4294,7 @@ namespace Quatezo.IO
 											else
 											{
 												createFolderFailed = true;
+												file.Skipped = true;
 												break;
 											}
 										}
@@ -4324,6 +4333,10 @@ namespace Quatezo.IO
 									if (ancestor.Errored)
 									{
 										return false;
+									}
+									if (ancestor.Skipped)
+									{
+										return true;
 									}
 									ancestor = ancestor.Parent;
 								} while (ancestor != null);

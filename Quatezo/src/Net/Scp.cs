@@ -796,6 +796,20 @@ namespace Quatezo.Net
                 }
                 AuthenticateGssApi(userName, password, domain);
             }
+            else if (parameters.Length == 4)
+            {
+                string privateKeyFileName, privateKeyPasspharse;
+                try
+                {
+                    privateKeyFileName = (string)parameters[2];
+                    privateKeyPasspharse = (string)parameters[3];
+                }
+                catch
+                {
+                    throw new ArgumentException("The third item must be the path to the private key file and the fourth parameter must be the passphrase.", "parameters");
+                }
+                Authenticate(userName, password, privateKeyFileName, privateKeyPasspharse);
+            }
             else if (parameters.Length == 5)
             {
                 string privateKeyFileName;
