@@ -224,12 +224,15 @@ namespace PririTo
                         break;
 
                     case "MONTHLY":
-                        // The date string is built as month/day/year, so parsing depends on the
-                        // current culture accepting that order. A day that the current month lacks
-                        // makes the parse throw, and the catch below then leaves no schedule.
-                        scheduleDate = DateTime.Parse(string.Format("{0}/{1}/{2} {3}", DateTime.Today.Month, Properties.Settings.Default.ScheduleDate, DateTime.Today.Year, Properties.Settings.Default.ScheduleTime));
-                        if (scheduleDate < DateTime.Now)
-                            scheduleDate = scheduleDate.AddMonths(1);
+                        // This month's day and time, or next month's once it has passed. The date
+                        // is written and parsed in the current culture's order, and a day that the
+                        // month lacks is its last day.
+                        DateTime month = DateTime.Today.AddDays(1 - DateTime.Today.Day);
+                        do
+                        {
+                            scheduleDate = DateTime.Parse(month.AddDays(Math.Min(Properties.Settings.Default.ScheduleDate, DateTime.DaysInMonth(month.Year, month.Month)) - 1).ToShortDateString() + " " + Properties.Settings.Default.ScheduleTime);
+                            month = month.AddMonths(1);
+                        } while (scheduleDate < DateTime.Now);
 
                         diff = scheduleDate - DateTime.Now;
 
@@ -1499,9 +1502,12 @@ namespace PririTo
         private void MainForm_FormClosing(object sender, FormClosingEventArgs e)
         {
             // Closing the window only minimizes it to the tray. The application ends through the
-            // tray menu's Exit item.
-            e.Cancel = true;
-            WindowState = FormWindowState.Minimized;
+            // tray menu's Exit item, or when Windows shuts down or the user logs off.
+            if (e.CloseReason == CloseReason.UserClosing)
+            {
+                e.Cancel = true;
+                WindowState = FormWindowState.Minimized;
+            }
         }
 
         /// <summary>
@@ -1669,8 +1675,8 @@ namespace PririTo
             sftp1.Cancel();
             Disconnect();
             // The tray icon goes first: left to Mono's finalizer at Environment.Exit, it hangs or
-            // crashes the exit. The process exits directly because FormClosing always cancels a
-            // normal close.
+            // crashes the exit. The process exits directly because FormClosing cancels the user's
+            // close.
             notifyIcon1.Dispose();
             Environment.Exit(0);
         }

@@ -449,6 +449,10 @@ namespace PririTo.Tests
                     App.Pump(50);
                     Assert.True(app.Form.Visible);
                     Assert.True(app.Field<DevComponents.DotNetBar.Bar>("bar1").Visible);
+
+                    var shutdown = new FormClosingEventArgs(CloseReason.WindowsShutDown, false);
+                    app.Call("MainForm_FormClosing", null, shutdown);
+                    Assert.False(shutdown.Cancel);
                 }
                 finally
                 {

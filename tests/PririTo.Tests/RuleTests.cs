@@ -52,8 +52,9 @@ namespace PririTo.Tests
         [InlineData("DAILY")]
         [InlineData("WEEKLY")]
         [InlineData("MONTHLY")]
+        [InlineData("MONTHLY", 31)]
         [InlineData("ONDEMAND")]
-        public void ScheduleSetsTheNextBackup(string type)
+        public void ScheduleSetsTheNextBackup(string type, int date = 0)
         {
             using (var app = new App(false))
             {
@@ -64,9 +65,13 @@ namespace PririTo.Tests
                 App.Setting("ScheduleRealtimeInterval", 30);
                 App.Setting("ScheduleTime", at.ToString("h:mm tt", CultureInfo.InvariantCulture));
                 App.Setting("ScheduleDay", (int)now.DayOfWeek);
-                App.Setting("ScheduleDate", now.Day);
+                App.Setting("ScheduleDate", date == 0 ? now.Day : date);
                 App.Setting("LastBackupDate", now.AddHours(-2));
+                // In a culture that writes the day before the month.
+                CultureInfo culture = CultureInfo.CurrentCulture, britain = new CultureInfo("en-GB");
+                CultureInfo.CurrentCulture = britain;
                 app.Call("SetSchedule");
+                CultureInfo.CurrentCulture = culture;
 
                 // The time of day has passed today, so it is due a day, a week or a month on; the
                 // realtime interval runs from the last backup.
@@ -75,9 +80,13 @@ namespace PririTo.Tests
                 switch (type)
                 {
                     case "REALTIME": due = now.AddHours(-2).AddMinutes(30); shown = "30 mins"; break;
-                    case "DAILY": due = at < now ? at.AddDays(1) : at; shown = due.Value.ToString("h:mm tt"); break;
-                    case "WEEKLY": due = at < now ? at.AddDays(7) : at; shown = due.Value.ToString("ddd, h:mm tt"); break;
-                    case "MONTHLY": due = at < now ? at.AddMonths(1) : at; break;
+                    case "DAILY": due = at < now ? at.AddDays(1) : at; shown = due.Value.ToString("h:mm tt", britain); break;
+                    case "WEEKLY": due = at < now ? at.AddDays(7) : at; shown = due.Value.ToString("ddd, h:mm tt", britain); break;
+                    case "MONTHLY":
+                        // A day that the month lacks is its last day.
+                        Func<DateTime, DateTime> on = d => d.AddDays(Math.Min(date == 0 ? now.Day : date, DateTime.DaysInMonth(d.Year, d.Month)) - d.Day);
+                        due = on(at) < now ? on(at.AddMonths(1)) : on(at);
+                        break;
                     case "ONDEMAND": shown = "Unscheduled"; break;
                 }
                 var next = app.Field<DateTime>("_nextBackupDate");
