@@ -60,12 +60,13 @@ namespace PririTo.Tests
             {
                 app.Form = new MainForm();
                 DateTime now = DateTime.Now, at = DateTime.Today + now.AddHours(-1).TimeOfDay;
+                int day = date == 0 ? now.Day : date;
                 at = at.AddSeconds(-at.Second).AddMilliseconds(-at.Millisecond);
                 App.Setting("ScheduleType", type);
                 App.Setting("ScheduleRealtimeInterval", 30);
                 App.Setting("ScheduleTime", at.ToString("h:mm tt", CultureInfo.InvariantCulture));
                 App.Setting("ScheduleDay", (int)now.DayOfWeek);
-                App.Setting("ScheduleDate", date == 0 ? now.Day : date);
+                App.Setting("ScheduleDate", day);
                 App.Setting("LastBackupDate", now.AddHours(-2));
                 // In a culture that writes the day before the month.
                 CultureInfo culture = CultureInfo.CurrentCulture, britain = new CultureInfo("en-GB");
@@ -84,7 +85,7 @@ namespace PririTo.Tests
                     case "WEEKLY": due = at < now ? at.AddDays(7) : at; shown = due.Value.ToString("ddd, h:mm tt", britain); break;
                     case "MONTHLY":
                         // A day that the month lacks is its last day.
-                        Func<DateTime, DateTime> on = d => d.AddDays(Math.Min(date == 0 ? now.Day : date, DateTime.DaysInMonth(d.Year, d.Month)) - d.Day);
+                        Func<DateTime, DateTime> on = d => d.AddDays(Math.Min(day, DateTime.DaysInMonth(d.Year, d.Month)) - d.Day);
                         due = on(at) < now ? on(at.AddMonths(1)) : on(at);
                         break;
                     case "ONDEMAND": shown = "Unscheduled"; break;
